@@ -1,0 +1,4 @@
+Imports System.Runtime.InteropServices
+Imports System.Windows
+
+<Assembly: ComVisible(False)>

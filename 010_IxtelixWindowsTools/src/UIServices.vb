@@ -1,0 +1,37 @@
+Imports System.Windows
+Imports System.Windows.Threading
+
+Public Module UIServices
+
+    Private IsBusy As Boolean
+
+    ''' <summary>
+    ''' Only turning the busy state on is public. It turns itself off once the dispatcher has
+    ''' finished the current work.
+    ''' </summary>
+    Public Sub SetBusyState()
+        SetBusyState(True)
+    End Sub
+    Private Sub SetBusyState(busy As Boolean)
+        If Application.Current Is Nothing Then Exit Sub
+        ' Repeated calls while already busy change nothing and start no further timer.
+        If busy <> IsBusy Then
+            IsBusy = busy
+            System.Windows.Input.Mouse.OverrideCursor = If(busy, System.Windows.Input.Cursors.Wait, Nothing)
+            If IsBusy Then
+                ' if we are busy we create a background timer to change the state after userCmd end
+                Dim timer As System.Windows.Threading.DispatcherTimer = New System.Windows.Threading.DispatcherTimer(TimeSpan.FromSeconds(0), DispatcherPriority.ApplicationIdle, AddressOf dispatcherTimer_Tick, Application.Current.Dispatcher)
+            End If
+        End If
+    End Sub
+
+    Private Sub dispatcherTimer_Tick(sender As Object, e As EventArgs)
+        Dim dispatcher As System.Windows.Threading.DispatcherTimer = TryCast(sender, DispatcherTimer)
+        If dispatcher IsNot Nothing Then
+            SetBusyState(False)
+            ' Stopping the timer makes the reset run only once per busy period.
+            dispatcher.[Stop]()
+        End If
+    End Sub
+
+End Module

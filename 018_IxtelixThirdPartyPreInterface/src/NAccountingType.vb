@@ -1,0 +1,19 @@
+''' <summary>
+''' Gibt die Kontoart an: Bilanzkonto oder Erfolgskonto.
+''' </summary>
+Public Enum NAccountingType
+    ''' <summary>
+    ''' Values count up from 90: EarningsStatement is 91 and BalanceSheet 92.
+    ''' </summary>
+    None = 90
+
+    ''' <summary>
+    ''' Aufwand oder Ertrag
+    ''' </summary>
+    EarningsStatement
+
+    ''' <summary>
+    ''' Aktiv- oder passivkonto
+    ''' </summary>
+    BalanceSheet
+End Enum

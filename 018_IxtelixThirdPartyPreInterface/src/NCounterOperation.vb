@@ -1,0 +1,10 @@
+Public Enum NCounterOperation
+    ''' <summary>
+    ''' Values count up from 80: Plus is 81, Minus 82, Multiplikation 83 and Division 84.
+    ''' </summary>
+    Undefined = 80
+    Plus
+    Minus
+    Multiplikation
+    Division
+End Enum

@@ -1,0 +1,12 @@
+Public Enum NSubType
+    ''' <summary>
+    ''' Values count up from 50: Aktiv is 51, Passiv 52, Aufwand 53 and Ertrag 54.
+    ''' </summary>
+    Keine = 50
+
+    Aktiv
+    Passiv
+
+    Aufwand
+    Ertrag
+End Enum

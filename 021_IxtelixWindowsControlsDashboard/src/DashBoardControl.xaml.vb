@@ -1,0 +1,4 @@
+Partial Class DashBoardControl
+    Inherits System.Windows.Controls.UserControl
+
+End Class

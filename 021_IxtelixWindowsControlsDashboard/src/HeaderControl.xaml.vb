@@ -1,0 +1,7 @@
+Imports System.Windows.Controls
+
+Partial Friend Class HeaderControl
+    Inherits UserControl
+
+
+End Class
