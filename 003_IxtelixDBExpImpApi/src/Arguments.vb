@@ -708,7 +708,7 @@ Public Class Arguments : Implements INotifyPropertyChanged, INotifyHasChanges
 
     Private _HasChanges As Boolean
 
-    Public ReadOnly Property HasChanges As Boolean
+    Public ReadOnly Property HasChanges As Boolean Implements INotifyHasChanges.HasChanges
         Get
             Return _HasChanges
         End Get
@@ -809,7 +809,7 @@ Public Class Arguments : Implements INotifyPropertyChanged, INotifyHasChanges
 
 #Region "INotifyHasChanges"
 
-    Public Sub SetHasChanges()
+    Public Sub SetHasChanges() Implements INotifyHasChanges.SetHasChanges
         If Not _HasChanges Then
             _HasChanges = True
             ' PropertyChanged for HasChanges is raised before HasChangesChanged.
@@ -817,7 +817,7 @@ Public Class Arguments : Implements INotifyPropertyChanged, INotifyHasChanges
             OnHasChangesChanged(_HasChanges)
         End If
     End Sub
-    Public Sub SetNoHasChanges()
+    Public Sub SetNoHasChanges() Implements INotifyHasChanges.SetNoHasChanges
         If _HasChanges Then
             _HasChanges = False
             OnPropertyChanged("HasChanges")

@@ -73,7 +73,7 @@ Friend Module ArgumentsExtension
 
     Public Const TRIAL As Date = #6/30/2021#
 
-    Private Sub InitParameters()
+    Friend Sub InitParameters()
         ' Setting console properties throws when no console is attached or the width is out of
         ' range, which can happen on narrow screens. Startup goes on regardless.
         Try
@@ -356,7 +356,7 @@ Public Class TableInfoRow
         End Set
     End Property
 
-    Public Sub SetHasChanges()
+    Public Sub SetHasChanges() Implements INotifyHasChanges.SetHasChanges
         If Not _HasChanges Then
             _HasChanges = True
             OnHasChangesChanged(_HasChanges)
@@ -417,7 +417,7 @@ Public Class TableInfoRows
         RaiseEvent HasChangesChanged(Me, New HasChangesEventArgs(hasChanges))
     End Sub
 
-    Public Sub SetHasChanges()
+    Public Sub SetHasChanges() Implements INotifyHasChanges.SetHasChanges
         If Not _HasChanges Then
             _HasChanges = True
             OnHasChangesChanged(_HasChanges)

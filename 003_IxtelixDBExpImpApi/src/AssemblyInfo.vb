@@ -2,3 +2,4 @@ Imports System.Runtime.InteropServices
 Imports System.Windows
 
 <Assembly: ComVisible(False)>
+<Assembly: InternalsVisibleTo("DBExpImp.Tests")>

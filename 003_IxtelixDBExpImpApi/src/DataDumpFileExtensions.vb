@@ -8,6 +8,7 @@ Module DataDumpFileExtensions
 
 #Region "Kopieren von Einträgen"
 #Region "Helper-Methoden"
+    <Extension()>
     Friend Function ValidateKey(rowReader As RowReader, value As Guid, columnName As String) As Object
         ' An empty Guid is stored as database NULL.
         If value = Guid.Empty Then Return DBNull.Value
@@ -26,6 +27,7 @@ Module DataDumpFileExtensions
     ''' <param name="ListOfColumnsToSkip"></param>
     ''' <param name="Column"></param>
     ''' <returns></returns>
+    <Extension()>
     Friend Function IsColumnToSkip(rowReader As RowReader, ByRef ListOfColumnsToSkip As List(Of Integer), Column As ImportDataDetail) As Boolean
         If ListOfColumnsToSkip.Contains(Column.Index) Then Return True
 

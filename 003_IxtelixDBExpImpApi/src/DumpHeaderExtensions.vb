@@ -10,6 +10,7 @@ Public Module DumpHeaderExtensions
     ''' </summary>
     ''' <param name="filePath">The dumpfile path and filename.</param>
     ''' <returns>True, if successfully read.</returns>
+    <Extension()>
     Public Function ReadDumpHeader(dumpHeader As DumpHeader, filePath As String) As Boolean
         If dumpHeader Is Nothing Then
             Throw New ArgumentNullException(NameOf(dumpHeader))
@@ -37,6 +38,7 @@ Public Module DumpHeaderExtensions
     ''' </summary>
     ''' <param name="dmpFile">The stream of the dump.</param>
     ''' <returns>True, if successfully read.</returns>
+    <Extension()>
     Friend Function ReadDumpHeader(dumpHeader As DumpHeader, dmpFile As IO.Stream) As Boolean
         If dumpHeader Is Nothing Then
             Throw New ArgumentNullException(NameOf(dumpHeader))
@@ -61,6 +63,7 @@ Public Module DumpHeaderExtensions
     ''' </summary>
     ''' <param name="archiveFileName">The archive path and filename.</param>
     ''' <returns>True if reading header is succeeded.</returns>
+    <Extension()>
     Public Function ReadDumpHeaderFromZip(dumpHeader As DumpHeader, archiveFileName As String) As Boolean
         If dumpHeader Is Nothing Then
             Throw New ArgumentNullException(NameOf(dumpHeader))
@@ -149,6 +152,7 @@ Public Module DumpHeaderExtensions
     ''' <summary>
     ''' check dumpheader has Dirs (BabDir, RptDir, ZipDir, BinaryData)
     ''' </summary>
+    <Extension()>
     Friend Sub CheckHasDirs(dumpHeader As DumpHeader, rootDir As String)
         If dumpHeader Is Nothing Then
             Throw New ArgumentNullException(NameOf(dumpHeader))
@@ -172,6 +176,7 @@ Public Module DumpHeaderExtensions
     ''' <summary>
     ''' check DumpHeader has Dirs (BabDir, RptDir, ZipDir, BinaryData)
     ''' </summary>
+    <Extension()>
     Friend Sub CheckHasDirs(dumpHeader As DumpHeader, archive As ZipHelper)
         If dumpHeader Is Nothing Then
             Throw New ArgumentNullException(NameOf(dumpHeader))

@@ -1,5 +1,5 @@
 Friend Class EncryptData
-    Public Function cf(strOriginal As String, ByVal silent As Boolean) As String
+    Public Function Encrypt(strOriginal As String, ByVal silent As Boolean) As String
         Dim strChiffre As String = String.Empty
         ' Reports through ShowError with the silent flag and then throws, so a failed encode never
         ' returns the empty initial value.

@@ -4,6 +4,7 @@ Imports System.Globalization
 
 Module ImportDataExtensions
 
+    <Extension()>
     Friend Function CreateCmdInsertStmt(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -32,6 +33,7 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function CreateCmdUpdateStmt(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -58,6 +60,7 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function CreateCmdInsertIfNotExist(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -107,6 +110,7 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function CreateInsertStmt(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -135,6 +139,7 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function CreateUpdateStmt(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -161,6 +166,7 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function CreateIfExistsWhere(impData As ImportData) As String
         If impData Is Nothing Then Throw New ArgumentNullException(NameOf(impData))
 
@@ -198,12 +204,14 @@ Module ImportDataExtensions
         Return sb.ToString
     End Function
 
+    <Extension()>
     Friend Function GetValidValue(impDataDet As ImportDataDetail) As String
         If impDataDet Is Nothing Then Throw New ArgumentNullException(NameOf(impDataDet))
 
         Return RevertFormatingLineBreakText(RevertFormatingDelimiters(impDataDet.Value))
     End Function
 
+    <Extension()>
     Friend Function GetSqlCompliantData(impDataDet As ImportDataDetail) As String
         If impDataDet Is Nothing Then Throw New ArgumentNullException(NameOf(impDataDet))
 

@@ -186,7 +186,7 @@ Public Class ImportTask
             Log.Info("Relationen wieder aktivieren...")
             ' Foreign keys are switched back on inside the transaction, before the commit. On an
             ' exception this step is skipped and only the rollback runs.
-            Ixtelix.Data.Info.ReadInformationSchema.EnableForeignKeys(dbInfo, dataFile.TableInfos)
+            ReadInformationSchema.EnableForeignKeys(dbInfo, dataFile.TableInfos)
             dbInfo.CommitTransaction()
 
             Log.Info("Daten wurden importiert.")

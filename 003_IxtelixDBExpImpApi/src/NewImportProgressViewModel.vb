@@ -977,7 +977,7 @@ Public Class NewImportProgressViewModel
 
     Private Function CryptedTextIsYes(value As String) As String
         If Arguments.Crypted Then
-            Dim line = New EncryptData().DeCryptLine(value, Arguments.Silent)
+            Dim line = New EncryptData().Encrypt(value, Arguments.Silent)
             Return line
         Else
             Return value

@@ -221,7 +221,7 @@ Friend Module ReadInformationSchema
 
     Public Function GetPrimaryKey(tableName As String) As String()
         If String.IsNullOrWhiteSpace(tableName) Then Throw New ArgumentNullException("tableName")
-        Dim pks As ReadOnlyCollection(Of PkColumn) = DBConn.DBInfo.GetPrimaryKeys(tableName)
+        Dim pks As ReadOnlyCollection(Of PrimaryKey) = DBConn.DBInfo.GetPrimaryKeys(tableName)
         Return pks.ToPkColArray
     End Function
 
@@ -231,7 +231,7 @@ Friend Module ReadInformationSchema
     Public Function GetCountRowsOfTableInfo(table As TableInfo) As Integer
         ' CInt throws if the result is empty or above Int32.MaxValue.
         Dim query As String = "SELECT COUNT(*) FROM " & Utils.GetClausule(table)
-        Dim listValues As List(Of Object) = DBConn.ConvertColumnQueryToList(query)
+        Dim listValues As List(Of String) = DBConn.ConvertColumnQueryToList(query)
         Dim value As String = Utils.ConvertListToString(listValues, "")
         Return CInt(value)
     End Function
@@ -258,7 +258,7 @@ Friend Module ReadInformationSchema
     ''' Execute a query for read a value of a table.
     ''' </summary>
     Public Function GetValueQuery(query As String) As String
-        Dim listValues As List(Of Object) = DBConn.ConvertColumnQueryToList(query)
+        Dim listValues As List(Of String) = DBConn.ConvertColumnQueryToList(query)
         Return Utils.ConvertListToString(listValues, "")
     End Function
 

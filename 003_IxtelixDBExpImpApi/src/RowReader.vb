@@ -369,7 +369,7 @@ Friend Class RowReader
           End If
 
           ' Die Werte der Zeile einfügen.
-          If Not Me.InsertValueToRow(newRow, index, columnValue) Then
+          If Not InsertValueToRow(newRow, index, columnValue) Then
             columnsToSkip.Add(importDataDetail.Index)
           End If
         End If

@@ -19,20 +19,20 @@ Friend Class SingletonPattern
 
     ''' <summary>
     ''' Uses the SqlServer provider only for a Manual connection that imports into MSSqlServer.
-    ''' Every other ODBC or Manual case uses OleDb.
+    ''' Every other ODBC or Manual case uses ODBC (the commands are cast to OdbcCommand).
     ''' </summary>
     Private Sub New(connectionString As String, args As Arguments)
         isSilent = args.Silent
 
         Select Case args.Conn
             Case ConnType.ODBC
-                _dbInfo = New DatabaseInfo(ProviderName.OleDb, connectionString, True, False)
+                _dbInfo = New DatabaseInfo(ProviderName.Odbc, connectionString, True, False)
             Case ConnType.Manual
                 If args.ProcessType = ImpExpProcess.Import AndAlso
                    args.DbType = DataBaseType.MSSqlServer Then
                     _dbInfo = New DatabaseInfo(ProviderName.SqlServer, connectionString, True, False)
                 Else
-                    _dbInfo = New DatabaseInfo(ProviderName.OleDb, connectionString, True, False)
+                    _dbInfo = New DatabaseInfo(ProviderName.Odbc, connectionString, True, False)
                 End If
         End Select
     End Sub

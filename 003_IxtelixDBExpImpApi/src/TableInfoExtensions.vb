@@ -9,6 +9,7 @@ Public Module TableInfoExtensions
     ''' </summary>
     ''' <param name="tableInfos"></param>
     ''' <returns></returns>
+    <Extension()>
     Public Function OptimizeTableInfoCollection(tableInfos As TableInfoCollection) As TableInfoCollection
         ' Sorts and deduplicates the passed collection in place, then returns a new collection
         ' with one entry per table. Null or empty input gives an empty collection.
@@ -121,6 +122,7 @@ Public Module TableInfoExtensions
         Return tableInfos
     End Function
 
+    <Extension()>
     Public Function ToTblNameArray(tableInfos As TableInfoCollection) As String()
         If tableInfos Is Nothing Then Throw New ArgumentNullException(NameOf(tableInfos))
         ' Keeps the collection order and any repeated names.

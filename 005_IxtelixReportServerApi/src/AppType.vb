@@ -9,4 +9,7 @@ Public Enum AppType
     Columna = 25
     DBInterface = 31
     ReportServer = 99
+    Anbu = 41
+    Kore = 42
+    WebApp = 50
 End Enum

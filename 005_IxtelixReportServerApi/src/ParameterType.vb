@@ -301,6 +301,13 @@ End Class
 Public Class ParameterType
     Inherits DataRowObject(Of ReportServerManager)
 
+    ''' <summary>
+    ''' Values of ParType that the manager turns into variables (ParType 1 = Variable).
+    ''' </summary>
+    Public Enum enumParType
+        VariableTemp = 1
+    End Enum
+
     Public Overrides Function ToString() As String
         ' For example, DisplayName "Start" and AppVarName "@start" give "Start (@start)".
         Return DisplayName + " (" + AppVarName + ")"

@@ -39,9 +39,9 @@ Public Class ParameterTypes
 
   Public Function ToStringList() As Collections.ObjectModel.Collection(Of String)
     If Me.Count = 0 Then Return New Collections.ObjectModel.Collection(Of String)
-    ' Only rows of kind Parameter are listed, sorted by AppVarName. An empty table gives an
+    ' Only rows of kind Variable are listed, sorted by AppVarName. An empty table gives an
     ' empty collection, never Nothing.
-    Return New Collections.ObjectModel.Collection(Of String)(Me.Where(Function(itm) CType(itm.ParType, ParType) = ParType.Parameter).OrderBy(Function(itm) itm.AppVarName).Select(Function(itm) itm.AppVarName).ToList)
+    Return New Collections.ObjectModel.Collection(Of String)(Me.Where(Function(itm) CType(itm.ParType, ParType) = ParType.Variable).OrderBy(Function(itm) itm.AppVarName).Select(Function(itm) itm.AppVarName).ToList)
   End Function
 #Region "Erzeugung in verschiedenen Überladungen"
   Friend Sub New(manager As ReportServerManager)

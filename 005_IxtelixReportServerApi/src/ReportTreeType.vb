@@ -4,4 +4,5 @@
 Public Enum ReportTreeType
     DefaultTree = 0
     UserTree = 1
+    Group = 2
 End Enum

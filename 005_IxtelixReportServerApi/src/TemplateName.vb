@@ -4,4 +4,5 @@
 Public Enum TemplateName
     Classic
     Modern
+    WindowsDefault
 End Enum

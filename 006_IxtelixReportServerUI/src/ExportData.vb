@@ -94,13 +94,13 @@ Public Class ExportData
 
         Dim opt As OptionCode
         If reportTree.IsRoot Then
-            If reportTree.TreeType = ReportTreeType.Default Then
+            If reportTree.TreeType = ReportTreeType.DefaultTree Then
                 opt = OptionCode.DefaultReports
-            ElseIf reportTree.TreeType = ReportTreeType.User Then
+            ElseIf reportTree.TreeType = ReportTreeType.UserTree Then
                 opt = OptionCode.UserReports
             End If
         Else
-            opt = OptionCode.RptTree
+            opt = OptionCode.Group
         End If
         Dim tabInfo As New TableInfoCollection
         Dim name As String
@@ -191,7 +191,7 @@ Public Class ExportData
                 UIServices.SetBusyState()
                 LastPathOfExport = Path.GetDirectoryName(dlg.FileName)
                 ' RptTreeItem marks a single report, as against RptTree for a whole subtree.
-                RootServerManager.ExportData(dlg.FileName, report.GetExportTableInfos(), OptionCode.RptTreeItem, report.DisplayName, RootServerManager.ReportPath, report.GetRptFiles(), False, Nothing)
+                RootServerManager.ExportData(dlg.FileName, report.GetExportTableInfos(), OptionCode.Report, report.DisplayName, RootServerManager.ReportPath, report.GetRptFiles(), False, Nothing)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)

@@ -27,6 +27,22 @@ Public Enum ProviderName
     ''' "System.Data.OleDb"
     ''' </summary>
     OleDb
+    ''' <summary>
+    ''' "System.Data.OracleClient"
+    ''' </summary>
+    OracleClient
+
+    ''' <summary>
+    ''' Further names of the members above, as callers use them. "sqlClient" serves SqlClient
+    ''' in VB (any case) and sqlClient in C#. SqlOdbc and SqlAnywhere go through ODBC (DSN).
+    ''' </summary>
+    [Default] = None
+    Unknown = None
+    sqlClient = Sql
+    MsSql = Sql
+    SqlServer = Sql
+    SqlOdbc = Odbc
+    SqlAnywhere = Odbc
 End Enum
 
 Public Module DbProviderExtensions
@@ -48,6 +64,8 @@ Public Module DbProviderExtensions
                 Return "System.Data.Odbc"
             Case ProviderName.OleDb
                 Return "System.Data.OleDb"
+            Case ProviderName.OracleClient
+                Return "System.Data.OracleClient"
             Case Else
                 Return ""
         End Select
@@ -89,6 +107,7 @@ Public Module DbProviderExtensions
     ''' <param name="provider">ProviderName</param>
     ''' <param name="connectionString">Die ConnectionString</param>
     ''' <returns>True or False</returns>
+    <Extension()>
     Public Function TestConnection(ByVal provider As ProviderName, ByVal connectionString As String, ByRef connException As Exception) As Boolean
         Dim isOk As Boolean = False
 
@@ -139,6 +158,7 @@ Public Module DbProviderExtensions
     ''' <param name="provider">ProviderName</param>
     ''' <param name="connectionString">Der ConnectionString</param>
     ''' <returns></returns>
+    <Extension()>
     Public Function CreateDbConnection(ByVal provider As ProviderName, ByVal connectionString As String) As DbConnection
         Dim prdName As String = GetProviderName(provider)
 
@@ -171,6 +191,7 @@ Public Module DbProviderExtensions
     ''' </summary>
     ''' <param name="provider">ProviderName</param>
     ''' <returns>DbConnectionStringBuilder</returns>
+    <Extension()>
     Public Function CreateDbConnectionStringBuilder(ByVal provider As ProviderName) As DbConnectionStringBuilder
         Dim prdName As String = GetProviderName(provider)
 
@@ -197,6 +218,7 @@ Public Module DbProviderExtensions
     ''' </summary>
     ''' <param name="provider">ProviderName</param>
     ''' <returns>DbCommand or Nothing</returns>
+    <Extension()>
     Public Function CreateDbCommand(ByVal provider As ProviderName) As DbCommand
         Dim prdName As String = GetProviderName(provider)
 
@@ -222,6 +244,7 @@ Public Module DbProviderExtensions
     ''' <param name="provider">ProviderName</param>
     ''' <param name="connection">Aktive DbConnection</param>
     ''' <returns>DbCommand or Nothing</returns>
+    <Extension()>
     Public Function CreateDbCommand(ByVal provider As ProviderName, ByVal connection As DbConnection) As DbCommand
         Dim prdName As String = GetProviderName(provider)
 
@@ -250,6 +273,7 @@ Public Module DbProviderExtensions
     ''' <param name="connection">Aktive DbConnection</param>
     ''' <param name="cmdTimeout">Timeout in Sekunden</param>
     ''' <returns>DbCommand or Nothing</returns>
+    <Extension()>
     Public Function CreateDbCommand(ByVal provider As ProviderName, ByVal connection As DbConnection, ByVal cmdTimeout As Integer) As DbCommand
         Dim prdName As String = GetProviderName(provider)
 
@@ -273,6 +297,7 @@ Public Module DbProviderExtensions
     ''' </summary>
     ''' <param name="provider">ProviderName</param>
     ''' <returns>DbdataAdapter or Nothing</returns>
+    <Extension()>
     Public Function CreateDbDataAdapter(ByVal provider As ProviderName) As DbDataAdapter
         Dim prdName As String = GetProviderName(provider)
 
@@ -296,6 +321,7 @@ Public Module DbProviderExtensions
     ''' <param name="provider">ProviderName</param>
     ''' <param name="adap">Gültiger DbDataAdapter</param>
     ''' <returns>DbCommandBuilder or Nothing</returns>
+    <Extension()>
     Public Function CreateDbCommandBuilder(ByVal provider As ProviderName, ByVal adap As DbDataAdapter) As DbCommandBuilder
         Dim prdName As String = GetProviderName(provider)
 
@@ -319,6 +345,7 @@ Public Module DbProviderExtensions
     ''' </summary>
     ''' <param name="provider"></param>
     ''' <returns>DbParameter or Nothing</returns>
+    <Extension()>
     Public Function CreateDbParameter(ByVal provider As ProviderName) As DbParameter
         Dim prdName As String = GetProviderName(provider)
 
@@ -615,6 +642,7 @@ Public Module DbProviderExtensions
     End Function
 
 
+    <Extension()>
     Public Function ProbeProvider(ByVal provider As ProviderName, Optional ByVal connectionString As String = Nothing) As String
         Dim sb = New StringBuilder()
         Dim invariant = GetProviderName(provider)

@@ -18,6 +18,21 @@ Friend Module ResMngr
         End Get
     End Property
 
+    ''' <summary>
+    ''' Category texts; the attributes take their names through NameOf as resource keys.
+    ''' </summary>
+    Public ReadOnly Property CategoryPresentation() As String
+        Get
+            Return ResMngr.[Get](NameOf(CategoryPresentation))
+        End Get
+    End Property
+
+    Public ReadOnly Property CatData() As String
+        Get
+            Return ResMngr.[Get](NameOf(CatData))
+        End Get
+    End Property
+
     Public Function [Get](resourceName As String) As String
         Return ResMngr.s_resMgr.GetString(resourceName, CultureInfo.CurrentUICulture)
     End Function

@@ -24,7 +24,7 @@ Public MustInherit Class EditableObjectsExtended(Of T As EditableObjectExtended)
 #Region " HasChanges "
     Private _hasChanges As Boolean = False
 
-    Public ReadOnly Property HasChanges() As Boolean
+    Public ReadOnly Property HasChanges() As Boolean Implements INotifyHasChanges.HasChanges
         Get
             Return _hasChanges
         End Get
@@ -139,14 +139,14 @@ Public MustInherit Class EditableObjectsExtended(Of T As EditableObjectExtended)
         ' handlers from the old snapshot items to the new ones.
         If unchangedList.Count <> OriginalListCount Then
             ' deregister items in list
-            For Each item In unchangedList
+            For Each item As T In unchangedList
                 RemoveHandlerInternal(item)
             Next
             unchangedList.Clear()
 
             unchangedList.AddRange(OriginalList)
             ' register items in list
-            For Each item In unchangedList
+            For Each item As T In unchangedList
                 AddHandlerInternal(item)
             Next
         End If
@@ -159,14 +159,14 @@ Public MustInherit Class EditableObjectsExtended(Of T As EditableObjectExtended)
                 unchangedList.Count <> OriginalListCount Then
 
             ' de-register handler first before clear
-            For Each Item In Me
+            For Each Item As T In Me
                 RemoveHandlerInternal(Item)
             Next
 
             Clear()
 
             AddRange(unchangedList)
-            For Each Item In Me
+            For Each Item As T In Me
                 AddHandlerInternal(Item)
             Next
             ' The Reset notification follows RaiseListChangedEvents, so suppressed lists get no

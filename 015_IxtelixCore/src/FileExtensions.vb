@@ -60,6 +60,7 @@ Public Module FileExtensions
 
     End Function
     ''' <param name="keepSpace">Keep spaces; by default (False) they are removed</param>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ValidateFilename(value As String, Optional keepSpace As Boolean = False, Optional replaceWith As Char = Nothing) As String
         If String.IsNullOrWhiteSpace(value) Then
             ValidateFilename = ""

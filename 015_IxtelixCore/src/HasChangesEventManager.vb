@@ -134,4 +134,58 @@ Public Class HasChangesEventManager
         ' Forwards to the listeners that are still alive.
         DeliverEvent(sender, e)
     End Sub
+
+    ' Mono's WindowsBase has no ProtectedAddHandler/ListenerList(Of T) and leaves GetCurrentManager,
+    ' SetCurrentManager and ListenerList unimplemented, so the manager keeps its listeners itself:
+    ' per source the handler's method and a weak reference to its target.
+    Private Shared s_manager As HasChangesEventManager
+    Private ReadOnly sources As New Runtime.CompilerServices.ConditionalWeakTable(Of Object, List(Of KeyValuePair(Of WeakReference, Reflection.MethodInfo)))
+
+    Private Shared Shadows Function GetCurrentManager(managerType As Type) As WeakEventManager
+        Return s_manager
+    End Function
+
+    Private Shared Shadows Sub SetCurrentManager(managerType As Type, manager As WeakEventManager)
+        s_manager = DirectCast(manager, HasChangesEventManager)
+    End Sub
+
+    Private Shadows Sub ProtectedAddHandler(source As Object, handler As [Delegate])
+        SyncLock sources
+            Dim list As List(Of KeyValuePair(Of WeakReference, Reflection.MethodInfo)) = Nothing
+            If Not sources.TryGetValue(source, list) Then
+                list = New List(Of KeyValuePair(Of WeakReference, Reflection.MethodInfo))
+                sources.Add(source, list)
+                StartListening(source)
+            End If
+            list.Add(New KeyValuePair(Of WeakReference, Reflection.MethodInfo)(New WeakReference(handler.Target), handler.Method))
+        End SyncLock
+    End Sub
+
+    Private Shadows Sub ProtectedRemoveHandler(source As Object, handler As [Delegate])
+        SyncLock sources
+            Dim list As List(Of KeyValuePair(Of WeakReference, Reflection.MethodInfo)) = Nothing
+            If Not sources.TryGetValue(source, list) Then Return
+            list.RemoveAll(Function(itm) itm.Key.Target Is handler.Target AndAlso itm.Value.Equals(handler.Method))
+            If list.Count = 0 Then
+                sources.Remove(source)
+                StopListening(source)
+            End If
+        End SyncLock
+    End Sub
+
+    Private Shadows Sub DeliverEvent(sender As Object, e As EventArgs)
+        Dim list As List(Of KeyValuePair(Of WeakReference, Reflection.MethodInfo)) = Nothing
+        SyncLock sources
+            If Not sources.TryGetValue(sender, list) Then Return
+            ' Listeners whose target is gone are dropped; static handlers have no target.
+            list.RemoveAll(Function(itm) itm.Key.Target Is Nothing AndAlso Not itm.Value.IsStatic)
+            list = list.ToList()
+        End SyncLock
+        For Each itm In list
+            Dim target = itm.Key.Target
+            If target IsNot Nothing OrElse itm.Value.IsStatic Then
+                DirectCast([Delegate].CreateDelegate(GetType(EventHandler(Of HasChangesEventArgs)), target, itm.Value), EventHandler(Of HasChangesEventArgs))(sender, DirectCast(e, HasChangesEventArgs))
+            End If
+        Next
+    End Sub
 End Class

@@ -7,6 +7,11 @@ Public Delegate Sub HasChangesEventHandler(ByVal sender As Object, ByVal e As Ha
 Public Interface INotifyHasChanges
 
     ''' <summary>
+    ''' Gibt an, ob seit einem bestimmten Zeitpunkt etwas Relevantes verändert wurde
+    ''' </summary>
+    ReadOnly Property HasChanges As Boolean
+
+    ''' <summary>
     ''' Stell fest, dass seit einem bestimmten Zeitpunkt etwas Relevantes verändert wurde
     ''' </summary>
     Sub SetHasChanges()

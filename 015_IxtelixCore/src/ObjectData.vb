@@ -6,7 +6,7 @@ Public Class ObjectData
     Public Function Clone() As Object Implements ICloneable.Clone
         Dim cloned = New ObjectData
         ' Shallow copy: the values are shared references, not cloned.
-        For Each item In Me
+        For Each item As KeyValuePair(Of String, Object) In Me
             cloned.Add(item.Key, item.Value)
         Next
 

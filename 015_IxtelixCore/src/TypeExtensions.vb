@@ -6,6 +6,7 @@ Public Module TypeExtensions
     ''' <summary>
     ''' Gibt an, ob es sich um einen DateTime-Datentyp handelt.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function IsDateType(type As Type) As Boolean
         ' Nothing is treated as "not a date" rather than throwing; the other type checks below
         ' follow the same rule.
@@ -28,6 +29,7 @@ Public Module TypeExtensions
     ''' <summary>
     ''' Gibt an, ob es sich um einen Numeric-Datentyp handelt.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function IsNumericType(type As Type) As Boolean
         If type Is Nothing Then Return False
         Select Case System.Type.GetTypeCode(type)
@@ -49,6 +51,7 @@ Public Module TypeExtensions
     ''' <summary>
     ''' Gibt an, ob es sich um einen numeric with decimals-Datentyp handelt.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function IsNumericWithDecimalsType(type As Type) As Boolean
         If type Is Nothing Then Return False
         Select Case System.Type.GetTypeCode(type)

@@ -300,25 +300,25 @@ Public Class CboItems : Inherits CustomBindingList(Of CboItem)
         ' setting. Later members are always checked.
         If exclValue = False Then
 
-          Dim attr = field.GetCustomAttributes(GetType(ComponentModel.BrowsableAttribute), False)
+          Dim attr = field.GetCustomAttributes(GetType(System.ComponentModel.BrowsableAttribute), False)
           If attr.Length > 0 Then
-            If DirectCast(attr(0), ComponentModel.BrowsableAttribute).Browsable = False Then
+            If DirectCast(attr(0), System.ComponentModel.BrowsableAttribute).Browsable = False Then
               Continue For
             End If
           End If
 
           Dim desc As String = ""
-          attr = field.GetCustomAttributes(GetType(ComponentModel.DescriptionAttribute), False)
+          attr = field.GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False)
           If attr.Length > 0 Then
-            desc = DirectCast(attr(0), ComponentModel.DescriptionAttribute).Description
+            desc = DirectCast(attr(0), System.ComponentModel.DescriptionAttribute).Description
           Else
             desc = field.Name
           End If
 
           Dim dispName As String = ""
-          attr = field.GetCustomAttributes(GetType(ComponentModel.DisplayNameAttribute), False)
+          attr = field.GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
           If attr.Length > 0 Then
-            dispName = DirectCast(attr(0), ComponentModel.DisplayNameAttribute).DisplayName
+            dispName = DirectCast(attr(0), System.ComponentModel.DisplayNameAttribute).DisplayName
           Else
             dispName = field.Name
           End If

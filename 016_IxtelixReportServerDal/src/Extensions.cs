@@ -46,5 +46,17 @@ namespace Ixtelix.ReportServer.Dal
         }
         #endregion
 
+        #region Columns
+
+        /// <summary>
+        /// True when the column's schema sets the extended property "IgnoreAutoFill" to true; the
+        /// data set then leaves the column to the caller instead of stamping it (e.g. AppId).
+        /// </summary>
+        internal static bool IgnoreAutoFill(this System.Data.DataColumn column)
+        {
+            return column.ExtendedProperties.Contains("IgnoreAutoFill") && string.Equals(Conversions.ToString(column.ExtendedProperties["IgnoreAutoFill"]), "true", StringComparison.OrdinalIgnoreCase);
+        }
+        #endregion
+
     }
 }

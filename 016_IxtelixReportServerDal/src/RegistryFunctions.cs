@@ -192,7 +192,7 @@ namespace Ixtelix.ReportServer.Dal
                         // Written through the full key name (HKEY_CURRENT_USER\...) with an
                         // explicit DWord kind, so the value is a 32-bit integer rather than a
                         // string.
-                        My.MyProject.Computer.Registry.SetValue(newKey.Name, constRepTemplateValueName, 0, Microsoft.Win32.RegistryValueKind.DWord);
+                        Registry.SetValue(newKey.Name, constRepTemplateValueName, 0, Microsoft.Win32.RegistryValueKind.DWord);
                         return 0;
                     }
                 }
@@ -213,7 +213,7 @@ namespace Ixtelix.ReportServer.Dal
                 if ((regKeyAppRoot != null))
                 {
                     // Same DWORD form as the reader's default, keeping the stored type consistent.
-                    My.MyProject.Computer.Registry.SetValue(regKeyAppRoot.Name, constRepTemplateValueName, templateNr, Microsoft.Win32.RegistryValueKind.DWord);
+                    Registry.SetValue(regKeyAppRoot.Name, constRepTemplateValueName, templateNr, Microsoft.Win32.RegistryValueKind.DWord);
                 }
             }
         }

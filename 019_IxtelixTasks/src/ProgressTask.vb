@@ -4,4 +4,8 @@
 Public Enum ProgressTask
   Init = 0
   Progress
+  ''' <summary>
+  ''' Name used by LongRunningTask.SetProgress for Init: sets the maximum and restarts the count.
+  ''' </summary>
+  StartNewProgress = Init
 End Enum

@@ -241,19 +241,19 @@ Friend Module ReportExtensions
         With parameter
             Select Case .ParameterValueType
                 Case ParameterValueKind.NumberParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ComboBox, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ManualComboBox, AppType.WebApp)
                 Case ParameterValueKind.CurrencyParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ComboBox, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ManualComboBox, AppType.WebApp)
                 Case ParameterValueKind.BooleanParameter
                     Return parameterTypes.GetKeyByParTypeAndAppType(ParType.CheckBox, AppType.WebApp)
                 Case ParameterValueKind.DateParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.DateTime, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.Datepicker, AppType.WebApp)
                 Case ParameterValueKind.StringParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ComboBox, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ManualComboBox, AppType.WebApp)
                 Case ParameterValueKind.DateTimeParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ComboBox, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ManualComboBox, AppType.WebApp)
                 Case ParameterValueKind.TimeParameter
-                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ComboBox, AppType.WebApp)
+                    Return parameterTypes.GetKeyByParTypeAndAppType(ParType.ManualComboBox, AppType.WebApp)
             End Select
         End With
         Return Nothing

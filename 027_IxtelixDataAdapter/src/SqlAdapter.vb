@@ -1063,7 +1063,7 @@ Public NotInheritable Class SqlAdapter
         Return True
     End Function
 
-    Public Shared Sub CreateMapping(ByRef sqlBlkCopy As SqlBulkCopy, ByVal table As DataTable, ByVal sourceIdx As Integer)
+    Public Shared Sub CreateMapping(ByRef sqlBlkCopy As SqlBulkCopy, ByVal table As DataTable, Optional ByVal sourceIdx As Integer = 0)
         If sqlBlkCopy Is Nothing Then
             Throw New ArgumentNullException("sqlBlkCopy")
         End If

@@ -59,7 +59,7 @@ Public NotInheritable Class GetLabelsMessages
     ''' Reads record recordNumber and returns text part index, which is 1-based. It returns
     ''' defaultValue when that part is empty or Nothing.
     ''' </summary>
-    Friend Shared Function GetLabel(recordNumber As Integer, index As Integer, defaultValue As String, designMode As Boolean) As String
+    Public Shared Function GetLabel(recordNumber As Integer, index As Integer, defaultValue As String, designMode As Boolean) As String
 
         Dim io_str As String
         Dim io_nmsg_dat, io_lng As String
