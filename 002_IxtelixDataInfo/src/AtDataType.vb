@@ -40,4 +40,21 @@ Public Enum AtDataType
 
     <XmlEnum()>
     AutoNumber = 99
+
+    ''' <summary>
+    ''' The names the dump code (003, 005) uses for the members above, and sql_variant.
+    ''' </summary>
+    Undefined = None
+    DbString = VarChar
+    DbInt32 = Int
+    DbSingle = [Single]
+    DbDateTime = DateTime
+    DbDateOnly = SmallDateTime
+    DbBinary = Image
+    DbUUId = Guid
+    DbBoolean = [Boolean]
+    DbDouble = [Double]
+    DbDecimal = [Decimal]
+    IndexNo = AutoNumber
+    [Variant] = 12
 End Enum

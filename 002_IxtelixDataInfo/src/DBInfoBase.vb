@@ -256,7 +256,7 @@ Public Class DBInfoBase
     ' Calling this again while a transaction is pending throws from CloseConnection.
     If DBAppType = DBAppType.Anywhere Then
       CloseConnection()
-      AnyDBCreateBackup(Me)
+      DatabaseInfoExtensions.AnyDBCreateBackup(Me)
     End If
     OpenConnection()
     Transaction = Connection.BeginTransaction()
@@ -270,7 +270,7 @@ Public Class DBInfoBase
     If Transaction IsNot Nothing Then Transaction.Commit()
     Transaction = Nothing
     If DBAppType = DBAppType.Anywhere Then
-      AnyDBDeleteBackup(Me)
+      DatabaseInfoExtensions.AnyDBDeleteBackup(Me)
     End If
   End Sub
 
@@ -290,7 +290,7 @@ Public Class DBInfoBase
     Transaction = Nothing
     If DBAppType = DBAppType.Anywhere Then
       CloseConnection()
-      AnyDBRestoreBackup(Me)
+      DatabaseInfoExtensions.AnyDBRestoreBackup(Me)
       ' Reopened only when the instance was created to keep its connection open.
       If KeepOpenConnection Then OpenConnection()
     End If

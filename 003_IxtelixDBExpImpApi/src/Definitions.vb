@@ -8,6 +8,8 @@ Public Enum FlavourType
     Vastum
     Sage50
     ReportServer
+    Seek
+    Seek_Obolus
 End Enum
 
 Public Enum ConnType

@@ -8,6 +8,7 @@ Imports Ixtelix.Tasks
 Public Class ExpImpProgressInfo
     Inherits ProgressInfo
     Public Sub New()
+        MyBase.New()
     End Sub
     ''' <summary>
     ''' Omitted sub values become -1 and replace the 0/1/0 initializers. For example, New("Export")

@@ -301,7 +301,7 @@ Public Module GlobalValidations
                         For Each table In tableNonExist
                             args.TblNamesList.Remove(args.TblNamesList.Find(table))
                         Next
-                    ElseIf Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Error) = Windows.MessageBoxResult.Yes Then
+                    ElseIf System.Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Error) = System.Windows.MessageBoxResult.Yes Then
                         For Each table In tableNonExist
                             args.TblNamesList.Remove(args.TblNamesList.Find(table))
                         Next
@@ -360,7 +360,7 @@ Public Module GlobalValidations
                     For Each table In tableNonExist
                         args.TblNamesList.Remove(args.TblNamesList.Find(table))
                     Next
-                ElseIf Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Error) = Windows.MessageBoxResult.Yes Then
+                ElseIf System.Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Error) = System.Windows.MessageBoxResult.Yes Then
                     For Each table In tableNonExist
                         args.TblNamesList.Remove(args.TblNamesList.Find(table))
                     Next

@@ -547,7 +547,7 @@ Public Class NewImportProgressViewModel
         For i = 0 To impData.Count - 1
             If impData.Item(i).IsExistsInDB Then
                 'OBTENGO EL VALOR
-                Dim value = impData.Item(i).GetValidValue
+                Dim value As Object = impData.Item(i).GetValidValue
                 Dim nullable = impData.Item(i).AllowNull
                 Dim columnName = $"{impData.Item(i).ColumnName}"
 

@@ -12,6 +12,7 @@ Public Class ProgressDataflowInfo
     ''' With this constructor the field initializers apply: values 0, maximums 1, minimums 0.
     ''' </summary>
     Public Sub New()
+        MyBase.New()
     End Sub
     ''' <summary>
     ''' Any omitted Double parameter becomes -1, and the constructor body then overwrites the 0/1/0

@@ -17,7 +17,7 @@ Friend Class ReadDataTypeOfTableStrategy
         Dim shemaColumns As ReadOnlyCollection(Of ShemaColumn) = dbInfo.GetColumns(tableName)
         For Each c As ShemaColumn In shemaColumns
             Dim auxDataType As String = c.DataType
-            Dim dts As New DataTypeString(auxDataType.GetDataTypeToId(c.MaxLength, dbInfo.DBAppType), c.MaxLength)
+            Dim dts As New DataTypeString(GetDataTypeToId(auxDataType, c.MaxLength, dbInfo.DBAppType), c.MaxLength)
             ' A type that cannot be mapped stops the export instead of writing an unusable header.
             If dts.IdDataType = AtDataType.Undefined Then
                 Throw New InvalidOperationException($"Aus dem auxDataType ""{auxDataType}"" konnte kein Datatyp ermittelt werden. ")

@@ -242,7 +242,7 @@ Friend Module ReadInformationSchema
     Public Function GetListTablesOfDatabase() As TableInfoCollection
         Dim list As New TableInfoCollection
         For Each tableName In DBConn.DBInfo.Tables
-            list.Add(New TableInfo(tableName, Nothing))
+            list.Add(New TableInfo(tableName))
         Next
         Return list
     End Function

@@ -76,11 +76,12 @@ Friend Module HelperFuncs
   ''' Returns True only for Accepted. On any failure it shows a message box when showMsg is set, and
   ''' otherwise throws. It never returns False without showing the box.
   ''' </summary>
+  <System.Runtime.CompilerServices.Extension()>
   Friend Function ValidateResult(Of T)(result As NResult(Of T), Optional showMsg As Boolean = False, Optional msgTitle As String = "Verbindungsfehler") As Boolean
     Dim state As Boolean = False
 
     Dim msg As String = ""
-    Dim msgImage As System.Windows.MessageBoxImage = System.Windows.MessageBoxImage.Information
+    Dim msgImage As Integer = System.Windows.MessageBoxImage.Information
 
     If result Is Nothing Then
       msg = MESSAGE_TEST_FAIL
@@ -96,13 +97,42 @@ Friend Module HelperFuncs
 
     If Not state Then
       If showMsg Then
-        System.Windows.MessageBox.Show(msg, msgTitle, System.Windows.MessageBoxButton.OK, msgImage)
+        ShowMessage(msg, msgTitle, System.Windows.MessageBoxButton.OK, msgImage)
       Else
         Throw New InvalidOperationException("Response error: " & msg)
       End If
     End If
 
     Return state
+  End Function
+
+  ''' <summary>
+  ''' True where WPF is installed (Windows). Under Mono it is not: there the web service calls run
+  ''' without the wait cursor, and ShowMessage writes its text to Trace instead of showing a box.
+  ''' </summary>
+  Friend ReadOnly HasWpf As Boolean = Type.GetType("System.Windows.MessageBox, PresentationFramework, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35") IsNot Nothing
+
+  ''' <summary>
+  ''' System.Windows.MessageBox.Show in a method of its own, so that the methods calling it also run
+  ''' where WPF is missing. button and image are MessageBoxButton and MessageBoxImage values.
+  ''' </summary>
+  Friend Function ShowMessage(text As String, caption As String, Optional button As Integer = 0, Optional image As Integer = 0) As Integer
+    If Not HasWpf Then
+      Trace.WriteLine(caption & ": " & text)
+      Return 0
+    End If
+    Return ShowWpfMessage(text, caption, button, image)
+  End Function
+
+  Private Function ShowWpfMessage(text As String, caption As String, button As Integer, image As Integer) As Integer
+    Return System.Windows.MessageBox.Show(text, caption, CType(button, System.Windows.MessageBoxButton), CType(image, System.Windows.MessageBoxImage))
+  End Function
+
+  ''' <summary>
+  ''' An amount in the booking currency as the service takes it: two decimals and a point.
+  ''' </summary>
+  Friend Function ToBuchwaehr(amount As Decimal) As String
+    Return amount.ToString("0.00", Globalization.CultureInfo.InvariantCulture)
   End Function
 
 End Module

@@ -85,10 +85,11 @@ Public Class ConnectionSetter
     Private Const ERROR_MESSAGE As String = "Wollen Sie die Verbindung jetzt konfigurieren?"
     Private Const ERROR_TITLE As String = "Verbindungsfehler"
     ''' <summary>
-    ''' Each dialog has its own field, so both windows are tracked separately.
+    ''' Each dialog has its own field, so both windows are tracked separately. They are typed Object,
+    ''' so that the class also loads where WPF is missing (Mono).
     ''' </summary>
-    Private _setupBase As System.Windows.Window
-    Private _setupWin As System.Windows.Window
+    Private _setupBase As Object
+    Private _setupWin As Object
 
     ''' <summary>
     ''' Shows the dialog for the base connection settings. The view model gets this instance, so
@@ -102,10 +103,10 @@ Public Class ConnectionSetter
         ' to build.
         Windows.Tools.UIHelper.SetWaitCursor()
         ' Clearing the field on close means a later call does not find the closed window in it.
-        AddHandler _setupBase.Closed, Sub()
+        AddHandler win.Closed, Sub()
                                           _setupBase = Nothing
                                       End Sub
-        AddHandler _setupBase.Loaded, Sub() Windows.Tools.UIHelper.RemoveWaitCursor()
+        AddHandler win.Loaded, Sub() Windows.Tools.UIHelper.RemoveWaitCursor()
         win.Content = New MirusUrlControl()
         win.DataContext = New MirusUrlViewModel(Me)
         win.ShowDialog()
@@ -124,10 +125,10 @@ Public Class ConnectionSetter
             Dim win As System.Windows.Window = BasicUtility.GetSingeltonWindow(_setupWin, CONFIG_TITLE, 350, 450, System.Windows.ResizeMode.CanResize)
             If win Is Nothing Then Return False
             Windows.Tools.UIHelper.SetWaitCursor()
-            AddHandler _setupWin.Closed, Sub()
+            AddHandler win.Closed, Sub()
                                              _setupWin = Nothing
                                          End Sub
-            AddHandler _setupWin.Loaded, Sub() Windows.Tools.UIHelper.RemoveWaitCursor()
+            AddHandler win.Loaded, Sub() Windows.Tools.UIHelper.RemoveWaitCursor()
             win.Content = New MirusConnectionControl()
             ' A dialog closed without a result counts as False.
             Return win.ShowDialog().GetValueOrDefault()

@@ -58,7 +58,7 @@ Public Class MirusQuery
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "ReadConnectionSettings - Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            ShowMessage(ex.Message, "ReadConnectionSettings - Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             Return False
         End Try
     End Function
@@ -231,7 +231,7 @@ Public Class MirusQuery
         If conn.CurrMandant Is Nothing Then
             ' Without a client, this shows a message box and returns Nothing rather than a result
             ' object, so callers must handle Nothing.
-            MessageBox.Show(NO_FIBU_MANDANT, "Fehler", MessageBoxButton.OK)
+            ShowMessage(NO_FIBU_MANDANT, "Fehler", MessageBoxButton.OK)
             Return Nothing
         End If
 

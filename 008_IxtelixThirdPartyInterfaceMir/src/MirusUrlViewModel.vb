@@ -121,14 +121,14 @@ Public Class MirusUrlViewModel : Implements INotifyPropertyChanged
     Public Sub TestConnection()
         ' While False, CanExec disables Save, Cancel and Test.
         _canExec = False
-        UIHelper.SetWaitCursor()
+        If HasWpf Then UIHelper.SetWaitCursor()
         _newRequestApi.PrepareRequest("mandant", "mandantnr", "0", Nothing, Nothing)
         Dim result = QuerryUtility.GetMirusList(Of Mandant)(_newRequestApi)
         ' The wait cursor is removed before any message box appears, so it does not linger over
         ' the dialog.
-        UIHelper.RemoveWaitCursor()
+        If HasWpf Then UIHelper.RemoveWaitCursor()
         If HelperFuncs.ValidateResult(result, True, "Verbindungstest") Then
-            MessageBox.Show("Verbindugstest war erfolgreich.", "Verbindungstest",
+            ShowMessage("Verbindugstest war erfolgreich.", "Verbindungstest",
                             MessageBoxButton.OK, MessageBoxImage.Information)
         End If
         _canExec = True

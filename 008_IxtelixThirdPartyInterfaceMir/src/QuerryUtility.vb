@@ -105,7 +105,7 @@ Public NotInheritable Class QuerryUtility
         Dim responseCode As NResponseCode
         Dim responseMessage As String = ""
 
-        UIHelper.SetWaitCursor()
+        If HasWpf Then UIHelper.SetWaitCursor()
 
         ' This setting is process-wide and is set again on every call. It allows only TLS 1.1 and
         ' 1.2.
@@ -157,7 +157,7 @@ Public NotInheritable Class QuerryUtility
                 Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nSource: {1}", webExcept.Message, webExcept.Source)
 
                 If ShowErrorMessage Then
-                    MessageBox.Show(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
+                    ShowMessage(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
                 End If
 
                 responseCode = NResponseCode.Failed
@@ -170,7 +170,7 @@ Public NotInheritable Class QuerryUtility
             Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nSource: {1}", ex.Message, ex.Source)
 
             If ShowErrorMessage Then
-                MessageBox.Show(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
+                ShowMessage(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
             End If
             responseCode = NResponseCode.Failed
             responseMessage = errorMessage
@@ -182,7 +182,7 @@ Public NotInheritable Class QuerryUtility
             End If
 
             ' Removed in Finally so every SetWaitCursor above is paired, even after an exception.
-            UIHelper.RemoveWaitCursor()
+            If HasWpf Then UIHelper.RemoveWaitCursor()
 
         End Try
 
@@ -199,7 +199,7 @@ Public NotInheritable Class QuerryUtility
             Return New NResult(Of IEnumerable(Of TItem))(NResponseCode.ParameterError, response.Message, Nothing)
         End If
 
-        UIHelper.SetWaitCursor()
+        If HasWpf Then UIHelper.SetWaitCursor()
 
         Dim jss As JavaScriptSerializer = New JavaScriptSerializer()
 
@@ -229,14 +229,14 @@ Public NotInheritable Class QuerryUtility
             Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nResponseString: \n{1}", ex.Message, debugString)
 
             If ShowErrorMessage Then
-                MessageBox.Show(errorMessage, "Fehler bei der Deserializierung", MessageBoxButton.OK, MessageBoxImage.Error)
+                ShowMessage(errorMessage, "Fehler bei der Deserializierung", MessageBoxButton.OK, MessageBoxImage.Error)
             Else
                 Trace.WriteLine(debugString) ' In der CI fehlt MessageBox.Show
             End If
 
             Return New NResult(Of IEnumerable(Of TItem))(NResponseCode.Failed, errorMessage, Nothing)
         Finally
-            UIHelper.RemoveWaitCursor()
+            If HasWpf Then UIHelper.RemoveWaitCursor()
         End Try
 
     End Function
@@ -248,7 +248,7 @@ Public NotInheritable Class QuerryUtility
         Dim responseCode As NResponseCode
         Dim responseMessage As String = ""
 
-        UIHelper.SetWaitCursor()
+        If HasWpf Then UIHelper.SetWaitCursor()
 
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
         ' Process-wide: the POST body is sent at once, without waiting for a 100 Continue reply.
@@ -311,7 +311,7 @@ Public NotInheritable Class QuerryUtility
             Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nSource: {1}", ex.Message, ex.Source)
 
             If ShowErrorMessage Then
-                MessageBox.Show(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
+                ShowMessage(errorMessage, "Fehler beim Verbinden", MessageBoxButton.OK, MessageBoxImage.Error)
             End If
             responseCode = NResponseCode.Failed
             responseMessage = errorMessage
@@ -321,7 +321,7 @@ Public NotInheritable Class QuerryUtility
             If resp IsNot Nothing Then
                 resp.Close()
             End If
-            UIHelper.RemoveWaitCursor()
+            If HasWpf Then UIHelper.RemoveWaitCursor()
 
         End Try
 

@@ -88,7 +88,7 @@ Public Class ExtendedDataGridView
                         d = Columns.Count
                     Else
                         r += 1
-                        d = 0
+                        d = -1
                     End If
                 End If
 
@@ -96,7 +96,7 @@ Public Class ExtendedDataGridView
                 ' the last.
                 If r > Rows.Count - 1 Then
                     r = 0
-                    d = 0
+                    d = -1
                 ElseIf r < 0 Then
                     r = Rows.Count - 1
                     d = Columns.Count

@@ -31,6 +31,7 @@ Public Module FileExtensions
         Return errorCode = &H20 OrElse errorCode = &H21
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub SetFileReadAccess(ByVal fileName As String, _
         ByVal SetReadOnly As Boolean)
 
@@ -47,6 +48,7 @@ Public Module FileExtensions
 
     End Sub
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsFileReadOnly(ByVal fileName As String) As Boolean
 
         Dim fAtt = IO.File.GetAttributes(fileName)

@@ -89,7 +89,7 @@ Public Module HelperFunctions
             Try
                 ' Under ClickOnce deployment the data directory is provided by the host through
                 ' the "DataDirectory" slot.
-                If ApplicationDeployment.IsNetworkDeployed Then
+                If IsNetworkDeployed() Then
                     Dim dataDirectory = TryCast(AppDomain.CurrentDomain.GetData("DataDirectory"), String)
                     If dataDirectory IsNot Nothing Then Return dataDirectory
                 End If
@@ -101,6 +101,14 @@ Public Module HelperFunctions
             Return GetDataPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))
         End Get
     End Property
+    ''' <summary>
+    ''' Kept apart so that a missing ClickOnce (System.Deployment, e.g. under Mono) fails inside the
+    ''' Try of LocalUserAppDataPath.
+    ''' </summary>
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Function IsNetworkDeployed() As Boolean
+        Return ApplicationDeployment.IsNetworkDeployed
+    End Function
     Private Function GetDataPath(basePath As String) As String
         Const FolderPathFormat As String = "{0}\{1}\{2}"
         Dim companyName As String = Application.CompanyName

@@ -78,6 +78,7 @@ Public Module TypeExtensions
     ''' <summary>
     ''' Gibt an, ob es sich um einen Guid-Datentyp handelt.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsGuid(type As Type) As Boolean
         If type Is Nothing Then Return False
         ' Select Case compares Type objects, so only Guid and Guid? match; Guid? recurses and ends

@@ -16,4 +16,12 @@ Public Enum NAccountingType
     ''' Aktiv- oder passivkonto
     ''' </summary>
     BalanceSheet
+
+    ''' <summary>
+    ''' Names the web service connector uses: Asset and Bilanzkonto for balance sheet accounts,
+    ''' Liabilities for expense and revenue accounts.
+    ''' </summary>
+    Asset = BalanceSheet
+    Bilanzkonto = BalanceSheet
+    Liabilities = EarningsStatement
 End Enum

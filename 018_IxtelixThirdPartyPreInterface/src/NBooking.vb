@@ -112,4 +112,14 @@ Public Class NBooking
         End Set
     End Property
 
+    ''' <summary>
+    ''' Lines with their VAT, VAT lines, currency, pay type and amount still open, as a connector that
+    ''' books VAT and payments hands them over. All are Nothing or 0 until set.
+    ''' </summary>
+    Public Property Lines As List(Of NLine)
+    Public Property VatLines As List(Of NVatLine)
+    Public Property CurrencyCode As String
+    Public Property PayType As NPayType
+    Public Property BookAmountLeft As Decimal
+
 End Class

@@ -7,4 +7,12 @@ Public Enum NCounterOperation
     Minus
     Multiplikation
     Division
+
+    ''' <summary>
+    ''' Names the web service connector uses.
+    ''' </summary>
+    Summation = Plus
+    Subtraction = Minus
+    Multiplication = Multiplikation
+    None = Undefined
 End Enum

@@ -9,4 +9,15 @@ Public Enum NPlanArt
     ''' </summary>
     Counter = 75
     WhiteLine
+
+    ''' <summary>
+    ''' The node kinds of the web service's chart of accounts: Gruppe is Group, Zaehler is Counter and
+    ''' ToBeSet (an unknown kind) is Undefined; Summe, Ergebnis and Mieter follow from 77 on.
+    ''' </summary>
+    Gruppe = Group
+    Zaehler = Counter
+    ToBeSet = Undefined
+    Summe = 77
+    Ergebnis
+    Mieter
 End Enum

@@ -21,4 +21,18 @@ Public Enum NResponseCode
 
     AlreadyBooked
 
+    ''' <summary>
+    ''' The web service connector (InterfaceMir) names a successful call Accepted or DataRecived_OK:
+    ''' both are Success, and unkownError is UnknownError. Its other codes follow from 66 on.
+    ''' </summary>
+    Accepted = Success
+    DataRecived_OK = Success
+    unkownError = UnknownError
+    Data_Empty = 66
+    Failed
+    ParameterError
+    PartialSuccess
+    exceptionOccured
+    invalidMirusDataset
+
 End Enum

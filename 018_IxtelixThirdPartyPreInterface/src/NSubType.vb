@@ -9,4 +9,12 @@ Public Enum NSubType
 
     Aufwand
     Ertrag
+
+    ''' <summary>
+    ''' Names the web service connector uses for its account assignments 1 to 4.
+    ''' </summary>
+    Treasury = Aktiv
+    BOND = Passiv
+    STOCK = Aufwand
+    REALSTATE = Ertrag
 End Enum

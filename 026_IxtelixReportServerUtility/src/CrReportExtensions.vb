@@ -11,6 +11,7 @@ Public Module CrReportExtensions
     ''' <param name="crReport">Report, der überprüft werden soll</param>
     ''' <param name="parName">gewünschter Parametername</param>
     ''' <param name="onlyIsValidParams">nur gültige Parameter berücksichtigen</param>
+    <Runtime.CompilerServices.Extension>
     Public Function IsParameterExists(ByVal crReport As ReportDocument,
                                       ByVal parName As String,
                                       Optional ByVal onlyIsValidParams As Boolean = True) As Boolean
@@ -70,6 +71,7 @@ Public Module CrReportExtensions
     ''' <summary>Parameter-Objekt nach Namen suchen</summary>
     ''' <param name="crReport">Report-Objekt, welches durchsucht werden soll</param>
     ''' <param name="parName">gewünschter Parametername</param>
+    <Runtime.CompilerServices.Extension>
     Public Function GetParameterFieldByName(ByVal crReport As ReportDocument,
                                             ByVal parName As String) As ParameterField
         If crReport Is Nothing Then
@@ -89,6 +91,7 @@ Public Module CrReportExtensions
     ''' <summary>Überprüfen ob ein Report ein gewünschter "Formel" (Formelfeld) existiert (kein Subreports)</summary>
     ''' <param name="crReport">Report, der überprüft werden soll</param>
     ''' <param name="textName">gewünschter Formel-Name</param>
+    <Runtime.CompilerServices.Extension>
     Public Function GetFormulaFieldByName(ByVal crReport As ReportDocument,
                                           ByVal textName As String) As FormulaFieldDefinition
         If crReport Is Nothing Then

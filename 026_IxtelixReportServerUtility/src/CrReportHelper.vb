@@ -23,6 +23,14 @@ Public NotInheritable Class CrReportHelper
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' MessageBox.Show with the WPF enums passed as numbers. Mono has no WPF and cannot compile a
+    ''' method whose body names a WPF type; kept here, a report opens there unless an error is shown.
+    ''' </summary>
+    Private Shared Sub ShowMessage(text As String, caption As String, button As Integer, icon As Integer)
+        MessageBox.Show(text, caption, CType(button, MessageBoxButton), CType(icon, MessageBoxImage))
+    End Sub
+
     ''' <summary>Report laden und Verbindung anpassen</summary>
     Public Shared Function OpenReport(ByVal reportPath As String, ByVal provider As ProviderName,
                                       ByVal connectionString As String) As ReportDocument
@@ -44,7 +52,7 @@ Public NotInheritable Class CrReportHelper
                 SaveReport()
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "Error - OpenReport", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            ShowMessage(ex.Message, "Error - OpenReport", MessageBoxButton.OK, MessageBoxImage.Exclamation)
         End Try
         Return _report    ' nicht nothing wenn nicht gewünscht da Verbindung nicht sauber hergestellt werden konnt
     End Function
@@ -90,7 +98,7 @@ Public NotInheritable Class CrReportHelper
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "Error - UpdateConnection", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            ShowMessage(ex.Message, "Error - UpdateConnection", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             Return False
         End Try
     End Function
@@ -163,7 +171,7 @@ Public NotInheritable Class CrReportHelper
         Try
             rep.Load(reportPath)
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            ShowMessage(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
         End Try
         Return rep
     End Function
@@ -203,7 +211,7 @@ Public NotInheritable Class CrReportHelper
             Return True
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            ShowMessage(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             Return False
         End Try
     End Function

@@ -23,12 +23,14 @@ Friend Module ReportExtensions
 
 #Region "Public Methods"
 
+    <Runtime.CompilerServices.Extension>
     Friend Sub ImportReport(ByVal report As Report)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         ImportReport(report, report.ReportPath)
     End Sub
 
+    <Runtime.CompilerServices.Extension>
     Friend Sub ImportReport(ByVal report As Report, ByVal reportPath As String)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         ' A missing file throws before the language prompt, so nothing in the catalog has been
@@ -37,7 +39,7 @@ Friend Module ReportExtensions
         ' Any catalog language other than 'D' asks first. The default button is No, and declining
         ' returns before any change is made.
         If report.Manager.DisplayLanguage <> "D"c Then
-            If MessageBox.Show(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
+            If ShowMessage(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
         End If
         ' Only the file name is stored, not the directory.
         report.ReportFileName = Path.GetFileName(reportPath)
@@ -61,6 +63,7 @@ Friend Module ReportExtensions
         End Using
     End Sub
 
+    <Runtime.CompilerServices.Extension>
     Friend Sub UpdateTables(ByVal report As Report)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         If Not File.Exists(report.ReportPath) Then Throw New ArgumentException(String.Format("Reportdatei ""{0}"" konnte nicht gefunden werden.", report.ReportPath), NameOf(report))
@@ -69,22 +72,24 @@ Friend Module ReportExtensions
         End Using
     End Sub
 
+    <Runtime.CompilerServices.Extension>
     Friend Sub UpdateTextVars(ByVal report As Report)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         If Not File.Exists(report.ReportPath) Then Throw New ArgumentException(String.Format("Reportdatei ""{0}"" konnte nicht gefunden werden.", report.ReportPath), NameOf(report))
         If report.Manager.DisplayLanguage <> "D"c Then
-            If MessageBox.Show(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
+            If ShowMessage(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
         End If
         Using crReport As ReportDocument = CrReportHelper.OpenReport(report.ReportPath, ReportServerDataSet.GetInstance.RepDataProviderName, ReportServerDataSet.GetInstance.RepDataConnectionString)
             UpdateTextVars(report, crReport)
         End Using
     End Sub
 
+    <Runtime.CompilerServices.Extension>
     Friend Sub UpdateParameters(ByVal report As Report)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         If Not File.Exists(report.ReportPath) Then Throw New ArgumentException(String.Format("Reportdatei ""{0}"" konnte nicht gefunden werden.", report.ReportPath), NameOf(report))
         If report.Manager.DisplayLanguage <> "D"c Then
-            If MessageBox.Show(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
+            If ShowMessage(String.Format(RepUtilityStrings.MsgWarningOtherLanguage, report.Manager.DisplayLanguage), RepUtilityStrings.MsgWarningOtherLanguageTitle, MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.No) <> MessageBoxResult.Yes Then Return
         End If
         Using crReport As ReportDocument = CrReportHelper.OpenReport(report.ReportPath, ReportServerDataSet.GetInstance.RepDataProviderName, ReportServerDataSet.GetInstance.RepDataConnectionString)
             UpdateParameters(report, crReport)
@@ -94,6 +99,14 @@ Friend Module ReportExtensions
 #End Region
 
 #Region "Private Methods"
+
+    ''' <summary>
+    ''' MessageBox.Show with the WPF enums passed as numbers. Mono has no WPF and cannot compile a
+    ''' method whose body names a WPF type; kept here, the import runs there unless a message is shown.
+    ''' </summary>
+    Private Function ShowMessage(text As String, caption As String, button As Integer, icon As Integer, defaultResult As Integer) As Integer
+        Return MessageBox.Show(text, caption, CType(button, MessageBoxButton), CType(icon, MessageBoxImage), CType(defaultResult, MessageBoxResult))
+    End Function
 
     Private Sub UpdateTables(ByVal report As Report, ByVal crReport As ReportDocument)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))

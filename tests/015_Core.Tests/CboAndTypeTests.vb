@@ -84,6 +84,8 @@ Public Class TypeHelperTests
         Assert.True(GetType(Date?).IsDateType)
         Assert.False(GetType(Integer).IsNumericWithDecimalsType)
         Assert.Equal(DBNull.Value, TypeExtensions.CheckValue(GetType(Date), New Date(1900, 1, 1)))
+        Assert.Equal("Rot", HelperFunctions.GetEnumDescription(Color.Red))
+        Assert.Contains("Inner Exception:", HelperFunctions.ToLogString(New Exception("a", New ArgumentException("b"))))
     End Sub
 
     <Fact>

@@ -32,6 +32,8 @@ End Class
 
 Public Class People
     Inherits EditableObjectsExtended(Of Person)
+    Public Sub New()
+    End Sub
     Public Sub New(list As IEnumerable(Of Person))
         MyBase.New(list)
     End Sub
@@ -133,6 +135,19 @@ Public Class EditableObjectTests
         Assert.Equal({"A2", "B3", "B1"}, list.Select(Function(p) p.Name & p.Age).ToArray())
         list.Sort = "Age"
         Assert.Equal({1, 2, 3}, list.Select(Function(p) p.Age).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub XmlRoundTrip()
+        Dim ser As New Xml.Serialization.XmlSerializer(GetType(People))
+        Dim sw As New IO.StringWriter
+        ser.Serialize(sw, New People({New Person With {.Name = "A", .Age = 2}}))
+        Dim back = DirectCast(ser.Deserialize(New IO.StringReader(sw.ToString())), People)
+        Assert.Equal("A", back(0).Name)
+        Assert.Equal(2, back(0).Age)
+        back.AcceptChanges()
+        Assert.False(back.HasChanges)
+        Assert.False(back(0).IsNew)
     End Sub
 
     <Fact>
