@@ -14,4 +14,10 @@ Public Enum SqlStringTypes
     <XmlEnum("Delete")> Delete
     <XmlEnum("GetMaxId")> GetMaxId
     <XmlEnum("Customized")> Customized
+    ''' <summary>
+    ''' Statements an application reads under its own key (e.g. Table_Insert, Table_SelectAll);
+    ''' they get no arguments formatted in.
+    ''' </summary>
+    <XmlEnum("Insert")> Insert
+    <XmlEnum("SelectAll")> SelectAll
 End Enum

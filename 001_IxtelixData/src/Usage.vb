@@ -6,4 +6,21 @@ Public Enum Usage
     [ReadOnly]
     Required
     Hidden
+    ''' <summary>
+    ''' The names the entity models use (their field use edit, view, mand or hidden); each one
+    ''' stands for one of the four values above.
+    ''' </summary>
+    Edit = Editable
+    Normal = Editable
+    Data = Editable
+    None = Editable
+    View = [ReadOnly]
+    ViewOnly = [ReadOnly]
+    Unique = [ReadOnly]
+    Info = [ReadOnly]
+    Mandatory = Required
+    [System] = Hidden
+    Key = Hidden
+    Keyinvisible = Hidden
+    Baselist = Hidden
 End Enum

@@ -197,7 +197,7 @@ Public NotInheritable Class DatabaseInfo
         Dim lst As New List(Of ShemaTable)
         Using conn As DbConnection = Provider.CreateDbConnection(ConnectionString)
             conn.Open()
-            Dim tbl As DataTable = conn.GetSchema("Tables") 'Get Shema
+            Dim tbl As DataTable = conn.GetSchemaCollection("Tables") 'Get Shema
             For Each row As DataRow In tbl.Rows
                 'System Tables must be filtered because they can not be identified with the table def names.
                 If CStr(row.Item(1)).ToUpperInvariant <> "SYS" AndAlso CStr(row.Item(3)).ToUpperInvariant <> "SYSTEM TABLE" Then
@@ -254,7 +254,7 @@ Public NotInheritable Class DatabaseInfo
         Dim lst As New List(Of ShemaView)
         Using conn As DbConnection = Provider.CreateDbConnection(ConnectionString)
             conn.Open()
-            Dim tbl As DataTable = conn.GetSchema("Views") 'Get Shema
+            Dim tbl As DataTable = conn.GetSchemaCollection("Views") 'Get Shema
             For Each row As DataRow In tbl.Rows
                 'System Tables must be filtered because they can not be identified with the table def names.
                 If String.Equals(CStr(row.Item(1)).ToUpperInvariant, "SYS") = False AndAlso String.Equals(CStr(row.Item(3)).ToUpperInvariant, "SYSTEM TABLE") = False Then
@@ -445,8 +445,8 @@ Public NotInheritable Class DatabaseInfo
                 Col.FKColumnName = reader.GetString(2)
                 Col.PKTableName = reader.GetString(3)
                 Col.PKColumnName = reader.GetString(4)
-                Col.IsDisabled = reader.GetBoolean(7)
-                Col.IsNotTrusted = reader.GetBoolean(8)
+                Col.IsDisabled = CBool(reader.GetValue(7))
+                Col.IsNotTrusted = CBool(reader.GetValue(8))
                 Col.Sequence = DbProviderExtensions.GetSqlInt32(reader, 9)
                 ColList.Add(Col)
             End While
@@ -996,7 +996,7 @@ Public NotInheritable Class DatabaseInfo
                     ' lengths and all other values pass through unchanged.
                     If DBAppType = DBAppType.Anywhere AndAlso .MaxLength = 32767 Then .MaxLength = -1
                     .Scale = DbProviderExtensions.GetSqlInt32(reader, 9)
-                    .IsIdentity = reader.GetBoolean(10)
+                    .IsIdentity = CBool(reader.GetValue(10))
                 End With
                 ColList.Add(Col)
             End While
@@ -1118,7 +1118,7 @@ Public NotInheritable Class DatabaseInfo
         Dim state As ConnectionState = Connection.State
         Try
             OpenConnection()
-            Return Connection.GetSchema("DataTypes")
+            Return Connection.GetSchemaCollection("DataTypes")
         Finally
             ' Finally runs even when GetSchema throws, so a connection opened here does not
             ' stay open after a failure.

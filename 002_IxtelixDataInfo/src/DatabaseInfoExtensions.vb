@@ -624,6 +624,8 @@ Public Module DatabaseInfoExtensions
                     type = DBAppType.MSSql
                 Case "ADAPTIVE SERVER ANYWHERE"
                     type = DBAppType.Anywhere
+                Case "MARIADB"
+                    ' MariaDB stands in for SQL Server; Unknown reads the schema with the unprefixed SqlStrings.
                 Case Else
                     Throw New InvalidOperationException("DB App Typ konnte nicht ermittelt werden.")
             End Select
@@ -647,7 +649,7 @@ Public Module DatabaseInfoExtensions
         Try
             If Not state.HasFlag(ConnectionState.Open) Then connection.Open()
 
-            Return connection.GetSchema("DataSourceInformation")
+            Return GetSchemaCollection(connection, "DataSourceInformation")
         Finally
             If Not state.HasFlag(ConnectionState.Open) Then connection.Close()
         End Try
@@ -655,6 +657,42 @@ Public Module DatabaseInfoExtensions
         '<fertig/>
     End Function
 
+
+    ''' <summary>
+    ''' GetSchema; Mono's ODBC provider has no schema metadata and throws for every collection.
+    ''' There DataSourceInformation is read from @@VERSION and Tables/Views from INFORMATION_SCHEMA
+    ''' of the connection's database; other collections give Nothing.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension()>
+    Friend Function GetSchemaCollection(ByVal connection As DbConnection, ByVal collectionName As String) As DataTable
+        Try
+            Return connection.GetSchema(collectionName)
+        Catch ex As ArgumentNullException When TypeOf connection Is Odbc.OdbcConnection
+            Using cmd As DbCommand = connection.CreateCommand()
+                Dim result As New DataTable(collectionName)
+                If collectionName = "DataSourceInformation" Then
+                    cmd.CommandText = "SELECT @@VERSION"
+                    Dim version As String = CStr(cmd.ExecuteScalar())
+                    result.Columns.Add("DataSourceProductName")
+                    result.Columns.Add("DataSourceProductVersion")
+                    result.Rows.Add(If(version.Contains("MariaDB"), "MariaDB", If(version.StartsWith("Microsoft SQL Server"), "Microsoft SQL Server", version)), version)
+                ElseIf collectionName = "Tables" OrElse collectionName = "Views" Then
+                    cmd.CommandText = "SELECT TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, TABLE_TYPE FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_TYPE = ? AND (TABLE_SCHEMA = ? OR TABLE_CATALOG = ?)"
+                    For Each value In {If(collectionName = "Tables", "BASE TABLE", "VIEW"), connection.Database, connection.Database}
+                        Dim par As DbParameter = cmd.CreateParameter()
+                        par.Value = value
+                        cmd.Parameters.Add(par)
+                    Next
+                    Using rdr As DbDataReader = cmd.ExecuteReader()
+                        result.Load(rdr)
+                    End Using
+                Else
+                    Return Nothing
+                End If
+                Return result
+            End Using
+        End Try
+    End Function
 
 #End Region
 

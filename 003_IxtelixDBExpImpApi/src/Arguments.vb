@@ -544,7 +544,9 @@ Public Class Arguments : Implements INotifyPropertyChanged, INotifyHasChanges
     <XmlIgnore()>
     Public ReadOnly Property Provider As Ixtelix.Data.Core.ProviderName
         Get
-            ' Every database type other than MSSqlServer maps to the Oracle client.
+            ' An ODBC connection (DSN) goes through the ODBC provider, as in SingletonPattern. Else
+            ' every database type other than MSSqlServer maps to the Oracle client.
+            If Conn = ConnType.ODBC Then Return Ixtelix.Data.Core.ProviderName.Odbc
             If DbType = DataBaseType.MSSqlServer Then
                 Return Ixtelix.Data.Core.ProviderName.SqlClient
             End If

@@ -107,8 +107,9 @@ Friend Module ArgumentsExtension
                     arg = arg.Replace(vbCrLf, "")
                 End If
                 ' Only arguments starting with "-" or "/" are read; any other entry is
-                ' ignored. The first matching branch wins, so branch order decides between
-                ' keys that overlap.
+                ' ignored. A key must follow the prefix character directly (IndexOf = 1), so a
+                ' value holding another key (-babdir:C:\Help) keeps its own switch. The first
+                ' matching branch wins, so branch order decides between keys that overlap.
                 If arg.StartsWith("-", StringComparison.OrdinalIgnoreCase) _
                     OrElse arg.StartsWith("/", StringComparison.OrdinalIgnoreCase) Then
 
@@ -120,47 +121,47 @@ Friend Module ArgumentsExtension
                     ElseIf arg.IndexOf("e", 1, StringComparison.OrdinalIgnoreCase) <> -1 AndAlso arg.Length = 2 Then
                         args.ProcessType = ImpExpProcess.Export
 
-                    ElseIf arg.IndexOf("buyr:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("buyr:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         ' The value starts after the prefix character plus the key. For
                         ' "-buyr:12", "buyr:".Length + 1 = 6, so Substring(6) gives "12".
                         args.Buyr = CInt(arg.Substring("buyr:".Length + 1))
-                    ElseIf arg.IndexOf("impexname:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("impexname:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         ' Double and single quotes are removed anywhere in the value, not only
                         ' at the ends.
                         args.ImpexName = arg.Substring("impexname:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("odbc:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("odbc:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Odbc = arg.Substring("odbc:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("server:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("server:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Server = arg.Substring("server:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("log:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("log:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Log = arg.Substring("log:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("dbname:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("dbname:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.DbName = arg.Substring("dbname:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("login:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("login:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Login = arg.Substring("login:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("pw:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("pw:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Pw = arg.Substring("pw:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("tblnames:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then 'zum archivieren einzelner tabellen
+                    ElseIf arg.IndexOf("tblnames:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'zum archivieren einzelner tabellen
                         Dim value As String = arg.Substring("tblnames:".Length + 1).Replace("""", "").Replace("'", "")
                         ' An empty value still reaches the parser and leaves an empty list.
                         ParseTableNamesArgument(args, value)
-                    ElseIf arg.IndexOf("dbtype:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("dbtype:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         ' The text goes through CType, so a value that does not convert throws
                         ' and ends the parse.
                         args.DbType = CType(arg.Substring("dbtype:".Length + 1), DataBaseType)
-                    ElseIf arg.IndexOf("conn:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("conn:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Conn = CType(arg.Substring("conn:".Length + 1), ConnType)
-                    ElseIf arg.IndexOf("flavor:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then 'Inform, Expert Central
+                    ElseIf arg.IndexOf("flavor:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'Inform, Expert Central
                         args.Flavour = CType(arg.Substring("flavor:".Length + 1), FlavourType)
-                    ElseIf arg.IndexOf("flavour:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then 'Inform, Expert Central
+                    ElseIf arg.IndexOf("flavour:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'Inform, Expert Central
                         args.Flavour = CType(arg.Substring("flavour:".Length + 1), FlavourType)
-                    ElseIf arg.IndexOf("help", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("help", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Help = True
-                    ElseIf arg.IndexOf("?", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then 'same as help
+                    ElseIf arg.IndexOf("?", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'same as help
                         args.Help = True
-                    ElseIf arg.IndexOf("mndname:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("mndname:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.MndNbr = CInt(arg.Substring("mndname:".Length + 1))
-                    ElseIf arg.IndexOf("silent:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("silent:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         Dim value As String = arg.Substring("silent:".Length + 1)
                         ' Only "True" or "Yes", in any case, switch silent mode on; any other
                         ' value, including an empty one, switches it off.
@@ -169,7 +170,7 @@ Friend Module ArgumentsExtension
                         Else
                             args.Silent = False
                         End If
-                    ElseIf arg.IndexOf("crypted:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("crypted:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         Dim value As String = arg.Substring("crypted:".Length + 1)
                         If value.Equals("True", StringComparison.OrdinalIgnoreCase) OrElse value.Equals("Yes", StringComparison.OrdinalIgnoreCase) Then
                             args.Crypted = True
@@ -177,7 +178,7 @@ Friend Module ArgumentsExtension
                             args.Crypted = False
                         End If
 
-                    ElseIf arg.IndexOf("loadtype:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then 'defines the preknown savings after export 
+                    ElseIf arg.IndexOf("loadtype:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'defines the preknown savings after export 
                         Dim value As String = arg.Substring("loadtype:".Length + 1).ToLower()
                         ' An unknown letter matches no case and leaves LoadType as it was.
                         Select Case value
@@ -188,11 +189,11 @@ Friend Module ArgumentsExtension
                             Case "u" '-loadtype:u = UPDATE
                                 args.LoadType = LoadType.Update
                         End Select
-                    ElseIf arg.IndexOf("babdir:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("babdir:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.BabDir = arg.Substring("babdir:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("zipdir:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("zipdir:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.ZipDir = arg.Substring("zipdir:".Length + 1).Replace("""", "").Replace("'", "")
-                    ElseIf arg.IndexOf("rptdir:", 1, StringComparison.OrdinalIgnoreCase) <> -1 Then
+                    ElseIf arg.IndexOf("rptdir:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.RptDir = arg.Substring("rptdir:".Length + 1).Replace("""", "").Replace("'", "")
                     End If
                 End If

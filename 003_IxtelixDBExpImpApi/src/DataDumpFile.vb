@@ -224,7 +224,7 @@ Public Class DataDumpFile
         If fsRead Is Nothing Then Return Nothing
 
         Dim binReader As New BinaryReader(fsRead)
-        Return binReader.ReadBytes(CType(binReader.BaseStream.Length - 1, Integer))
+        Return binReader.ReadBytes(CType(binReader.BaseStream.Length, Integer))
     End Function
 
     ''' <summary>

@@ -301,7 +301,7 @@ Public Module GlobalValidations
                         For Each table In tableNonExist
                             args.TblNamesList.Remove(args.TblNamesList.Find(table))
                         Next
-                    ElseIf System.Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Error) = System.Windows.MessageBoxResult.Yes Then
+                    ElseIf AskSkipNonExistentTables(tableNonExist) Then
                         For Each table In tableNonExist
                             args.TblNamesList.Remove(args.TblNamesList.Find(table))
                         Next
@@ -360,7 +360,7 @@ Public Module GlobalValidations
                     For Each table In tableNonExist
                         args.TblNamesList.Remove(args.TblNamesList.Find(table))
                     Next
-                ElseIf System.Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Error) = System.Windows.MessageBoxResult.Yes Then
+                ElseIf AskSkipNonExistentTables(tableNonExist) Then
                     For Each table In tableNonExist
                         args.TblNamesList.Remove(args.TblNamesList.Find(table))
                     Next
@@ -377,6 +377,14 @@ Public Module GlobalValidations
             Return False
         End Try
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Asks whether to go on without the missing tables (Yes). A method of its own, so the table
+    ''' checks themselves need no WPF (Mono compiles a method with a MessageBox only with WPF).
+    ''' </summary>
+    Private Function AskSkipNonExistentTables(ByVal tableNonExist As List(Of String)) As Boolean
+        Return System.Windows.MessageBox.Show($"The following tables do not exist in the database: {vbCrLf}{vbCrLf}" & $"{Utils.ConvertListToString(tableNonExist, vbCrLf)}{vbCrLf}{vbCrLf}" & "Would you like to skip them and continue the process?", "Non Existent Tables Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Error) = System.Windows.MessageBoxResult.Yes
     End Function
 
     Private Sub AssignDefaultValues(ByVal args As Arguments)

@@ -401,7 +401,8 @@ Friend Class Utils
         Console.WriteLine("-----------------------------------------------------------------------------------")
         Console.WriteLine(sms)
         Console.WriteLine("-----------------------------------------------------------------------------------")
-        MessageInformation(sms, silent)
+        ' Checked here as well, so a silent run never compiles the WPF message (Mono has no WPF).
+        If Not silent Then MessageInformation(sms, silent)
     End Sub
 
     Public Shared Function GetTimestamp() As String

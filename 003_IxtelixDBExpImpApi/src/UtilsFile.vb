@@ -57,7 +57,8 @@ Friend Class UtilsFile
             "-----------------------------------------------------------------------------------")
         Console.WriteLine()
         ' Existing files are overwritten. Extra files already in the destination are kept.
-        My.Computer.FileSystem.CopyDirectory(sourceDirectoryName, destinationDirectoryName, True)
+        ' (FileIO.FileSystem is what My.Computer.FileSystem calls; My here also loads WPF types.)
+        FileIO.FileSystem.CopyDirectory(sourceDirectoryName, destinationDirectoryName, True)
     End Sub
 
     ''' <summary>
@@ -126,7 +127,7 @@ Friend Class UtilsFile
         ' was set.
         Dim oldIsFileReadOnly As Boolean = sourceFileName.IsFileReadOnly()
         sourceFileName.SetFileReadAccess(False)
-        My.Computer.FileSystem.CopyFile(sourceFileName, destinationPath, True)
+        FileIO.FileSystem.CopyFile(sourceFileName, destinationPath, True)
         If oldIsFileReadOnly Then
             sourceFileName.SetFileReadAccess(True)
         End If
@@ -341,9 +342,10 @@ Friend Class UtilsFile
 
     Public Shared Function GetExePath() As String
         Dim codebase As String = Assembly.GetExecutingAssembly().CodeBase
-        ' CodeBase is a URI; LocalPath turns it back into a local folder path.
-        Dim uriCB As Uri = New Uri(Path.GetDirectoryName(codebase))
-        Return uriCB.LocalPath
+        ' CodeBase is a URI; LocalPath turns it back into a local path, whose folder is returned.
+        ' (The folder of the URI text itself is no valid URI under Mono: "file:/...".)
+        Dim uriCB As Uri = New Uri(codebase)
+        Return Path.GetDirectoryName(uriCB.LocalPath)
     End Function
 
     Public Shared Function GetListNamesOfPath(path As String) As List(Of String)

@@ -8,4 +8,5 @@ Public Enum EntryType
     Warning = 3
     [Error] = 4
     Refresh = 5
+    Periodical = 6
 End Enum

@@ -42,7 +42,8 @@ Public Class MirusUrlControl
                                       Ixtelix.Windows.Tools.WinStateSaver.Current.SetWindowSizeAndPosition(window)
                                   End Sub
 
-        ' The password box is filled in code, not through a binding.
+        ' The password box is filled in code; its Pass binding carries what the user types back to
+        ' the view model.
         txt_password.Pass = vm.Password
 
     End Sub

@@ -132,7 +132,7 @@ Public Class PersonAccounts
             ' Returns 0 when the manager has no client.
             If _manager.FibuClient Is Nothing Then Return 0
 
-            Return _manager.FibuClient.AnzOP
+            Return _manager.FibuClient.AnzPK
         End Get
     End Property
 

@@ -40,8 +40,8 @@ Partial Class ControlVersion
         TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25.0!))
         TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25.0!))
         TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25.0!))
-        TableLayoutPanel1.Controls.Add(Me.txtPrdBuild, 0, 0)
-        TableLayoutPanel1.Controls.Add(Me.txtPrdMinor, 0, 0)
+        TableLayoutPanel1.Controls.Add(Me.txtPrdBuild, 2, 0)
+        TableLayoutPanel1.Controls.Add(Me.txtPrdMinor, 1, 0)
         TableLayoutPanel1.Controls.Add(Me.txtPrdMajor, 0, 0)
         TableLayoutPanel1.Controls.Add(Me.txtPrdRevision, 3, 0)
         TableLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Fill

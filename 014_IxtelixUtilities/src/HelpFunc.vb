@@ -237,9 +237,17 @@ Public NotInheritable Class HelpFunc
             attrTo = FILE_ATTRIBUTE_DIRECTORY
         End If
         ' On failure, e.g. paths on different drives, the target comes back unchanged.
-        If Not PathRelativePathTo(sb, pathFrom, attrFrom, pathTo, attrTo) Then
-            Return pathTo
-        End If
+        Try
+            If Not PathRelativePathTo(sb, pathFrom, attrFrom, pathTo, attrTo) Then
+                Return pathTo
+            End If
+        Catch ex As DllNotFoundException
+            ' No shlwapi (e.g. Mono): the same result through Uri, ".\" before a path that stays below.
+            Dim relative As Uri = New Uri(If(pathFromIsDirectory, pathFrom.TrimEnd("\"c) & "\", pathFrom)).MakeRelativeUri(New Uri(pathTo))
+            If relative.IsAbsoluteUri OrElse relative.OriginalString.Contains(":") Then Return pathTo
+            Dim result As String = Uri.UnescapeDataString(relative.ToString()).Replace("/"c, "\"c)
+            Return If(result.StartsWith("..", StringComparison.Ordinal), result, ".\" & result)
+        End Try
 
         Return sb.ToString()
     End Function

@@ -37,6 +37,8 @@ Partial Public Module LoggerStringExtensions
             log.AppendLine()
             Dim i As Integer
             For Each frame As StackFrame In frames
+                ' Mono gives native and wrapper frames (e.g. of ODBC calls) without a method.
+                If frame.GetMethod Is Nothing Then Continue For
                 i += 1
                 If indent > 0 Then
                     log.Append(StrDup((indent * 2), " "c))

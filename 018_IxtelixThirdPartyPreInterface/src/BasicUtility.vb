@@ -5,7 +5,8 @@ Imports System.Windows.Input
 
 Public Module BasicUtility
 
-    Private originCursor As Cursor
+    ' A Cursor, typed Object so that the module also loads where WPF is missing (Mono).
+    Private originCursor As Object
     Private waitCursorStack As Integer
 
     ''' <summary>

@@ -80,7 +80,7 @@ Public Class LicReaderManager
     ''' <param name="filePath">Path to the application license file</param>
     ''' <param name="productCode">The three character string that identifies the program.</param>
     ''' <param name="version">Current program version</param>
-    ''' <param name="noMsgValidForProgram">In case the license file is not for the current program, an error message will not be shown if this is set ot True (used by the DAB Editor to check if the Write mode should be activated).</param>
+    ''' <param name="noMsgValidForProgram">In case the license file cannot be read or is not for the current program, an error message will not be shown if this is set ot True (used by the DAB Editor to check if the Write mode should be activated).</param>
     Public Overloads Function ReadLicense(ByVal filePath As String, ByVal productCode As String, ByVal version As Single, noMsgValidForProgram As Boolean) As ExecutionMode
         _license = Nothing
         _modules = Nothing
@@ -90,7 +90,7 @@ Public Class LicReaderManager
         Try
             _license = LicenseData.ReadLicenseData(filePath)
         Catch ex As Exception
-            MessageBox.Show(ex.Message, LicReaderStrings.TitleFileError, MessageBoxButton.OK, MessageBoxImage.Error)
+            If Not noMsgValidForProgram Then ShowError(ex.Message, LicReaderStrings.TitleFileError)
             _executionMode = ExecutionMode.ErrorMode
             Return Me.ExecutionMode
         End Try
@@ -99,12 +99,20 @@ Public Class LicReaderManager
 
         If Not License.APPCode = productCode Then
             If Not noMsgValidForProgram Then
-                MessageBox.Show(LicReaderStrings.MsgLicenseNotValidForProgram, LicReaderStrings.TitleLicenseIncompatibility, MessageBoxButton.OK, MessageBoxImage.Error)
+                ShowError(LicReaderStrings.MsgLicenseNotValidForProgram, LicReaderStrings.TitleLicenseIncompatibility)
             End If
             _executionMode = ExecutionMode.ErrorMode
             Return Me.ExecutionMode
         End If
 
+        Return ReadLicenseMode(filePath, productCode, version)
+    End Function
+
+    ''' <summary>
+    ''' The WPF windows of ReadLicense are opened from here and from ShowError, so that the checks
+    ''' above also run where WPF is missing (Mono compiles a method with a WPF call as a whole).
+    ''' </summary>
+    Private Function ReadLicenseMode(ByVal filePath As String, ByVal productCode As String, ByVal version As Single) As ExecutionMode
         Dim currentDate As Date = Date.Today
 
         'Demo license
@@ -186,5 +194,8 @@ Public Class LicReaderManager
         Return Me.ExecutionMode
     End Function
 
+    Private Shared Sub ShowError(ByVal message As String, ByVal title As String)
+        MessageBox.Show(message, title, MessageBoxButton.OK, MessageBoxImage.Error)
+    End Sub
 
 End Class

@@ -37,6 +37,22 @@ Public Enum Products
     <System.ComponentModel.Description("DB-Schnittstelle")>
     DBInterface = 31
 
+    ''' <summary>
+    ''' Benutzerverwaltung (Security) der Anlagenbuchhaltung, Kostenrechnung und DB-Schnittstelle
+    ''' </summary>
+    <System.ComponentModel.Description("Anlagen Admin")>
+    AnlagenAdmin = 26
+    <System.ComponentModel.Description("Obolus Admin")>
+    ObolusAdmin = 22
+    <System.ComponentModel.Description("DB-Export")>
+    DbExport = 32
+
+    ''' <summary>
+    ''' Profile der Benutzerverwaltung (Users-Tabelle)
+    ''' </summary>
+    <System.ComponentModel.Description("Security")>
+    Security = 40
+
 #End Region
 
 End Enum 'Enum Global.Ixtelix.Ces.Api.Products

@@ -82,12 +82,29 @@ Public Class UtilitiesTests
             Dim vbx As ControlVersion = Find(Of ControlVersion)(ctl, "vbxProductVersion")
             Assert.Equal("Obolus", Find(Of TextBox)(ctl, "txtProductName").Text)
             Assert.Equal("3", Find(Of TextBox)(vbx, "txtPrdBuild").Text)
+            ' The boxes stand in the order Major, Minor, Build, Revision.
+            Assert.Equal({"1", "2", "3", "4"}, vbx.Controls(0).Controls.Cast(Of Control).OrderBy(Function(c) c.Left).Select(Function(c) c.Text))
 
             Dim changed As Boolean = False
             AddHandler vbx.VersionChanged, Sub() changed = True
             Find(Of TextBox)(vbx, "txtPrdBuild").Text = "7"
             Assert.True(changed)
             Assert.Equal("1.2.7.4", info.ProductVersion.ToString())
+
+            ' The build button asks first, then raises both builds and writes the version texts.
+            Dim timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(o) o IsNot f)
+                                       If box IsNot Nothing AndAlso box.Visible Then
+                                           timer.Stop()
+                                           box.Controls.OfType(Of Button).First().PerformClick()
+                                       End If
+                                   End Sub
+            timer.Start()
+            Find(Of Button)(ctl, "cmdBuildNumberIncrease").PerformClick()
+            timer.Dispose()
+            Assert.Equal("1.02.08", info.ProductVersionString)
+            Assert.Equal(1, info.FileVersion.Build)
 
             ' Empty fields are reported through IDataErrorInfo with the resource texts.
             Assert.Equal("Die Beschreibung muss angegeben werden.", CType(info, IDataErrorInfo)("Description"))
@@ -225,6 +242,10 @@ Public Class UtilitiesTests
         End Using
 
         Assert.Equal("sub\file.xml", HelpFunc.GetAbsolutePath("C:\App", "sub\file.xml"))
+
+        Assert.Equal("..\c\d.txt", HelpFunc.GetRelativePath("C:\a\b", True, "C:\a\c\d.txt", False))
+        Assert.Equal(".\c\d.txt", HelpFunc.GetRelativePath("C:\a\b", False, "C:\a\c\d.txt", False))
+        Assert.Equal("D:\x.txt", HelpFunc.GetRelativePath("C:\a\b", True, "D:\x.txt", False))
     End Sub
 
 End Class

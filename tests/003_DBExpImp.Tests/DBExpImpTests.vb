@@ -1,0 +1,222 @@
+Imports System.Data.Common
+Imports System.Data.Odbc
+Imports System.IO
+Imports System.IO.Compression
+Imports Ixtelix.Core.Logging
+Imports Ixtelix.Data.Core
+Imports Ixtelix.DBExpImp.Api
+Imports Xunit
+
+Public Class DBExpImpTests
+
+    Private Shared Function NewDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dbexpimp-tests", Path.GetRandomFileName())
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>
+    ''' Starts the program as the README does (mono Ixtelix.DBExpImp.Api.exe ...), with no input.
+    ''' </summary>
+    Private Shared Function RunTool(ByRef output As String, ParamArray switches As String()) As Integer
+        Dim exe As String = GetType(Arguments).Assembly.Location
+        Dim psi As New ProcessStartInfo("mono", $"""{exe}"" {String.Join(" ", switches)}") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True}
+        Using p As Process = Process.Start(psi)
+            p.StandardInput.Close()
+            output = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return p.ExitCode
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Writes a dump the way the export does (data_dmp.txt, BinaryData, data_sta.txt,
+    ''' table_names.txt and a copy of the report folder in a temp folder, then the zip) and
+    ''' returns the zip's path.
+    ''' </summary>
+    Private Shared Function WriteDumpZip(dir As String, args As Arguments) As String
+        Dim tmp As String = Path.Combine(dir, "tmp")
+        Dim header As DumpHeader = args.CreateDumpHeader()
+        header.DBAppVersion = "10.11"
+        Dim context As New Context With {.DoAlgorithm = New ReadTableNameStrategy()}
+        SaveFiles.AddTextToFileDMP(tmp, "# Uncompilierte Datei")
+        SaveFiles.AddTextToFileDMP(tmp, New ReadDatabaseName().ConvertDatabaseNameToMigrationFormat(header, args))
+        SaveFiles.AddTextToFileDMP(tmp, context.ConvertToMigrationFormat("tblA"))
+        SaveFiles.AddTextToFileDMP(tmp, New List(Of String) From {"F|TheKey|mndnbr|Name|Photo|", "X|2|2|1,50|6,-1|",
+                                   "V|1|3|" & Utils.FormatingDelimiters("a|b") & "|123|", "V|2|3|NULL|456|"})
+        UtilsFile.CreateDirectory(Path.Combine(tmp, "BinaryData", "tblA"))
+        UtilsFile.CreateFile(Path.Combine(tmp, "BinaryData", "tblA", "1.Photo"), {1, 2, 3, 4})
+        SaveFiles.SaveFileSTA(tmp, 2 + 2 * 1 + 3)
+        Dim rptDir As String = Path.Combine(dir, "rpt")
+        UtilsFile.CreateDirectory(rptDir)
+        File.WriteAllText(Path.Combine(rptDir, "r1.rpt"), "report")
+        UtilsFile.CopyDirectories(rptDir, Path.Combine(tmp, "RptDir"), False)
+        args.TblNamesList.SaveAsTxt(Path.Combine(tmp, "table_names.txt"))
+        Dim zip As String = Path.Combine(dir, "db1.zip")
+        FileExport.SaveFileToZip(tmp, zip)
+        Return zip
+    End Function
+
+    Private Shared Function NewExportArgs() As Export
+        Dim args As New Export With {.Flavour = FlavourType.Obolus, .MndNbr = 3, .Buyr = 2024, .DbName = "db1",
+                                     .DbType = DataBaseType.MSSqlServer}
+        args.TblNamesList.Add(New TableInfo("tblA", "[mndnbr] = 3"))
+        Return args
+    End Function
+
+    ''' <summary>
+    ''' The MariaDB scratch database (IXTELIX_TEST_ODBC, see .ci/db).
+    ''' </summary>
+    Private Shared ReadOnly OdbcConnectionString As String = Environment.GetEnvironmentVariable("IXTELIX_TEST_ODBC")
+
+    Private Shared Function Sql(ParamArray statements As String()) As Object
+        Dim result As Object = Nothing
+        Using cn As New OdbcConnection(OdbcConnectionString)
+            cn.Open()
+            For Each stmt As String In statements
+                Using cmd As New OdbcCommand(stmt, cn)
+                    result = cmd.ExecuteScalar()
+                End Using
+            Next
+        End Using
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub CommandLine_PrintsHelpVersionLogo_AndRefusesWhatIsMissing()
+        Dim out As String = Nothing
+        Assert.Equal(0, RunTool(out, "-?"))
+        Assert.Contains("Usage:", out)
+        Assert.Equal(0, RunTool(out, "-version", "-silent:yes"))
+        Assert.Contains("DBExpImp Command Line Tool" & vbCrLf & "[Version ", out)
+        Assert.Equal(0, RunTool(out, "-logo", "-silent:yes"))
+        Assert.Contains("Ixtelix AG Providing Solutions", out)
+        Assert.Equal(1, RunTool(out, "-e", "-flavour:1", "-dbtype:1", "-conn:1", "-login:x", "-silent:yes"))
+        Assert.Contains(GlobalStrings.TheFollowingParametersAreMissing & vbCrLf & "-pw", out)
+        Assert.Equal(1, RunTool(out, "-i", "-i", "-silent:yes"))
+        Assert.Contains(GlobalStrings.IncorrectArgument & vbCrLf & "-i", out)
+    End Sub
+
+    <Fact>
+    Public Sub Instantiate_TakesEachValueForItsOwnSwitch()
+        Dim args As New Import()
+        ArgumentsExtension.Instantiate(args, New List(Of String) From {
+            "tool.exe", "-e", "-babdir:C:\Help", "-pw:x/odbc:y", "-dbtype:1", "-loadtype:o", "-tblnames:a, b", "-silent:Yes"})
+        Assert.False(args.Help)
+        Assert.Equal("C:\Help", args.BabDir)
+        Assert.Equal("x/odbc:y", args.Pw)
+        Assert.Null(args.Odbc)
+        Assert.Equal(ImpExpProcess.Export, args.ProcessType)
+        Assert.Equal(LoadType.Overwrite, args.LoadType)
+        Assert.True(args.Silent)
+        Assert.Equal({"a", "b"}, Utils.ConvertTableInfoToListString(args.TblNamesList))
+    End Sub
+
+    <Fact>
+    Public Sub Arguments_SavedToXmlAndLoadedBack()
+        Dim file As String = Path.Combine(NewDir(), "GeneratorBatchArgs.xml")
+        Dim saved As New Arguments With {.Flavour = FlavourType.Vastum, .DbName = "db1", .LoadType = LoadType.Update,
+                                         .MndNbr = 7, .TblNamesFile = "t1,t2"}
+        saved.TableList.Add(New TableInfoRow("t1", "[companynr] = 7", True))
+        saved.Save(file)
+        Assert.False(saved.HasChanges)
+
+        Dim loaded As New Arguments
+        loaded.Load(file)
+        Assert.Equal(FlavourType.Vastum, loaded.Flavour)
+        Assert.Equal("db1", loaded.DbName)
+        Assert.Equal(LoadType.Update, loaded.LoadType)
+        Assert.Equal(7, loaded.MndNbr)
+        Assert.Equal({"t1", "t2"}, Utils.ConvertTableInfoToListString(loaded.TblNamesList))
+        Assert.Equal("[companynr] = 7", loaded.TableList.Single().Where)
+        Assert.False(loaded.HasChanges)
+    End Sub
+
+    <Fact>
+    Public Sub ExportFiles_WrittenIntoTheZip()
+        Dim dir As String = NewDir()
+        Dim zip As String = WriteDumpZip(dir, NewExportArgs())
+        Using archive As ZipArchive = ZipFile.OpenRead(zip)
+            Assert.Equal({"BinaryData/tblA/1.Photo", "RptDir/r1.rpt", "data_dmp.txt", "data_sta.txt", "table_names.txt"},
+                         archive.Entries.Select(Function(e) e.FullName.Replace("\", "/")).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+        End Using
+        Assert.Equal(7, ReadFiles.ReadFileDataStaToInt(Path.Combine(dir, "tmp")))
+        Assert.Equal({"tblA|[mndnbr] = 3|"}, File.ReadAllLines(Path.Combine(dir, "tmp", "table_names.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub ImportFiles_DumpFileReadsHeaderTablesAndBinaryData()
+        Dim zip As String = WriteDumpZip(NewDir(), NewExportArgs())
+        Dim header As New DumpHeader
+        Assert.True(header.ReadDumpHeaderFromZip(zip))
+        Assert.Equal(2, header.OptionCode)
+        Assert.True(header.HasRptDir)
+        Assert.False(header.HasBabDir)
+        Assert.Equal("[mndnbr] = 3", TableInfoExtensions.ReadTableInfoFileFromZip(zip).Single().Where)
+
+        Using dump As New DumpFile(zip)
+            Assert.True(dump.IsArchive)
+            Assert.False(dump.DataDumpFile.IsCrypted)
+            Assert.Equal(3, dump.Header.CompanyNr)
+            Assert.Equal(2024, dump.Header.BusinessYearNr)
+            Assert.Equal("db1", dump.Header.DBName)
+            Assert.Equal("MS SQL Server", dump.Header.DBAppName)
+            Dim table = dump.DataDumpFile.Tables.Single()
+            Assert.Equal("tblA", table.TableName)
+            Assert.Equal(2, table.RowCount)
+            Assert.Equal({"TheKey"}, table.PrimaryKey)
+            Assert.True(table.HasBinaryData)
+            Assert.Equal({"1.Photo"}, table.BinaryFileNames)
+            Assert.Equal(New Byte() {1, 2, 3, 4}, dump.DataDumpFile.ReadBinData(table, "1", "Photo"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportFromMariaDb_RunsUpToTheProgressWindow()
+        Sql("DROP TABLE IF EXISTS tblDbxExp", "CREATE TABLE tblDbxExp (TheKey INT PRIMARY KEY, mndnbr INT NOT NULL, Name VARCHAR(50) NULL)",
+            "INSERT INTO tblDbxExp VALUES (1, 3, 'a'), (2, 3, NULL), (3, 4, 'c')")
+        Dim cs As New DbConnectionStringBuilder With {.ConnectionString = OdbcConnectionString}
+        Dim args As New Export With {.Flavour = FlavourType.Columna, .DbType = DataBaseType.MSSqlServer, .Conn = ConnType.ODBC,
+            .Odbc = CStr(cs("DSN")), .Login = CStr(cs("UID")), .Pw = CStr(cs("PWD")), .MndNbr = 3, .Silent = True,
+            .ImpexName = Path.Combine(NewDir(), "exp")}
+        args.TblNamesList.Add(New TableInfo("tblDbxExp"))
+        Try
+            ' Validation, connection and table checks run; the progress window is WPF, which Mono lacks.
+            Assert.ThrowsAny(Of IOException)(Function() args.Start())
+            Dim table As TableInfo = args.TblNamesList.Single()
+            Assert.Equal("[mndnbr] = 3", table.Where)
+            Assert.Equal("ixtest", args.DbName)
+            Assert.EndsWith("exp.zip", args.ImpexName)
+            Assert.Equal(0, args.DumpHeader.OptionCode)
+            ' The statements the export then runs on the open connection:
+            Assert.Equal(2, ReadInformationSchema.GetCountRowsOfTableInfo(table))
+            Assert.Equal("F|TheKey|mndnbr|Name|", New Context With {.DoAlgorithm = New ReadColumnNameOfTableStrategy}.ConvertToMigrationFormat("tblDbxExp"))
+            Assert.Equal("X|2|2|1,50|", New Context With {.DoAlgorithm = New ReadDataTypeOfTableStrategy}.ConvertToMigrationFormat("tblDbxExp"))
+            Using reader As DbDataReader = ReadDataOfTable.GetDataOfTableToDbDataReader(table)
+                Assert.True(reader.Read() AndAlso reader.Read() AndAlso Not reader.Read())
+            End Using
+            ' The dump header takes the server version from SERVERPROPERTY, which MariaDB lacks.
+            Assert.Throws(Of InvalidOperationException)(Function() ReadInformationSchema.GetVersionDatabase())
+        Finally
+            SingletonPattern.GetInstance().Rollback()
+            SingletonPattern.RebootInstance()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImportIntoMariaDb_OverwritesTheClientsRows()
+        Sql("DROP TABLE IF EXISTS tblA", "CREATE TABLE tblA (TheKey INT PRIMARY KEY, mndnbr INT NOT NULL, Name VARCHAR(50) NULL, Photo LONGBLOB NULL)",
+            "INSERT INTO tblA VALUES (1, 3, 'old', NULL), (9, 4, 'other', NULL)")
+        Dim dir As String = NewDir()
+        Dim task As New ImportTask(New Progress(Of ExpImpProgressInfo), SimpleLogger.Log) With {
+            .Provider = ProviderName.Odbc, .ConnectionString = OdbcConnectionString, .DumpFilePath = WriteDumpZip(dir, NewExportArgs()),
+            .TempDir = Path.Combine(dir, "imp"), .LoadType = LoadType.Overwrite, .Flavour = FlavourType.Obolus, .silent = True}
+        Assert.True(task.StartImp().Result)
+        Assert.Equal("a|b", Sql("SELECT Name FROM tblA WHERE TheKey = 1"))
+        Assert.Equal(New Byte() {1, 2, 3, 4}, Sql("SELECT Photo FROM tblA WHERE TheKey = 1"))
+        Assert.Equal(DBNull.Value, Sql("SELECT Name FROM tblA WHERE TheKey = 2"))
+        Assert.Equal("other", Sql("SELECT Name FROM tblA WHERE TheKey = 9"))
+    End Sub
+
+End Class
