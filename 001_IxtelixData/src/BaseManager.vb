@@ -270,6 +270,14 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Typed form of GetCollection: Nothing when the name is absent or the collection is no
+    ''' TCollection.
+    ''' </summary>
+    Protected Function GetCollection(Of TCollection As {Class, IEnumerable})(propertyName As String) As TCollection
+        Return TryCast(GetCollection(propertyName), TCollection)
+    End Function
+
     Protected Function GetCollection(propertyName As String) As IEnumerable
         If String.IsNullOrWhiteSpace(propertyName) Then
             Throw New ArgumentNullException(NameOf(propertyName))
@@ -542,7 +550,7 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
 #End Region
 
 #Region "PropertyChanged"
-    Protected Overridable Overloads Sub OnPropertyChanged(propertyName As String)
+    Protected Overridable Overloads Sub OnPropertyChanged(<System.Runtime.CompilerServices.CallerMemberName> Optional propertyName As String = Nothing)
         ' HasChangesChanged is raised before PropertyChanged and carries this manager's own
         ' flag. A "HasChanges" change forwarded from the data set therefore reports the
         ' manager's value, not the data set's.
@@ -558,7 +566,7 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
 #End Region
 
 #Region "PropertyChanging"
-    Protected Overridable Overloads Sub OnPropertyChanging(propertyName As String)
+    Protected Overridable Overloads Sub OnPropertyChanging(<System.Runtime.CompilerServices.CallerMemberName> Optional propertyName As String = Nothing)
         RaiseEventHelper.SafeRaiseEvent(Sub()
                                             RaiseEvent PropertyChanging(Me, New PropertyChangingEventArgs(propertyName))
                                         End Sub)

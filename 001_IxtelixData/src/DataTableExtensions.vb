@@ -377,6 +377,7 @@ Friend Module DataTableExtensions
         End If
     End Function
 
+    <Extension>
     Friend Function FindMaxIdCol(dataTable As DataTable) As MaxIdColInfo
         If dataTable Is Nothing Then Throw New ArgumentNullException(NameOf(dataTable))
         If dataTable.Columns.Count = 0 Then Return Nothing
@@ -412,9 +413,9 @@ Friend Module DataTableExtensions
     End Sub
 
     ''' <summary>
-    ''' Not an extension method. Calling it again is harmless, since an existing expression is
-    ''' left as it is.
+    ''' Calling it again is harmless, since an existing expression is left as it is.
     ''' </summary>
+    <Extension>
     Friend Sub AddMaxIdExpression(dataTable As DataTable)
         If dataTable Is Nothing Then Throw New ArgumentNullException(NameOf(dataTable))
         Dim maxIdColInfo = FindMaxIdCol(dataTable)
@@ -425,6 +426,7 @@ Friend Module DataTableExtensions
         End If
     End Sub
 
+    <Extension>
     Friend Function GetDBTableName(dataTable As DataTable) As String
         If dataTable Is Nothing Then Throw New ArgumentNullException(NameOf(dataTable))
         ' The "Source" extended property must be present; the first source item is taken as

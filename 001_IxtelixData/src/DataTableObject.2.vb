@@ -180,7 +180,7 @@ Public MustInherit Class DataTableObject(Of T As {DataRowObject(Of TManager), Ne
     ''' <summary>
     ''' Die Logic für das Initialisieren der Liste.
     ''' </summary>
-    Protected Overridable Sub Init(ByVal parent As TManager, ByVal dbArgs As Object(), ByVal filterExpression As String, ByVal sort As String, ByVal noLoadData As Boolean, ByVal forceRequery As Boolean, Optional ByVal dataTableName As String = "", Optional filteringOnServer As Boolean = False)
+    Protected Overridable Overloads Sub Init(ByVal parent As TManager, ByVal dbArgs As Object(), ByVal filterExpression As String, ByVal sort As String, ByVal noLoadData As Boolean, ByVal forceRequery As Boolean, Optional ByVal dataTableName As String = "", Optional filteringOnServer As Boolean = False)
 
         If parent Is Nothing Then
             Throw New ArgumentNullException("parent")
@@ -204,7 +204,7 @@ Public MustInherit Class DataTableObject(Of T As {DataRowObject(Of TManager), Ne
         If Me.Count = 0 Then Return
         If Me._manager Is Nothing Then Return
 
-        For Each item In Me
+        For Each item As T In Me
             item.SetManager(Me._manager)
         Next
     End Sub
@@ -216,7 +216,7 @@ Public MustInherit Class DataTableObject(Of T As {DataRowObject(Of TManager), Ne
         If Me.OriginalList.Count = 0 Then Return
         If Me._manager Is Nothing Then Return
 
-        For Each item In Me.OriginalList
+        For Each item As T In Me.OriginalList
             item.SetManager(Me._manager)
         Next
     End Sub

@@ -13,7 +13,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
   Implements IBindingListView, IDisposable, INotifyHasChanges, IDataTableObject(Of T), IDataTableObject, IAutoNumber, IRefCollectionUpdater
   Implements ICollectionViewFactory
 
-  Protected MustOverride ReadOnly Property DataSet As BaseDataSet
+  Protected MustOverride ReadOnly Property DataSet As BaseDataSet Implements IDataTableObject(Of T).DataSet, IDataTableObject.DataSet
 
   <XmlIgnore()>
   <Browsable(False)>
@@ -1145,9 +1145,9 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
     dataLoaded = noLoadData
 
     If noLoadData Then
-      _dataTableName = TableNameStore.CreateTableName(InstanceId, TableName, _currentDBArgs, _filteringOnServer)
+      _dataTableName = TableNameStore.CreateTableName(InstanceId, Me.TableName, _currentDBArgs, _filteringOnServer)
     Else
-      _dataTableName = TableNameStore.CreateTableName(InstanceId, TableName, _currentDBArgs, _filteringOnServer)
+      _dataTableName = TableNameStore.CreateTableName(InstanceId, Me.TableName, _currentDBArgs, _filteringOnServer)
     End If
 
     ' With client filtering, the list is filled now, and a reload happens if the store flags the
@@ -1157,7 +1157,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       If noLoadDataOnInit Then
         FillList(False, noLoadData)
       Else
-        Dim doReload As Boolean = TableReloadStateStore.GetTableReloadState(DataTableName)
+        Dim doReload As Boolean = TableReloadStateStore.GetTableReloadState(DataTableName, Nothing)
         FillList(doReload, noLoadData)
       End If
     Else
@@ -2583,7 +2583,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
             _sourceList = Nothing
           End If
         End If
-        RefCollectionUpdater.RefCollectionUnregister(Me)
+        RefCollectionUpdater.RefCollectionUnregister(DirectCast(Me, IRefCollectionUpdater))
         TableNameStore.RemoveFromUdtn(InstanceId)
         MyBase.Clear()
         Me.dataLoaded = False 'Um Neuladen zu gewährleisten

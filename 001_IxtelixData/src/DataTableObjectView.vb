@@ -1,13 +1,13 @@
-Imports System.ComponentModel
+
 
 ''' <summary>
 ''' Die Ansicht, die WPF an eine DataTableObject-Liste bindet (ICollectionViewFactory.CreateView).
-''' Sortieren, Filtern und Hinzufügen laufen über das IBindingListView der Liste selbst.
+''' Sortieren, Filtern und Hinzufügen der Ansicht arbeiten auf der Liste.
 ''' </summary>
 Public Class DataTableObjectView
-    Inherits System.Windows.Data.BindingListCollectionView
+    Inherits System.Windows.Data.ListCollectionView
 
-    Public Sub New(ByVal list As IBindingList)
+    Public Sub New(ByVal list As IList)
         MyBase.New(list)
     End Sub
 

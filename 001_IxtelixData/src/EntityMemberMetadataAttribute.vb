@@ -28,6 +28,14 @@ Public Class EntityMemberMetadataAttribute : Inherits Attribute
         Me.Usage = Usage.Editable
     End Sub
 
+    ''' <summary>
+    ''' Only the field name; the other values are given as named arguments (005 Favorite).
+    ''' </summary>
+    Public Sub New(ByVal fieldName As String)
+        Me.New()
+        Me.FieldName = fieldName
+    End Sub
+
     Public Sub New(ByVal fieldName As String,
                    ByVal usage As Usage,
                    ByVal maxLength As Integer,

@@ -418,10 +418,10 @@ Public Class ImportTask
                                         SetNextSubProgress(Nothing, 1)
 
                                         For Each column As ImportDataDetail In tableData
-                                            ' Parameters are matched by ParamName and filled from
-                                            ' the column with the same ColumnName, so both must be
-                                            ' set on every ImportDataDetail.
-                                            command.Parameters.Item(column.ParamName).Value = row.Item(column.ColumnName)
+                                            ' Parameters are matched by position (they were added in
+                                            ' column order; with ODBC every ParamName is "?") and
+                                            ' filled from the column with the same ColumnName.
+                                            command.Parameters.Item(tableData.IndexOf(column)).Value = row.Item(column.ColumnName)
                                         Next
 
                                         'Commande ausführen

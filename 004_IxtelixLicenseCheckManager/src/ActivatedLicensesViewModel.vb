@@ -710,7 +710,7 @@ Public Class ActivatedLicensesViewModel
         If AllowOnlyOpenNewLicense = False Then
             ' Expects at least one registered licence and treats the first entry as the
             ' current one.
-            Dim regLic = Me.LicCheckManager.RegisteredLicenses(0)
+            Dim regLic = Me.LicCheckManager.RegisteredLicenses.Item(0)
 
             'Check the license reference number (LicenseId in License Administration tool).
             Dim newLicIdAndCurLicIdMatch As Boolean = String.Equals(newLicData.LicenseRefNumber.ToString, regLic.LicenseRefNumber, StringComparison.CurrentCultureIgnoreCase)

@@ -138,7 +138,7 @@ Public Class LicCheckManager : Inherits BaseManager(Of LicCheckMngrDataSet)
     ''' <returns></returns>
     Public ReadOnly Property IsLicenseRegistered(ByVal licRefNumber As Guid) As Boolean
         Get
-            Return RegisteredLicenses.FindByLicRefNumber(licRefNumber.ToString) IsNot Nothing
+            Return RegisteredLicenses.ItemByLicenseRefNumber(licRefNumber.ToString) IsNot Nothing
         End Get
     End Property
 
@@ -359,13 +359,11 @@ Public Class LicCheckManager : Inherits BaseManager(Of LicCheckMngrDataSet)
         ' An empty customer key or reference number stops the check with False before the
         ' database is touched.
         If CurrentLicense.CustKey = Guid.Empty Then
-            MessageBox.Show(LicenseCheckManagerStrings.MsgLicenseMissingCustomerIdentifier,
-                            LicenseCheckManagerStrings.TitleLicenseMissingCustomerId, MessageBoxButton.OK, MessageBoxImage.Error)
+            ShowError(LicenseCheckManagerStrings.MsgLicenseMissingCustomerIdentifier, LicenseCheckManagerStrings.TitleLicenseMissingCustomerId)
             Return False
         End If
         If CurrentLicense.LicenseRefNumber = Guid.Empty Then
-            MessageBox.Show(LicenseCheckManagerStrings.MsgLicenseMissingReferenceNumber,
-                            LicenseCheckManagerStrings.TitleLicenseMissingReferenceNumber, MessageBoxButton.OK, MessageBoxImage.Error)
+            ShowError(LicenseCheckManagerStrings.MsgLicenseMissingReferenceNumber, LicenseCheckManagerStrings.TitleLicenseMissingReferenceNumber)
             Return False
         End If
 
@@ -377,7 +375,7 @@ Public Class LicCheckManager : Inherits BaseManager(Of LicCheckMngrDataSet)
         End If
 
         '#### Get the registered license and check the license is the same as registered license
-        Dim registeredLic = RegisteredLicenses(0)
+        Dim registeredLic = RegisteredLicenses.Item(0)
         ' Only the first registered license is compared. Guid.ToString gives lower case, and
         ' the comparison ignores case, so a stored upper-case reference still matches.
         If String.Equals(CurrentLicense.LicenseRefNumber.ToString, registeredLic.LicenseRefNumber, StringComparison.CurrentCultureIgnoreCase) Then
@@ -390,6 +388,14 @@ Public Class LicCheckManager : Inherits BaseManager(Of LicCheckMngrDataSet)
         '#### Check the newLicense is for the same customer
         Return RegisterNewLicenseFile(registeredLic, CurrentLicense, activableModules, licReaderManager)
     End Function
+
+    ''' <summary>
+    ''' Keeps WPF out of InitManager, so that its checks also run where WPF is missing (Mono
+    ''' compiles a method with a WPF call as a whole).
+    ''' </summary>
+    Private Shared Sub ShowError(message As String, title As String)
+        MessageBox.Show(message, title, MessageBoxButton.OK, MessageBoxImage.Error)
+    End Sub
 
     Private Function CheckActivatedModule(registeredLic As RegisteredLicense, newLicense As LicenseData,
                                           activableModules As List(Of LicensedModule), licReaderManager As LicReaderManager) As Boolean

@@ -61,9 +61,13 @@ Public Module RegistryAccessHelper
 
     Public Function GetUserIdFromRegistry() As String
         Dim userId = System.Security.Principal.WindowsIdentity.GetCurrent
-        If userId IsNot Nothing AndAlso userId.User IsNot Nothing Then
-            Return userId.User.Value
-        End If
+        Try
+            If userId IsNot Nothing AndAlso userId.User IsNot Nothing Then
+                Return userId.User.Value
+            End If
+        Catch ex As NotImplementedException
+            ' Mono gives no user SID (WindowsIdentity.User); the user id is then Nothing.
+        End Try
         Return Nothing
     End Function
 

@@ -8,7 +8,7 @@ Public Enum CRParTypeEnum
     cInteger = 0
     cFloat = 1
     cBoolean = 2
-    cDate = 3
+    [cDate] = 3
     cString = 4
     cDateTime = 5
     cTime = 6

@@ -46,7 +46,7 @@ Partial Public Class ParameterDetail
       ' linked selection.
       Case NameOf(DetTable)
         ResetDBColumns()
-        For Each item In ParamDetSelections
+        For Each item As ParamDetSelection In ParamDetSelections
           item.ParamDet.ResetDBColumns()
         Next
 

@@ -685,12 +685,12 @@ Public Class ReportServerManager
 		' The default package is imported when SysDBInfo reports it should be, or when no
 		' temporary variables are loaded.
 		If DS.SysDBInfo.ShouldImportFile(DefaultReportsZipFileId, DefaultReportsZipFilePath) Then
-			Diagnostics.Trace.WriteLine("StartAutoImport - Neuere Datei gefunden!")
+			System.Diagnostics.Trace.WriteLine("StartAutoImport - Neuere Datei gefunden!")
 			Return StartAutoImport(DefaultReportsZipFilePath)
 		End If
 
 		If Variables.Count = 0 Then
-			Diagnostics.Trace.WriteLine("StartAutoImport - Keine Variablen gefunden!")
+			System.Diagnostics.Trace.WriteLine("StartAutoImport - Keine Variablen gefunden!")
 			Return StartAutoImport(DefaultReportsZipFilePath)
 		End If
 		Return False
@@ -793,7 +793,7 @@ Public Class ReportServerManager
 	''' A new connection string drops the cached DatabaseInfo, which is rebuilt on the next
 	''' RepDataDBInfo read. A new ReportPath tries to create that directory.
 	''' </summary>
-	Protected Overrides Sub OnPropertyChanged(propertyName As String)
+	Protected Overrides Sub OnPropertyChanged(<Runtime.CompilerServices.CallerMemberName> Optional propertyName As String = Nothing)
 		If propertyName = NameOf(RepDataConnectionString) Then
 			_RepDataDBInfo = Nothing
 		End If

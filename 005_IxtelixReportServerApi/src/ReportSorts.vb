@@ -57,7 +57,7 @@ Public Class ReportSorts
 
     Friend ReadOnly Property Report As Report
         Get
-            Return GetParentObj(Of Report)()
+            Return GetParentObj(Of Report)("Report")
         End Get
     End Property
 

@@ -119,7 +119,7 @@ Public Class Reports
                         Where itm.SortNbr >= targetItem.SortNbr
                         Order By itm.SortNbr).ToList()
             If newItems.Count > 0 Then
-                For Each item In newItems
+                For Each item As Report In newItems
                     item.SortNbr += 1
                 Next
                 sourceItem.SortNbr = targetSortNbr
@@ -134,7 +134,7 @@ Public Class Reports
                     itm.SortNbr < sourceItem.SortNbr)
                     Order By itm.SortNbr).ToList()
             If newItems.Count > 0 Then
-                For Each item In newItems
+                For Each item As Report In newItems
                     item.SortNbr += 1
                 Next
                 sourceItem.SortNbr = targetSortNbr + 1
@@ -146,7 +146,7 @@ Public Class Reports
                     itm.SortNbr <= targetItem.SortNbr)
                     Order By itm.SortNbr).ToList()
             If newItems.Count > 0 Then
-                For Each item In newItems
+                For Each item As Report In newItems
                     item.SortNbr -= 1
                 Next
                 sourceItem.SortNbr = targetSortNbr
@@ -270,7 +270,7 @@ Public Class Reports
                                      Where itm.BtnNr > oldBtnNr _
                                      And itm.BtnNr <= newBtnNr _
                                      And itm.Key <> rpt.Key
-                For Each item In itemsToPutDown
+                For Each item As Report In itemsToPutDown
                     item.BtnNr -= 1
                 Next
             Else
@@ -279,7 +279,7 @@ Public Class Reports
                                    And itm.BtnNr >= newBtnNr _
                                    And itm.Key <> rpt.Key
 
-                For Each item In itemsToPutUp
+                For Each item As Report In itemsToPutUp
                     item.BtnNr += 1
                 Next
             End If
@@ -297,7 +297,7 @@ Public Class Reports
         Dim uebRep As List(Of Report) = (From itm In Me Where itm.WindowId = oldWindowId Order By itm.BtnNr _
                ).ToList()
         Dim index = 0
-        For Each item In uebRep
+        For Each item As Report In uebRep
             index += 1
             item.BtnNr = index
         Next

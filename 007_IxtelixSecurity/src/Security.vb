@@ -304,7 +304,7 @@ Public Class Security
         If _defaultProfileName IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(_defaultProfileName) Then Return _defaultProfileName
         If Product = Nothing Then Throw New InvalidOperationException("Es wurde keine Produktnummer gesetzt.")
 
-        Dim cesFile = New CesFile(CesFile.GetCesPathFromRegistry)
+        Dim cesFile = New CesFile(Ixtelix.Ces.Api.CesFile.GetCesPathFromRegistry)
         If cesFile.ProfilesByProduct(Product).Count > 0 Then
             Dim profile = cesFile.DefaultProfile(Product)
             If Not profile Is Nothing Then _defaultProfileName = profile.Name
@@ -325,7 +325,7 @@ Public Class Security
             Case "ProfileName"
                 Dim connectionInfo = New ConnectionInfo With {.ProfileName = Me.ProfileName}
                 UserControlDs.GetInstance.SetConnection(connectionInfo.ProviderName, connectionInfo.ConnectionString, Nothing)
-                connString = UserControlDs.GetInstance.ConnectionString
+                connString = connectionInfo.ConnectionString
                 OnPropertyChanged("ConnectionString")
                 ResetCollections()
         End Select

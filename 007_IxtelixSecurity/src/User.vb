@@ -250,6 +250,7 @@ End Class
 <ClassInterface(ClassInterfaceType.None)>
 <ComDefaultInterface(GetType(IUsers))>
 <Guid("B5632809-63A7-458A-91C0-A18C99352388")>
+<Ixtelix.Data.EntityClassMetadata(TableName:="Users", DataTableName:="Users")>
 Public Class Users
     Inherits Dal.Table(Of User, Security)
     Implements IUsers

@@ -247,7 +247,7 @@ Public MustInherit Class DataGridColumnSettings(Of T As DataGridColumnSetting)
     If value = -1 OrElse Count = 0 OrElse col Is Nothing Then Return
     Dim vOldIndex As Integer = value
 
-    For Each item In From itm As T In Me Where itm.Index >= vOldIndex
+    For Each item As T In From itm As T In Me Where itm.Index >= vOldIndex
       item.Index += 1
     Next
     col.Index = vOldIndex

@@ -445,7 +445,7 @@ Public Module UIHelper
         If depInfos.CanDelete Then
             ' Only cascading dependencies are listed here, because they will be deleted along
             ' with the entry.
-            Dim cascadeDeleteInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.Cascade)
+            Dim cascadeDeleteInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.Delete)
             If cascadeDeleteInfos.Count > 0 Then
                 msg = String.Format("Sind Sie sicher, dass Sie den Eintrag ""{0}"" inklusive der Daten aus den folgenden Bereichen löschen möchten?", data.ToString())
                 msg &= vbNewLine & vbNewLine
@@ -467,10 +467,10 @@ Public Module UIHelper
                 Return False
             End If
         Else
-            ' Dependencies with the Delete or SetNull action are listed as the reasons the
+            ' Dependencies with the CanNotDelete or Keep action are listed as the reasons the
             ' entry cannot be removed.
-            Dim deleteInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.Delete)
-            Dim setNullInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.SetNull)
+            Dim deleteInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.CanNotDelete)
+            Dim setNullInfos As ReadOnlyCollection(Of DependencyInfo) = depInfos.GetDependencyInfosPerAction(core.DependencyUpdateAction.Keep)
             If deleteInfos.Count + setNullInfos.Count > 0 Then
                 msg = String.Format("Der Eintrag ""{0}"" kann nicht gelöscht werden, weil dieser noch in folgenden Bereichen verwendet wird:",
                                     data.ToString())
@@ -622,14 +622,16 @@ Public Module UIHelper
     Public Function TryGetDataConnectionStringFromUser(ByRef outConnectionString As String,
                                                        ByRef selectedDataSourceName As String,
                                                        ByRef selectedProviderName As String) As Boolean
+        ' Lambdas cannot read ByRef parameters, so the names are copied first.
+        Dim dsName As String = selectedDataSourceName, pvName As String = selectedProviderName
         Using dlg As New DataConnectionDialog()
             DataSource.AddStandardDataSources(dlg)
             ' Names are matched without case under the current culture. If no source matches,
             ' nothing is preselected and the incoming connection string is not applied.
-            Dim ds As DataSource = dlg.DataSources.Where(Function(itm) String.Equals(itm.Name, selectedDataSourceName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
+            Dim ds As DataSource = dlg.DataSources.Where(Function(itm) String.Equals(itm.Name, dsName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
             If ds IsNot Nothing Then
                 dlg.SelectedDataSource = ds
-                Dim pv As DataProvider = ds.Providers.Where(Function(itm) String.Equals(itm.Name, selectedProviderName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
+                Dim pv As DataProvider = ds.Providers.Where(Function(itm) String.Equals(itm.Name, pvName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
                 If pv IsNot Nothing Then
                     dlg.SelectedDataProvider = pv
                 Else

@@ -10,6 +10,7 @@ Public Module WindowExtensions
   ''' <param name="WindowSizeX"></param>
   ''' <param name="WindowSizeY"></param>
   ''' <param name="AutoAdjustWindow"></param>
+  <System.Runtime.CompilerServices.Extension()>
   Public Function IsWindowOnAnyScreen(ByVal Window As System.Windows.Window, ByVal WindowSizeX As Short, ByVal WindowSizeY As Short, ByVal AutoAdjustWindow As Boolean) As Boolean
 
     ' Compares against the working area of the screen that holds the window handle, which

@@ -69,6 +69,23 @@ Public MustInherit Class EditableObject
         SetData(propertyName, CObj(value))
     End Sub
 
+    Private _relObjects As Dictionary(Of String, Object)
+
+    ''' <summary>
+    ''' Verbundene Objekte (Listen, Unterobjekte) unter ihrem Namen; sie sind nicht Teil der Daten
+    ''' und haben keine Änderungsverfolgung. Nothing, solange keines gesetzt ist.
+    ''' </summary>
+    Protected Function GetRelObject(Of T)(propertyName As String) As T
+        Dim value As Object = Nothing
+        If _relObjects IsNot Nothing AndAlso _relObjects.TryGetValue(propertyName, value) Then Return CType(value, T)
+        Return Nothing
+    End Function
+
+    Protected Sub SetRelObject(Of T)(propertyName As String, value As T)
+        If _relObjects Is Nothing Then _relObjects = New Dictionary(Of String, Object)
+        _relObjects(propertyName) = value
+    End Sub
+
     Friend Overridable Sub OnDataChanging()
     End Sub
 

@@ -43,10 +43,10 @@ Public Class DBExpImpTests
         SaveFiles.AddTextToFileDMP(tmp, "# Uncompilierte Datei")
         SaveFiles.AddTextToFileDMP(tmp, New ReadDatabaseName().ConvertDatabaseNameToMigrationFormat(header, args))
         SaveFiles.AddTextToFileDMP(tmp, context.ConvertToMigrationFormat("tblA"))
-        SaveFiles.AddTextToFileDMP(tmp, New List(Of String) From {"F|TheKey|mndnbr|Name|Photo|", "X|2|2|1,50|6,-1|",
-                                   "V|1|3|" & Utils.FormatingDelimiters("a|b") & "|123|", "V|2|3|NULL|456|"})
+        SaveFiles.AddTextToFileDMP(tmp, New List(Of String) From {"F|TheKey|mndnbr|Name|Photo|", "X|1,36|2|1,50|6,-1|",
+                                   "V|k1|3|" & Utils.FormatingDelimiters("a|b") & "|123|", "V|k2|3|NULL|456|"})
         UtilsFile.CreateDirectory(Path.Combine(tmp, "BinaryData", "tblA"))
-        UtilsFile.CreateFile(Path.Combine(tmp, "BinaryData", "tblA", "1.Photo"), {1, 2, 3, 4})
+        UtilsFile.CreateFile(Path.Combine(tmp, "BinaryData", "tblA", "k1.Photo"), {1, 2, 3, 4})
         SaveFiles.SaveFileSTA(tmp, 2 + 2 * 1 + 3)
         Dim rptDir As String = Path.Combine(dir, "rpt")
         UtilsFile.CreateDirectory(rptDir)
@@ -138,7 +138,7 @@ Public Class DBExpImpTests
         Dim dir As String = NewDir()
         Dim zip As String = WriteDumpZip(dir, NewExportArgs())
         Using archive As ZipArchive = ZipFile.OpenRead(zip)
-            Assert.Equal({"BinaryData/tblA/1.Photo", "RptDir/r1.rpt", "data_dmp.txt", "data_sta.txt", "table_names.txt"},
+            Assert.Equal({"BinaryData/tblA/k1.Photo", "RptDir/r1.rpt", "data_dmp.txt", "data_sta.txt", "table_names.txt"},
                          archive.Entries.Select(Function(e) e.FullName.Replace("\", "/")).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
         End Using
         Assert.Equal(7, ReadFiles.ReadFileDataStaToInt(Path.Combine(dir, "tmp")))
@@ -167,9 +167,19 @@ Public Class DBExpImpTests
             Assert.Equal(2, table.RowCount)
             Assert.Equal({"TheKey"}, table.PrimaryKey)
             Assert.True(table.HasBinaryData)
-            Assert.Equal({"1.Photo"}, table.BinaryFileNames)
-            Assert.Equal(New Byte() {1, 2, 3, 4}, dump.DataDumpFile.ReadBinData(table, "1", "Photo"))
+            Assert.Equal({"k1.Photo"}, table.BinaryFileNames)
+            Assert.Equal(New Byte() {1, 2, 3, 4}, dump.DataDumpFile.ReadBinData(table, "k1", "Photo"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CryptedDump_LinesEncodedAndRecognised()
+        Dim dir As String = NewDir()
+        Dim line As String = New EncryptData().Encrypt("# Uncompilierte Datei", True)
+        Assert.NotEqual("# Uncompilierte Datei", line)
+        SaveFiles.AddTextToFileDMP(dir, line)
+        Assert.True(ReadFiles.VerifyIsCrypted(dir, False, True))
+        Assert.Equal("V|1|a|", DecryptData.DecryptLine(New EncryptData().Encrypt("V|1|a|", True)))
     End Sub
 
     <Fact>
@@ -206,17 +216,18 @@ Public Class DBExpImpTests
 
     <Fact>
     Public Sub ImportIntoMariaDb_OverwritesTheClientsRows()
-        Sql("DROP TABLE IF EXISTS tblA", "CREATE TABLE tblA (TheKey INT PRIMARY KEY, mndnbr INT NOT NULL, Name VARCHAR(50) NULL, Photo LONGBLOB NULL)",
-            "INSERT INTO tblA VALUES (1, 3, 'old', NULL), (9, 4, 'other', NULL)")
+        Sql("DROP TABLE IF EXISTS tblA", "CREATE TABLE tblA (TheKey VARCHAR(36) PRIMARY KEY, mndnbr INT NOT NULL, Name VARCHAR(50) NULL, Photo LONGBLOB NULL)",
+            "INSERT INTO tblA VALUES ('k1', 3, 'old', NULL), ('k9', 4, 'other', NULL)")
         Dim dir As String = NewDir()
         Dim task As New ImportTask(New Progress(Of ExpImpProgressInfo), SimpleLogger.Log) With {
             .Provider = ProviderName.Odbc, .ConnectionString = OdbcConnectionString, .DumpFilePath = WriteDumpZip(dir, NewExportArgs()),
             .TempDir = Path.Combine(dir, "imp"), .LoadType = LoadType.Overwrite, .Flavour = FlavourType.Obolus, .silent = True}
         Assert.True(task.StartImp().Result)
-        Assert.Equal("a|b", Sql("SELECT Name FROM tblA WHERE TheKey = 1"))
-        Assert.Equal(New Byte() {1, 2, 3, 4}, Sql("SELECT Photo FROM tblA WHERE TheKey = 1"))
-        Assert.Equal(DBNull.Value, Sql("SELECT Name FROM tblA WHERE TheKey = 2"))
-        Assert.Equal("other", Sql("SELECT Name FROM tblA WHERE TheKey = 9"))
+        ' Client 3's rows are replaced by the dump's, under new keys; client 4's row stays.
+        Assert.Equal(2L, Convert.ToInt64(Sql("SELECT COUNT(*) FROM tblA WHERE mndnbr = 3 AND TheKey NOT IN ('k1', 'k2')")))
+        Assert.Equal(New Byte() {1, 2, 3, 4}, Sql("SELECT Photo FROM tblA WHERE Name = 'a|b'"))
+        Assert.Equal(DBNull.Value, Sql("SELECT Photo FROM tblA WHERE mndnbr = 3 AND Name IS NULL"))
+        Assert.Equal("other", Sql("SELECT Name FROM tblA WHERE TheKey = 'k9'"))
     End Sub
 
 End Class

@@ -1,0 +1,158 @@
+Imports System.Data
+Imports System.Data.Odbc
+Imports System.IO
+Imports System.Resources
+Imports Ixtelix.Data.Core
+Imports Ixtelix.DataAdapter
+Imports Xunit
+
+' A list of secrets over t023_secrets, joined as 007 joins its users: a data set with the
+' resources SqlStrings and TableSchemas, a DataTableObjectEncryption list and its entity, whose
+' schema marks Pin (an Integer) and Note (a String, with its own key) as encrypted.
+
+Public NotInheritable Class SecretDataSet
+    Inherits BaseDataSet
+
+    Public Shared ReadOnly Instance As New SecretDataSet
+    Public Shared ReadOnly Schemas As New ResourceManager(GetType(SecretDataSet).Namespace & ".TableSchemas", GetType(SecretDataSet).Assembly)
+    Private ReadOnly _sql As New ResourceManager(GetType(SecretDataSet).Namespace & ".SqlStrings", GetType(SecretDataSet).Assembly)
+
+    Protected Overrides ReadOnly Property RMSqlStrings As ResourceManager
+        Get
+            Return _sql
+        End Get
+    End Property
+
+    Protected Overrides ReadOnly Property RMTableSchemas As ResourceManager
+        Get
+            Return Schemas
+        End Get
+    End Property
+
+    Protected Overrides Function LoadFromTable(dt As DataTable, sql As String, conn As Object, tx As Object, missingSchemaAction As MissingSchemaAction, acceptChanges As Boolean) As DataTable
+        Return OdbcAdapter.LoadFromTable(dt, sql, conn, tx, missingSchemaAction, acceptChanges)
+    End Function
+
+    Protected Overrides Function LoadFromTable(ds As DataSet, tableName As String, sql As String, conn As Object, tx As Object, missingSchemaAction As MissingSchemaAction, acceptChanges As Boolean) As DataSet
+        Return OdbcAdapter.LoadFromTable(ds, tableName, sql, conn, tx, missingSchemaAction, acceptChanges)
+    End Function
+
+    Protected Overrides Function StoreTable(dataTable As DataTable, sql As String, conflictOption As ConflictOption, conn As Object, tx As Object, sourceIdx As Integer) As Boolean
+        Return OdbcAdapter.StoreTable(dataTable, sql, conflictOption, conn, tx, sourceIdx)
+    End Function
+
+    Protected Overrides Function ExecuteNonQuery(sqlStr As String, conn As Object, tx As Object, commandTimeout As Integer) As Integer
+        Return OdbcAdapter.ExecuteNonQuery(sqlStr, DirectCast(conn, OdbcConnection), DirectCast(tx, OdbcTransaction), commandTimeout)
+    End Function
+
+    Protected Overrides Function ExecuteScalar(sqlStr As String, conn As Object, tx As Object, commandTimeout As Integer) As Object
+        Return OdbcAdapter.ExecuteScalar(sqlStr, DirectCast(conn, OdbcConnection), DirectCast(tx, OdbcTransaction), commandTimeout)
+    End Function
+End Class
+
+<EntityClassMetadata(TableName:="t023_secrets", DataTableName:="Secrets")>
+Public Class Secrets
+    Inherits DataTableObjectEncryption(Of Secret)
+
+    Public Sub New()
+        MyBase.New(Nothing, Nothing, Nothing, False, False)
+    End Sub
+
+    Protected Overrides ReadOnly Property DataSet As BaseDataSet
+        Get
+            Return SecretDataSet.Instance
+        End Get
+    End Property
+
+    Protected Overrides ReadOnly Property Connection As Object
+        Get
+            Return DataSet.Connection
+        End Get
+    End Property
+End Class
+
+Public Class Secret
+    Inherits DataRowObjectEncryption
+
+    Private Shared _schema As DataTable
+
+    Protected Overrides ReadOnly Property TableSchema As DataTable
+        Get
+            If _schema Is Nothing Then
+                _schema = New DataTable("Secrets")
+                _schema.ReadXmlSchema(New StringReader(SecretDataSet.Schemas.GetString("Secrets")))
+            End If
+            Return _schema
+        End Get
+    End Property
+
+    Public Property Label As String
+        Get
+            Return GetRowValue(Of String)("Label")
+        End Get
+        Set(value As String)
+            SetRowValue("Label", value)
+        End Set
+    End Property
+
+    Public Property Pin As Integer
+        Get
+            Return GetRowValue(Of Integer)("Pin")
+        End Get
+        Set(value As Integer)
+            SetRowValue("Pin", value)
+        End Set
+    End Property
+
+    Public Property Note As String
+        Get
+            Return GetRowValue(Of String)("Note")
+        End Get
+        Set(value As String)
+            SetRowValue("Note", value)
+        End Set
+    End Property
+
+    Protected Overrides Function Validating() As Boolean
+        Return True
+    End Function
+End Class
+
+''' <summary>
+''' Runs against the MariaDB database named by IXTELIX_TEST_ODBC (see .ci/db).
+''' </summary>
+Public Class EncryptionTests
+
+    Private Shared ReadOnly ConnStr As String = Environment.GetEnvironmentVariable("IXTELIX_TEST_ODBC")
+
+    <Fact>
+    Public Sub EncryptedColumnsAreStoredEncodedAndReadBackEqual()
+        Using conn As New OdbcConnection(ConnStr)
+            OdbcAdapter.ExecuteNonQuery("DROP TABLE IF EXISTS [t023_secrets]", conn, Nothing)
+            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_secrets] ([Id] INT AUTO_INCREMENT PRIMARY KEY, [Label] VARCHAR(50), [Pin] VARCHAR(100), [Note] VARCHAR(200))", conn, Nothing)
+        End Using
+        Assert.True(SecretDataSet.Instance.SetConnection(ProviderName.Odbc, ConnStr, Nothing))
+
+        Dim list As New Secrets()
+        Dim item = list.AddNew()
+        item.Label = "Tresor"
+        item.Pin = 4711
+        item.Note = "geheim"
+        Assert.True(list.Save())
+
+        Using conn As New OdbcConnection(ConnStr)
+            Dim stored = OdbcAdapter.LoadFromTable(Nothing, "SELECT [Label], [Pin], [Note] FROM [t023_secrets]", conn, Nothing, MissingSchemaAction.Add, True).Rows(0)
+            Assert.Equal("Tresor", stored("Label"))
+            Assert.NotEqual("4711", stored("Pin"))
+            Assert.DoesNotContain("geheim", CStr(stored("Note")))
+            Assert.Equal("geheim", Text.Crypting.Decode(CStr(stored("Note"))))
+        End Using
+
+        Dim reloaded As New Secrets()
+        reloaded.Requery()
+        Assert.Equal(4711, reloaded(0).Pin)
+        Assert.Equal("geheim", reloaded(0).Note)
+        Assert.Equal("Tresor", reloaded(0).Label)
+    End Sub
+
+End Class
