@@ -28,8 +28,8 @@ Public Class SecurityTests
 
     Public Sub New()
         Exec("DROP TABLE IF EXISTS [Users]")
-        Exec("CREATE TABLE [Users] ([Id] INT NOT NULL PRIMARY KEY, [UserName] VARCHAR(50), [Password] VARCHAR(255), [Name] VARCHAR(100), " &
-             "[Description] VARCHAR(255), [LogOnType] INT, [LastLogOn] DATETIME, [LogOnCount] INT)")
+        Exec("CREATE TABLE [Users] ([Id] INT AUTO_INCREMENT PRIMARY KEY, [UserName] VARCHAR(50), [Password] VARCHAR(255), [Name] VARCHAR(100), " &
+             "[Description] VARCHAR(255), [LogOnType] INT, [LastLogOn] DATETIME(6), [LogOnCount] INT)")
         Exec("INSERT INTO [Users] ([Id], [UserName], [Password], [Name], [LogOnType], [LogOnCount]) VALUES (1, 'alice', ?, 'Alice', 0, 0)",
              System.Text.Crypting.Encode("pw1"))
 
