@@ -2895,4 +2895,13 @@ Partial Public Class BrowserControl
 
 #End Region
 
+    ''' <summary>
+    ''' The window title for a list: the display name of the list's type, which carries the
+    ''' attributes (as for IsGridEditable). "Such Browser" when there is none.
+    ''' </summary>
+    Public Shared Function GetTitle(ByVal items As IEnumerable) As String
+        Dim tit As String = If(items Is Nothing, "", items.GetType.GetDisplayName)
+        Return If(String.IsNullOrWhiteSpace(tit), "Such Browser", tit)
+    End Function
+
 End Class

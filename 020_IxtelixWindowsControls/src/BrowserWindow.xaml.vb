@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 Imports Ixtelix.Windows.Tools
 
 ''' <summary>
-''' Window that wraps a single BrowserSearchControl named bc. Every mirrored property follows the
+''' Window that wraps a single BrowserControl named bc. Every mirrored property follows the
 ''' same pattern. A change raised by bc is copied into the window's property. The property's
 ''' callback then pushes the value back to bc and raises the window's routed event.
 ''' </summary>
@@ -389,7 +389,7 @@ Public Class BrowserWindow
         ' When GetTitle returns exactly "Such Browser", that text is used alone so the title does
         ' not read "Such Browser - Such Browser". Any other result becomes a suffix; for example,
         ' "Orders" gives "Such Browser - Orders".
-        Dim tit As String = Ixtelix.Windows.Controls.BrowserSearchControl.GetTitle(Me.ItemsSource)
+        Dim tit As String = Ixtelix.Windows.Controls.BrowserControl.GetTitle(Me.ItemsSource)
         If tit = "Such Browser" Then
             Me.Title = tit
         Else
@@ -442,9 +442,8 @@ Public Class BrowserWindow
     End Sub
 
     Protected Sub OnFilterPropertyChanged()
-        ' Unlike the other properties, this one is passed to bc.bc rather than to bc, and nothing
-        ' copies it back into the window.
-        bc.bc.FilterProperty = Me.FilterProperty
+        ' Unlike the other properties, nothing copies this one back into the window.
+        bc.FilterProperty = Me.FilterProperty
         Dim args As New RoutedEventArgs(BrowserWindow.FilterPropertyChangedEvent)
         Me.RaiseEvent(args)
     End Sub

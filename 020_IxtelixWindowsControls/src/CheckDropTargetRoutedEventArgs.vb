@@ -59,3 +59,5 @@ Public Class CheckDropTargetRoutedEventArgs
         End Set
     End Property
 End Class
+
+Public Delegate Sub CheckDropTargetRoutedEventHandler(sender As Object, e As CheckDropTargetRoutedEventArgs)

@@ -160,7 +160,7 @@ Public NotInheritable Class DgManager
         Dim parentWin As Window = Window.GetWindow(dg)
         If parentWin Is Nothing Then Return Nothing
 
-        Dim datagridName As String = DgHelper.GetInternalName(dg, dgNameHasPriority, oldItemsSource)
+        Dim datagridName As String = Tools.DgHelper.GetInternalName(dg, dgNameHasPriority, oldItemsSource)
         If String.IsNullOrWhiteSpace(datagridName) Then Return Nothing
 
         Dim [nameSpace] As String = parentWin.GetType.Namespace
@@ -181,7 +181,7 @@ Public NotInheritable Class DgManager
         Dim parentWin As Window = Window.GetWindow(dg)
         If parentWin Is Nothing Then Return Nothing
 
-        Dim datagridName As String = DgHelper.GetInternalName(dg, dgNameHasPriority, oldItemsSource)
+        Dim datagridName As String = Tools.DgHelper.GetInternalName(dg, dgNameHasPriority, oldItemsSource)
         If String.IsNullOrWhiteSpace(datagridName) Then Return Nothing
 
         Dim [nameSpace] As String = parentWin.GetType.Namespace

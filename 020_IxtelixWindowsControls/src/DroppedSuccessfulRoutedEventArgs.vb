@@ -43,3 +43,5 @@ Public Class DroppedSuccessfulRoutedEventArgs
         End Get
     End Property
 End Class
+
+Public Delegate Sub DroppedSuccessfulRoutedEventHandler(sender As Object, e As DroppedSuccessfulRoutedEventArgs)

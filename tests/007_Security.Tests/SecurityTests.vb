@@ -73,16 +73,11 @@ Public Class SecurityTests
             Assert.Equal(3, sec.Login("alice", "wrong", _dsn))
             Assert.Equal(2, sec.Login("bob", "pw1", _dsn))
             Assert.False(sec.IsLogged)
+            ' The profile "nodsn" names no ODBC data source.
+            Assert.Equal(1, sec.Login("alice", "pw1", "nodsn"))
             Assert.Equal(0, sec.Login("alice", "pw1", _dsn))
             sec.Logout()
             Assert.Null(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\IXTELIX\Obolus\LastLogin"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub LoginReportsAnUnreachableDatabase()
-        Using sec As New Ixtelix.Security.Security(Products.ObolusAdmin)
-            Assert.Equal(1, sec.Login("alice", "pw1", "nodsn"))
         End Using
     End Sub
 
@@ -92,12 +87,17 @@ Public Class SecurityTests
             sec.ProfileName = _dsn
             sec.Users.Add(New User With {.UserName = "carol", .Password = "pw3", .Name = "Carol", .LogOnType = LogOnTypes.NoPasswordPrompt})
             Assert.True(sec.Users.Save())
-        End Using
-        Using sec As New Ixtelix.Security.Security(Products.AnlagenAdmin)
-            Dim carol = sec.Users.ItemById(2)
-            Assert.Equal("carol", carol.UserName)
-            Assert.Equal(LogOnTypes.NoPasswordPrompt, carol.LogOnType)
+            Assert.Equal(2, sec.Users.FindByUserName("carol").Id)
             Assert.Equal(0, sec.Login("carol", "pw3", _dsn))
+        End Using
+        ' The password is stored encoded, as the schema marks it.
+        Using conn As New OdbcConnection(ConnStr), cmd As New OdbcCommand("SELECT [Password], [LogOnType] FROM [Users] WHERE [UserName] = 'carol'", conn)
+            conn.Open()
+            Using rdr = cmd.ExecuteReader()
+                Assert.True(rdr.Read())
+                Assert.Equal("pw3", System.Text.Crypting.Decode(rdr.GetString(0)))
+                Assert.Equal(CInt(LogOnTypes.NoPasswordPrompt), rdr.GetInt32(1))
+            End Using
         End Using
     End Sub
 
@@ -111,6 +111,8 @@ Public Class SecurityTests
                 Dim form = Application.OpenForms(0)
                 form.Controls.Find("txtUserName", True)(0).Text = "alice"
                 form.Controls.Find("txtPassword", True)(0).Text = "pw1"
+                Dim profiles = DirectCast(form.Controls.Find("cboProfile", True)(0), ComboBox)
+                profiles.SelectedIndex = profiles.FindStringExact(_dsn)
                 DirectCast(form.Controls.Find("cmdLogin", True)(0), Button).PerformClick()
             End Sub
         timer.Start()

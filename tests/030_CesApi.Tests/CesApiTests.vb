@@ -64,8 +64,10 @@ Public Class CesApiTests
     <Fact>
     Public Sub ProfileGivesConnectionStringAndProvider()
         Dim filePath = CreateCesFile()
-        Dim key = If(Environment.Is64BitProcess, "SOFTWARE\Wow6432Node\IXTELIX\CES", "SOFTWARE\IXTELIX\CES")
-        Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\" & key, "Cespfad", filePath)
+        ' ConnectionInfo reads the first key, CesFile.GetCesPathFromRegistry the second on a 64-bit process.
+        For Each key In {"SOFTWARE\IXTELIX\CES", "SOFTWARE\Wow6432Node\IXTELIX\CES"}
+            Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\" & key, "Cespfad", filePath)
+        Next
         Assert.Equal(filePath, CesFile.GetCesPathFromRegistry())
 
         Dim info As New ConnectionInfo With {.ProfileName = "KoreA"}
