@@ -203,6 +203,9 @@ Public MustInherit Class DataRowObject
             If Not _pendingValues.TryGetValue(fieldName, value) Then Return defaultValue
         ElseIf _dataRow.RowState = DataRowState.Deleted Then
             value = _dataRow(fieldName, DataRowVersion.Original)
+        ElseIf _dataRow.RowState = DataRowState.Detached AndAlso Not _dataRow.HasVersion(DataRowVersion.Proposed) Then
+            ' A deleted row holds no data once it is saved (005 Report reads its Key in OnAfterSaving).
+            Return defaultValue
         Else
             value = _dataRow(fieldName)
         End If
@@ -236,7 +239,12 @@ Public MustInherit Class DataRowObject
         End If
 
         Dim propertyName As String = GetPropertyName(fieldName)
-        OnPropertyChanging(propertyName)
+        ' With RaiseChangeEvents off no change handler runs, the overrides included (005
+        ' ReportTrees.InsertItem copies the parent's values that way).
+        Dim raiseEvents As Boolean = RaiseChangeEvents
+        Dim hasRel As Boolean = Not String.IsNullOrWhiteSpace(relPropertyName)
+        If raiseEvents Then OnPropertyChanging(propertyName)
+        If raiseEvents AndAlso hasRel Then OnPropertyChanging(relPropertyName)
 
         If _dataRow Is Nothing Then
             _pendingValues(fieldName) = newValue
@@ -245,10 +253,11 @@ Public MustInherit Class DataRowObject
         End If
 
         If Not _changedProperties.Contains(propertyName) Then _changedProperties.Add(propertyName)
-        If Not String.IsNullOrWhiteSpace(relPropertyName) Then RemoveRelObject(relPropertyName, True)
+        If hasRel Then RemoveRelObject(relPropertyName, False)
 
         SetHasChanges()
-        OnPropertyChanged(propertyName)
+        If raiseEvents Then OnPropertyChanged(propertyName)
+        If raiseEvents AndAlso hasRel Then OnPropertyChanged(relPropertyName)
     End Sub
 
     ''' <summary>
@@ -607,12 +616,27 @@ Public MustInherit Class DataRowObject
     Public Event BeforeCancelling As SavingCancelEventHandler Implements IDataRowObject.BeforeCancelling
     Public Event AfterCancelling As SavingEventHandler Implements IDataRowObject.AfterCancelling
 
-    Protected Overridable Sub OnPropertyChanged(ByVal propertyName As String) Implements IRefObjHelper.OnPropertyChanged
+    Protected Overridable Sub OnPropertyChanged(ByVal propertyName As String)
         If Not RaiseChangeEvents Then Return
         RaiseEventHelper.SafeRaiseEvent(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName)))
     End Sub
 
-    Protected Overridable Sub OnPropertyChanging(ByVal propertyName As String) Implements IRefObjHelper.OnPropertyChanging
+    Protected Overridable Sub OnPropertyChanging(ByVal propertyName As String)
+        If Not RaiseChangeEvents Then Return
+        RaiseEventHelper.SafeRaiseEvent(Sub() RaiseEvent PropertyChanging(Me, New PropertyChangingEventArgs(propertyName)))
+    End Sub
+
+    ''' <summary>
+    ''' A related object that a getter fills in or drops (RefObjHelper) is only announced to the
+    ''' listeners; the OnPropertyChanging/Changed overrides hear of it through SetRowValue's
+    ''' relPropertyName when its key changes (005 Parameter reads ParameterType there).
+    ''' </summary>
+    Private Sub IRefObjHelper_OnPropertyChanged(ByVal propertyName As String) Implements IRefObjHelper.OnPropertyChanged
+        If Not RaiseChangeEvents Then Return
+        RaiseEventHelper.SafeRaiseEvent(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName)))
+    End Sub
+
+    Private Sub IRefObjHelper_OnPropertyChanging(ByVal propertyName As String) Implements IRefObjHelper.OnPropertyChanging
         If Not RaiseChangeEvents Then Return
         RaiseEventHelper.SafeRaiseEvent(Sub() RaiseEvent PropertyChanging(Me, New PropertyChangingEventArgs(propertyName)))
     End Sub

@@ -1459,6 +1459,10 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
     Try
 
+      ' Items still being added keep their place: their new row joins the table only at EndEdit
+      ' (AddMe), so it is not among the rows read back here.
+      Dim addingItems As List(Of T) = (From itm In Me Where itm.DataRow Is Nothing OrElse (itm.DataRow.RowState = DataRowState.Detached AndAlso itm.DataRow.HasVersion(DataRowVersion.Proposed))).ToList()
+
       Me.Clear()
 
       rowList = DataTable.Rows
@@ -1482,6 +1486,12 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
         newItemList.Add(nwItem)
 
         nwItem.RaiseChangeEvents = True
+      Next
+      For Each itm In addingItems
+        WeakEventManager(Of T, AddRemoveMeEventArgs).AddHandler(itm, "AddMe", AddressOf AddMe)
+        WeakEventManager(Of T, AddRemoveMeEventArgs).AddHandler(itm, "RemoveMe", AddressOf RemoveChild)
+        HasChangesEventManager.AddHandler(itm, AddressOf ItemHasChangesChanged)
+        newItemList.Add(itm)
       Next
 
       MyBase.AddRange(newItemList)

@@ -465,20 +465,20 @@ Module ExportExtensions
             ' An empty DSN means a server and database connection; otherwise the ODBC DSN is used.
             ' The database type is SQL Server either way.
             If String.IsNullOrWhiteSpace(helper.DSN) Then
-                exporter.DbType = DataBaseType.SqlServer
-                exporter.Conn = ConnType.Basic
+                exporter.DbType = DataBaseType.MSSqlServer
+                exporter.Conn = ConnType.Manual
                 exporter.Server = helper.DbServer
                 exporter.DbName = helper.Database
             Else
-                exporter.DbType = DataBaseType.SqlServer
-                exporter.Conn = ConnType.Dsn
+                exporter.DbType = DataBaseType.MSSqlServer
+                exporter.Conn = ConnType.ODBC
                 exporter.Odbc = helper.DSN
             End If
 
             exporter.Login = helper.UserName
             exporter.Pw = helper.Password
             exporter.ImpexName = filePath
-            exporter.LoadType = LoadType.File
+            exporter.LoadType = LoadType.Overwrite
             ' Dumps are written unencrypted. ImportData reads them with Crypted set to False, so
             ' both settings have to change together.
             exporter.Crypted = False
@@ -554,20 +554,20 @@ Module ExportExtensions
             Dim importer As New Import()
             importer.Flavour = FlavourType.ReportServer
             If String.IsNullOrWhiteSpace(helper.DSN) Then
-                importer.DbType = DataBaseType.SqlServer
-                importer.Conn = ConnType.Basic
+                importer.DbType = DataBaseType.MSSqlServer
+                importer.Conn = ConnType.Manual
                 importer.Server = helper.DbServer
                 importer.DbName = helper.Database
             Else
-                importer.DbType = DataBaseType.SqlServer
-                importer.Conn = ConnType.Dsn
+                importer.DbType = DataBaseType.MSSqlServer
+                importer.Conn = ConnType.ODBC
                 importer.Odbc = helper.DSN
             End If
 
             importer.Login = helper.UserName
             importer.Pw = helper.Password
             importer.ImpexName = filePath
-            importer.LoadType = LoadType.File
+            importer.LoadType = LoadType.Overwrite
             importer.Crypted = False
             ' The table list starts from the list stored inside the dump file itself, so a dump
             ' written by ExportData carries its own table selection. Tables passed by the caller

@@ -10,7 +10,12 @@ Public Module UIServices
     ''' finished the current work.
     ''' </summary>
     Public Sub SetBusyState()
-        SetBusyState(True)
+        ' Without WPF (Mono has no PresentationFramework) there is no application to show a
+        ' cursor in, as when Application.Current is Nothing.
+        Try
+            SetBusyState(True)
+        Catch ex As IO.FileNotFoundException
+        End Try
     End Sub
     Private Sub SetBusyState(busy As Boolean)
         If Application.Current Is Nothing Then Exit Sub

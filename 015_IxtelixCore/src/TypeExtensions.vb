@@ -71,6 +71,7 @@ Public Module TypeExtensions
     ''' <summary>
     ''' Gibt an, ob es sich um einen Boolean-Datentyp handelt.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function IsBooleanType(type As Type) As Boolean
         If type Is Nothing Then Return False
         Return IsTypePerCode(type, TypeCode.Boolean)

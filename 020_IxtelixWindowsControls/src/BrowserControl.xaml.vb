@@ -2161,7 +2161,7 @@ Partial Public Class BrowserControl
             ' filter is written to the database.
             Dim defaultFilterList As List(Of BrowserFilter) = filterList.Where(Function(itm As BrowserFilter) itm.Key <> brwFilterKey AndAlso String.Equals(itm.Userlogin, brwFilter.Userlogin, StringComparison.InvariantCultureIgnoreCase)).ToList()
 
-            For Each filter In defaultFilterList
+            For Each filter As BrowserFilter In defaultFilterList
                 filter.IsDefault = False
             Next
 

@@ -49,7 +49,7 @@ Public Module DataGridExcelExport
                 If Not String.IsNullOrWhiteSpace(dlg.FileName) Then
                     CreateSpreadsheetWorkbook(dataGrid, dlg.FileName, sheetName)
                     ' This opens the saved workbook in the application associated with .xlsx.
-                    Diagnostics.Process.Start(dlg.FileName)
+                    System.Diagnostics.Process.Start(dlg.FileName)
                 Else
                     MessageBox.Show(UiStrings.MsgPleaseSelectValidPathForExcelFile,
                                     UiStrings.TitleInvalidPathExcelFile, MessageBoxButton.OK, MessageBoxImage.Error)
@@ -482,6 +482,108 @@ Public Module DataGridExcelExport
             result = defaultPattern
         End If
         Return result
+    End Function
+
+
+    ''' <summary>
+    ''' Adds numFmtId with the pattern, and a cell format using it, and returns that cell format's
+    ''' index: the StyleIndex of the cells in columns with this pattern.
+    ''' </summary>
+    Private Function CreateNumberFormat(numberingFormats As NumberingFormats, cellFormats As CellFormats, numFmtId As UInteger, formatPattern As String) As UInt32
+        numberingFormats.Append(New NumberingFormat With {
+            .NumberFormatId = numFmtId,
+            .FormatCode = formatPattern
+            })
+        cellFormats.Append(New CellFormat With {
+            .NumberFormatId = numFmtId,
+            .FontId = 0,
+            .FillId = 0,
+            .BorderId = 0,
+            .FormatId = 0,
+            .ApplyNumberFormat = True
+            })
+        Return CUInt(cellFormats.ChildElements.Count - 1)
+    End Function
+
+
+    ''' <summary>
+    ''' Row 1 holds the column headers (style 1), then one row per grid item in the grid's order.
+    ''' Dates go in as OLE dates and numbers as numbers, both with the column's format; Booleans
+    ''' as TRUE/FALSE; everything else as text, RTF as its plain text. Column widths follow the
+    ''' widest text measured in each column.
+    ''' </summary>
+    Private Sub InsertValuesInWorksheet(dataGrid As DataGrid, worksheetPart As WorksheetPart, dgColExpHelpers As List(Of DgColExpHelper))
+        Dim sheetData As SheetData = worksheetPart.Worksheet.GetFirstChild(Of SheetData)()
+        Dim colWidths As New Dictionary(Of String, Double)
+        Dim rowIndex As UInteger = 1
+
+        Dim headerRow As New Row With {.RowIndex = rowIndex}
+        For colIndex As Integer = 0 To dgColExpHelpers.Count - 1
+            Dim colHelper As DgColExpHelper = dgColExpHelpers(colIndex)
+            Dim header As Object = dataGrid.Columns(colHelper.Index).Header
+            Dim text As String = If(header Is Nothing, colHelper.PropertyName, header.ToString)
+            headerRow.Append(New Cell With {
+                .CellReference = GetColumnName(colIndex) & rowIndex,
+                .DataType = CellValues.String,
+                .CellValue = New CellValue(text),
+                .StyleIndex = 1UI})
+            SetColWith(colWidths, colHelper.PropertyName, GetWidth(text))
+        Next
+        sheetData.Append(headerRow)
+
+        For Each item As Object In dataGrid.Items
+            If item Is Nothing OrElse item Is System.Windows.Data.CollectionView.NewItemPlaceholder Then Continue For
+            rowIndex += 1UI
+            Dim row As New Row With {.RowIndex = rowIndex}
+            For colIndex As Integer = 0 To dgColExpHelpers.Count - 1
+                Dim colHelper As DgColExpHelper = dgColExpHelpers(colIndex)
+                Dim value As Object = colHelper.PropertyInfo.GetValue(item, Nothing)
+                If value Is Nothing OrElse value Is DBNull.Value Then Continue For
+
+                Dim cell As New Cell With {.CellReference = GetColumnName(colIndex) & rowIndex}
+                Dim text As String
+                If colHelper.IsDateType AndAlso TypeOf value Is Date Then
+                    cell.CellValue = New CellValue(CDate(value).ToOADate.ToString(CultureInfo.InvariantCulture))
+                    cell.StyleIndex = colHelper.StyleIndex
+                    text = CDate(value).ToString(colHelper.CustomFormatPattern, CultureInfo.CurrentCulture)
+                ElseIf colHelper.IsNumericType Then
+                    cell.CellValue = New CellValue(Convert.ToDouble(value, CultureInfo.InvariantCulture).ToString("R", CultureInfo.InvariantCulture))
+                    cell.StyleIndex = colHelper.StyleIndex
+                    text = Convert.ToDouble(value, CultureInfo.InvariantCulture).ToString(colHelper.CustomFormatPattern, CultureInfo.CurrentCulture)
+                ElseIf colHelper.IsBooleanType Then
+                    cell.DataType = CellValues.Boolean
+                    cell.CellValue = New CellValue(If(CBool(value), "1", "0"))
+                    text = CBool(value).ToString
+                Else
+                    text = value.ToString
+                    If StringExtensions.IsRtfText(text) Then text = StringExtensions.RtfToPlainText(text)
+                    cell.DataType = CellValues.String
+                    cell.CellValue = New CellValue(text)
+                    cell.StyleIndex = colHelper.StyleIndex
+                End If
+                row.Append(cell)
+                SetColWith(colWidths, colHelper.PropertyName, GetWidth(text))
+            Next
+            sheetData.Append(row)
+        Next
+
+        ' The cols element has to stand before sheetData.
+        If colWidths.Count > 0 Then worksheetPart.Worksheet.InsertBefore(AutoFit_Columns(colWidths), sheetData)
+    End Sub
+
+
+    ''' <summary>
+    ''' Spreadsheet column letters for a 0-based index: 0 gives A, 25 Z, 26 AA.
+    ''' </summary>
+    Private Function GetColumnName(index As Integer) As String
+        Dim name As String = ""
+        Dim number As Integer = index + 1
+        While number > 0
+            Dim remainder As Integer = (number - 1) Mod 26
+            name = Convert.ToChar(65 + remainder) & name
+            number = (number - remainder - 1) \ 26
+        End While
+        Return name
     End Function
 
 

@@ -1355,6 +1355,8 @@ Public Class DashBoardControl
     ''' new control starts with one empty ungrouped line.
     ''' </summary>
     Public Sub New()
+        ' The theme holds the brushes and TextBlockBaseStyle that the markup takes as StaticResource.
+        Resources.MergedDictionaries.Add(New ResourceDictionary With {.Source = New Uri("pack://application:,,,/Ixtelix.Windows.Styles.Modern;component/Themes/ControlTemplatesAndStyles.xaml", UriKind.Absolute)})
         InitializeComponent()
         ' Set as a local value. An EventItemControlStyle given in markup on the control
         ' replaces it, but a style setter cannot, because a local value outranks style

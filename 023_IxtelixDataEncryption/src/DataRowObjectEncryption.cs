@@ -79,7 +79,7 @@ namespace Ixtelix.Data.Encryption
             return result;
         }
 
-        protected override void SetRowValue<T>(string fieldName, T value, string relPropertyName)
+        protected override void SetRowValue<T>(string fieldName, T value, string relPropertyName = null)
         {
             ColumnEncryptionSettings settings = this[fieldName];
 

@@ -6,9 +6,11 @@ Imports Xunit
 
 ''' <summary>
 ''' Drops the licence tables in the MariaDB database named by IXTELIX_TEST_ODBC (see .ci/db), then
-''' connects the manager, which migrates them anew.
+''' connects the manager, which migrates them anew. The schema-version table is one per database,
+''' so it is dropped before and after, for the next part's migration.
 ''' </summary>
 Public Class LicDbFixture
+    Implements IDisposable
     Public ReadOnly ConnString As String = Environment.GetEnvironmentVariable("IXTELIX_TEST_ODBC")
     Public ReadOnly Connected As Boolean
 
@@ -17,6 +19,10 @@ Public Class LicDbFixture
             Scalar("DROP TABLE IF EXISTS [" & table & "]")
         Next
         Connected = New LicCheckManager().SetConnection(ProviderName.Odbc, ConnString)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Scalar("DROP TABLE IF EXISTS [DBShemaVersion]")
     End Sub
 
     Public Function Scalar(sql As String, ParamArray values As Object()) As Object

@@ -58,6 +58,8 @@ Public Class CatalogueTests
         Next
         If seed IsNot Nothing Then seed()
         mgr.ReloadAllData()
+        ' The tree is read first, as the UI does; it creates the two root groups.
+        Assert.Equal(2, mgr.Nodes.Count)
         Return mgr
     End Function
 
@@ -175,6 +177,20 @@ Public Class CatalogueTests
         report.RemoveFromFavorite()
         Assert.False(report.IsFavorite)
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM [tblASFavorites] WHERE [ReportKey] = ?", report.Key.ToString())))
+    End Sub
+
+    <Fact>
+    Public Sub DateVariablesAreRefreshedFromToday()
+        Dim vars As New Variables() From {{"@BegQtr", Nothing}, {"@EndLastMonth", Nothing}, {"@BeginActualWeek", Nothing}, {"@EndTrim", Nothing}, {"@CompanyNr", 7}}
+        vars.RefreshVariables()
+
+        Dim today = Date.Today
+        Assert.Equal(New Date(today.Year, ((today.Month - 1) \ 3) * 3 + 1, 1), vars("@BegQtr"))
+        Assert.Equal(New Date(today.Year, today.Month, 1).AddDays(-1), vars("@EndLastMonth"))
+        Assert.Equal(DayOfWeek.Monday, CDate(vars("@BeginActualWeek")).DayOfWeek)
+        Assert.Equal(New Date(today.Year, ((today.Month - 1) \ 4) * 4 + 1, 1).AddMonths(4).AddDays(-1), vars("@EndTrim"))
+        Assert.Equal(7, vars("@CompanyNr"))
+        Assert.False(vars.Update("@Unknown", 1))
     End Sub
 
     <Fact>
