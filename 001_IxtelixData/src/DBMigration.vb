@@ -53,7 +53,7 @@ End Class
 Public Module DBMigration
 
     ''' <summary>
-    ''' Tabelle, in der die Datenbank ihre Schema-Versionen führt.
+    ''' Tabelle, in der die Datenbank die Schema-Versionen jeder Dbdf-Datei (nach deren Name) führt.
     ''' </summary>
     Private Const VersionTable As String = "DBShemaVersion"
 
@@ -79,13 +79,13 @@ Public Module DBMigration
         Dim prov = DirectCast([Enum].Parse(GetType(ProviderName), provider, True), ProviderName)
         Using conn As DbConnection = prov.CreateDbConnection(connStr)
             conn.Open()
-            Dim current As Integer = ReadVersion(prov, conn)
+            Dim current As Integer = ReadVersion(prov, conn, dbdf.Name)
             Dim pending As New List(Of DBVersion)
             If current < 0 Then
-                ' A new database: the last full version creates every table, later versions follow.
+                ' New tables: the last full version creates every table, later versions follow.
                 Dim baseVersion As DBVersion = dbdf.LastVersionWithAllTables
                 If baseVersion Is Nothing Then Throw New InvalidOperationException("Die Dbdf-Datei enthält keine vollständige Version.")
-                Execute(prov, conn, Nothing, "CREATE TABLE [" & VersionTable & "] ([VersionNr] INT NOT NULL PRIMARY KEY)", options, False)
+                If current = -2 Then Execute(prov, conn, Nothing, "CREATE TABLE [" & VersionTable & "] ([Definition] NVARCHAR(100) NOT NULL, [VersionNr] INT NOT NULL, PRIMARY KEY ([Definition], [VersionNr]))", options, False)
                 pending.Add(baseVersion)
                 current = baseVersion.Nr
             End If
@@ -104,11 +104,9 @@ Public Module DBMigration
                     End If
                     Using cmd As DbCommand = prov.CreateDbCommand(conn)
                         cmd.Transaction = tx
-                        cmd.CommandText = "INSERT INTO [" & VersionTable & "] ([VersionNr]) VALUES (" & If(prov = ProviderName.Odbc OrElse prov = ProviderName.OleDb, "?", "@p1") & ")"
-                        Dim par As DbParameter = prov.CreateDbParameter()
-                        par.ParameterName = "@p1"
-                        par.Value = version.Nr
-                        cmd.Parameters.Add(par)
+                        cmd.CommandText = "INSERT INTO [" & VersionTable & "] ([Definition], [VersionNr]) VALUES (" & ParameterMarks(prov, 2) & ")"
+                        AddParameter(prov, cmd, dbdf.Name)
+                        AddParameter(prov, cmd, version.Nr)
                         cmd.ExecuteNonQuery()
                     End Using
                     tx.Commit()
@@ -121,20 +119,33 @@ Public Module DBMigration
     End Function
 
     ''' <summary>
-    ''' Die höchste eingetragene Version; -1, wenn es die Versions-Tabelle nicht gibt.
+    ''' Die höchste eingetragene Version der Dbdf-Datei; -1 ohne Eintrag, -2, wenn es die
+    ''' Versions-Tabelle nicht gibt.
     ''' </summary>
-    Private Function ReadVersion(ByVal prov As ProviderName, ByVal conn As DbConnection) As Integer
+    Private Function ReadVersion(ByVal prov As ProviderName, ByVal conn As DbConnection, ByVal definition As String) As Integer
         Using cmd As DbCommand = prov.CreateDbCommand(conn)
-            cmd.CommandText = "SELECT MAX([VersionNr]) FROM [" & VersionTable & "]"
+            cmd.CommandText = "SELECT MAX([VersionNr]) FROM [" & VersionTable & "] WHERE [Definition] = " & ParameterMarks(prov, 1)
+            AddParameter(prov, cmd, definition)
             Try
                 Dim res = cmd.ExecuteScalar()
-                Return If(res Is Nothing OrElse IsDBNull(res), 0, CInt(res))
+                Return If(res Is Nothing OrElse IsDBNull(res), -1, CInt(res))
             Catch ex As DbException
                 ' The table is read on every server type alike; a missing table throws.
-                Return -1
+                Return -2
             End Try
         End Using
     End Function
+
+    Private Function ParameterMarks(ByVal prov As ProviderName, ByVal count As Integer) As String
+        Return String.Join(", ", Enumerable.Range(1, count).Select(Function(i) If(prov = ProviderName.Odbc OrElse prov = ProviderName.OleDb, "?", "@p" & i)))
+    End Function
+
+    Private Sub AddParameter(ByVal prov As ProviderName, ByVal cmd As DbCommand, ByVal value As Object)
+        Dim par As DbParameter = prov.CreateDbParameter()
+        par.ParameterName = "@p" & (cmd.Parameters.Count + 1)
+        par.Value = value
+        cmd.Parameters.Add(par)
+    End Sub
 
     Private Sub Execute(ByVal prov As ProviderName, ByVal conn As DbConnection, ByVal tx As DbTransaction, ByVal sql As String, ByVal options As DBMigrationOptions, ByVal skipOnError As Boolean)
         Using cmd As DbCommand = prov.CreateDbCommand(conn)
@@ -161,7 +172,7 @@ Namespace Global.Entity.DBShema
 
     ''' <summary>
     ''' Eine Dbdf-Datei: XML mit den Schema-Versionen einer Anwendung.
-    ''' &lt;DBDefinition&gt;&lt;Version Nr="1" AllTables="true"&gt;&lt;Sql&gt;CREATE TABLE ...&lt;/Sql&gt;
+    ''' &lt;DBDefinition Name="..."&gt;&lt;Version Nr="1" AllTables="true"&gt;&lt;Sql&gt;CREATE TABLE ...&lt;/Sql&gt;
     ''' &lt;Sql Relation="true"&gt;ALTER TABLE ... FOREIGN KEY ...&lt;/Sql&gt;&lt;/Version&gt;...&lt;/DBDefinition&gt;
     ''' AllTables kennzeichnet eine Version, die alle Tabellen anlegt.
     ''' </summary>
@@ -180,6 +191,7 @@ Namespace Global.Entity.DBShema
         End Sub
 
         Private Sub Load(ByVal doc As XDocument)
+            Name = If(CStr(doc.Root.Attribute("Name")), "")
             For Each ver In doc.Root.Elements("Version")
                 _versions.Add(New DBVersion(CInt(ver.Attribute("Nr").Value),
                                             String.Equals(CStr(ver.Attribute("AllTables")), "true", StringComparison.OrdinalIgnoreCase),
@@ -191,6 +203,11 @@ Namespace Global.Entity.DBShema
         Private Shared Function IsRelation(ByVal sql As XElement) As Boolean
             Return String.Equals(CStr(sql.Attribute("Relation")), "true", StringComparison.OrdinalIgnoreCase)
         End Function
+
+        ''' <summary>
+        ''' Name der Definition; unter ihm führt die Datenbank deren Versionen.
+        ''' </summary>
+        Public Property Name As String
 
         Public ReadOnly Property Versions As IList(Of DBVersion)
             Get
