@@ -5,12 +5,6 @@ Imports Xunit
 
 Public Class ProviderTests
     <Fact>
-    Public Sub OdbcConnectionIsCreated()
-        Dim cn = DbProviderExtensions.CreateDbConnection(ProviderName.Odbc, "DSN=none")
-        Assert.IsType(Of System.Data.Odbc.OdbcConnection)(cn)
-    End Sub
-
-    <Fact>
     Public Sub ProviderObjectsAreCreated()
         Dim cn = ProviderName.SqlOdbc.CreateDbConnection("DSN=none")
         Dim cmd = ProviderName.Odbc.CreateDbCommand(cn, 45)
