@@ -15,8 +15,9 @@ Public Class TaskTests
 
     Private Class CountingTask
         Inherits LongRunningTaskWithLog
-        Public Sub New(progress As IProgress(Of ProgressInfo), log As SimpleLogger)
-            MyBase.New(progress, log)
+        Public Sub New(progress As IProgress(Of ProgressInfo), log As SimpleLogger,
+                       Optional ct As Threading.CancellationToken = Nothing)
+            MyBase.New(progress, log, ct)
         End Sub
         Public Sub Run()
             SetProgress(ProgressTask.StartNewProgress, 4, Nothing)
@@ -45,5 +46,17 @@ Public Class TaskTests
         ' Without a cancellation token the cancel button stays disabled.
         Assert.True(reports.Items(2).CancelBtnIsDisabled)
         Assert.Equal("Tabelle tblA exportiert", reports.Items.Last().Message)
+    End Sub
+    <Fact>
+    Public Sub CancellingDisablesTheCancelButton()
+        Dim reports As New Reports()
+        Using cts As New Threading.CancellationTokenSource(), task As New CountingTask(reports, SimpleLogger.Log, cts.Token)
+            task.Run()
+            Assert.False(reports.Items.Last().CancelBtnIsDisabled)
+            cts.Cancel()
+            task.Run()
+            Assert.True(reports.Items.Last().CancelBtnIsDisabled)
+        End Using
+        SimpleLogger.DestroyInstance()
     End Sub
 End Class
