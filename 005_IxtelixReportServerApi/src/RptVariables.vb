@@ -41,6 +41,7 @@ Public Enum RptVariables
     BegQtr
     BegSem
     BegTrim
+    BusinessYearNr
     CompanyNr
     Debug
     EndActualWeek

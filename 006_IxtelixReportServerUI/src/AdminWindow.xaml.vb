@@ -40,6 +40,7 @@ Public Class AdminWindow
     Private Sub btnOk_Click(sender As Object, e As RoutedEventArgs)
         If txtPassword.Password = Password Then
             passwordEntered = True
+            ReportServerManager.AdminMode = True
             Me.Close()
         Else
             passwordEntered = False

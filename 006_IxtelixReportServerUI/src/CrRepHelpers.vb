@@ -146,17 +146,17 @@ Public Module CrRepHelpers
                     Dim value As Object = Nothing
                     Dim originalValue As Object
 
-                    If param.ParameterType.ParType = AtEnum.IxtelixParameterType.Variable Then
+                    If param.ParameterType.ParType = ParType.Variable Then
                         originalValue = report.Manager.Variables(param.ParameterType.AppVarName)
                     Else
                         ' Non-variable parameters get a fixed value per Crystal type so the report
                         ' opens without prompting for input.
                         Select Case param.ParCrType
-                            Case ParCrType.Int32_Number, ParCrType.Number
+                            Case ParameterValueKind.NumberParameter, ParameterValueKind.CurrencyParameter
                                 originalValue = Integer.MaxValue
-                            Case ParCrType.Date_DateTime, ParCrType.Datetime, ParCrType.DateTimeField
+                            Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter, ParameterValueKind.TimeParameter
                                 originalValue = #1/1/2222#
-                            Case ParCrType.Boolean
+                            Case ParameterValueKind.BooleanParameter
                                 originalValue = False
                             Case Else
                                 originalValue = "ATNOVALUE"
@@ -165,7 +165,7 @@ Public Module CrRepHelpers
 
                     ' Converts to the parameter's Crystal value type. If that fails, the
                     ' unconverted value is passed as it is.
-                    If Not ParameterExtensions.TryParseToParamType(Of Object)(CInt(crParam.ParameterValueType), originalValue, value) Then
+                    If Not Api.ParameterExtensions.TryParseToParamType(Of Object)(CInt(crParam.ParameterValueType), originalValue, value) Then
                         value = originalValue
                     End If
 

@@ -64,11 +64,11 @@ Module ReportExtensions
                                 parValueTemp = report.Manager.Variables.Item(param.ParameterType.AppVarName)
                             Case Else
                                 Select Case param.ParCrType
-                                    Case ParameterType.DseParType.PARTYPINT, ParameterType.DseParType.PARTYPIN
+                                    Case ParameterValueKind.NumberParameter, ParameterValueKind.CurrencyParameter
                                         parValueTemp = Integer.MaxValue
-                                    Case ParameterType.DseParType.PARTYPDATE, ParameterType.DseParType.PARTYPDTM, ParameterType.DseParType.PARTYPMON
+                                    Case ParameterValueKind.DateParameter, ParameterValueKind.DateTimeParameter, ParameterValueKind.TimeParameter
                                         parValueTemp = #1/1/2222#
-                                    Case ParameterType.DseParType.PARTYPBOOL
+                                    Case ParameterValueKind.BooleanParameter
                                         parValueTemp = False
                                     Case Else
                                         parValueTemp = "ATNOVALUE"
@@ -104,6 +104,7 @@ Module ReportExtensions
     ''' Parameter values come from paramControls, keyed by ParName. Errors are shown in a
     ''' message box rather than rethrown, so callers cannot tell that the report failed.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Sub DisplayReport(report As Report, paramControls As Dictionary(Of String, ParamControls), exportTo As UI.ExportTo, directPrint As Boolean)
         If report Is Nothing Then Throw New ArgumentNullException("report")
         If paramControls Is Nothing Then Throw New ArgumentNullException("paramControls")
@@ -313,6 +314,7 @@ Module ReportExtensions
     ''' Writes crReport to a file. CSV and Text go to the configured ExportPath without a
     ''' dialog; every other format asks for a file name first.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Friend Sub ExportTo(crReport As ReportDocument, report As Report, exportTo As UI.ExportTo, title As String, defaultExt As String, filter As String, Optional DocName As String = "")
 
         ' Check parameters

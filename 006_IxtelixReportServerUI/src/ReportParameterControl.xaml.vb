@@ -59,7 +59,7 @@ Friend Class ReportParameterControl
             IsEnabled = False
             currentCurser = Cursor
             Cursor = Cursors.Wait
-            Threading.Thread.Sleep(25)
+            System.Threading.Thread.Sleep(25)
             Dim cmdLine As String = ""
             If Not String.IsNullOrWhiteSpace(Report.ExternalCMDLine) Then
                 cmdLine = Report.ExternalCMDLine
@@ -176,7 +176,7 @@ Friend Class ReportParameterControl
             IsEnabled = False
             currentCurser = Cursor
             Cursor = Cursors.Wait
-            Threading.Thread.Sleep(25)
+            System.Threading.Thread.Sleep(25)
             ' Preview leaves the choice at ExportTo.None.
             Dim choice As ExportTo = ExportTo.None
             If optPdf.IsChecked.GetValueOrDefault() Then

@@ -67,10 +67,10 @@ Partial Class ReportVariableControl
         If dgParams.SelectedItem IsNot Nothing Then
             Dim param As Parameter = CType(dgParams.SelectedItem, Parameter)
             If param.ParameterType IsNot Nothing Then
-                If param.ParameterType.ParType = ReportParameterType.Select OrElse param.ParameterType.ParType = ReportParameterType.FieldSelect Then
+                If param.ParameterType.ParType = ParType.ManualComboBox OrElse param.ParameterType.ParType = ParType.ChkManualComboBox Then
                     ctrlManualCbo.Visibility = System.Windows.Visibility.Visible
                     paramDetails.Visibility = System.Windows.Visibility.Collapsed
-                ElseIf param.ParameterType.ParType = ReportParameterType.SqlSelect OrElse param.ParameterType.ParType = ReportParameterType.FieldSqlSelect Then
+                ElseIf param.ParameterType.ParType = ParType.TableComboBox OrElse param.ParameterType.ParType = ParType.ChkTableComboBox Then
                     ctrlManualCbo.Visibility = System.Windows.Visibility.Collapsed
                     paramDetails.Visibility = System.Windows.Visibility.Visible
                 Else
@@ -92,10 +92,10 @@ Partial Class ReportVariableControl
             Dim cbx = TryCast(sender, ComboBox)
             If cbx IsNot Nothing AndAlso cbx.SelectedItem IsNot Nothing Then
                 Select Case CType(cbx.SelectedItem, ParameterType).ParType
-                    Case ReportParameterType.Select, ReportParameterType.FieldSelect
+                    Case ParType.ManualComboBox, ParType.ChkManualComboBox
                         ctrlManualCbo.Visibility = System.Windows.Visibility.Visible
                         paramDetails.Visibility = System.Windows.Visibility.Collapsed
-                    Case ReportParameterType.SqlSelect, ReportParameterType.FieldSqlSelect
+                    Case ParType.TableComboBox, ParType.ChkTableComboBox
                         ctrlManualCbo.Visibility = System.Windows.Visibility.Collapsed
                         paramDetails.Visibility = System.Windows.Visibility.Visible
                     Case Else
@@ -154,7 +154,7 @@ Partial Class ReportVariableControl
             Try
                 UIHelper.SetWaitCursor()
                 UIHelper.GetWindow(Me).IsEnabled = False
-                Threading.Thread.Sleep(25)
+                System.Threading.Thread.Sleep(25)
                 Report.UpdateParameters()
             Finally
                 UIHelper.GetWindow(Me).IsEnabled = True

@@ -71,9 +71,9 @@ Public Class RptButtonsControl
 
         For Each rpt In rptWinBtns
 
-            Dim btn As New ImageButton With {.Text = SetBtnText(rpt)}
+            Dim btn As New ImageButton With {.Content = SetBtnText(rpt)}
             btn.SetResourceReference(FrameworkElement.StyleProperty, "AtImageButtonStyle")
-            btn.SetResourceReference(ImageButton.ImageSourceProperty, "DetailsSymbol")
+            btn.SetResourceReference(ImageButton.ImgPathProperty, "DetailsSymbol")
             btn.Tag = rpt
             AddHandler btn.Click, AddressOf Btn_Click
 

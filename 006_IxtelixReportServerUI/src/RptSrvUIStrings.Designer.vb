@@ -714,4 +714,249 @@ Public Class RptSrvUIStrings
             Return ResourceManager.GetString("WinTitleSelectLocationForExport", resourceCulture)
         End Get
     End Property
+    Public Shared ReadOnly Property AdminWinTitle() As String
+        Get
+            Return ResourceManager.GetString("AdminWinTitle", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewReport() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewReport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewReportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewReportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewRptWithoutFile() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewRptWithoutFile", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewRptWithoutFileToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewRptWithoutFileToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewExternalCall() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewExternalCall", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewExternalCallToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewExternalCallToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewGroup() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewGroup", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmNewGroupToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmNewGroupToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmDeleteGroup() As String
+        Get
+            Return ResourceManager.GetString("CtxmDeleteGroup", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmDeleteGroupToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmDeleteGroupToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmRename() As String
+        Get
+            Return ResourceManager.GetString("CtxmRename", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmRenameFolderToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmRenameFolderToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmRenameReportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmRenameReportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmPaste() As String
+        Get
+            Return ResourceManager.GetString("CtxmPaste", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmPasteGroupToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmPasteGroupToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmGrpExport() As String
+        Get
+            Return ResourceManager.GetString("CtxmGrpExport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmGrpExportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmGrpExportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmImport() As String
+        Get
+            Return ResourceManager.GetString("CtxmImport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmGrpImportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmGrpImportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property ctxmRptImportToolTip() As String
+        Get
+            Return ResourceManager.GetString("ctxmRptImportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmFavoritesAdd() As String
+        Get
+            Return ResourceManager.GetString("CtxmFavoritesAdd", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmFavoritesRemove() As String
+        Get
+            Return ResourceManager.GetString("CtxmFavoritesRemove", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmGrpFavoritesAddToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmGrpFavoritesAddToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmGrpFavoritesRemoveToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmGrpFavoritesRemoveToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmOpenReport() As String
+        Get
+            Return ResourceManager.GetString("CtxmOpenReport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmOpenReportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmOpenReportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmParametersShow() As String
+        Get
+            Return ResourceManager.GetString("CtxmParametersShow", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmParametersShowToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmParametersShowToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmCopy() As String
+        Get
+            Return ResourceManager.GetString("CtxmCopy", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmCopyToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmCopyToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmDeleteReport() As String
+        Get
+            Return ResourceManager.GetString("CtxmDeleteReport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmDeleteReportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmDeleteReportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmRptExport() As String
+        Get
+            Return ResourceManager.GetString("CtxmRptExport", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmRptExportToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmRptExportToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmProperties() As String
+        Get
+            Return ResourceManager.GetString("CtxmProperties", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property CtxmShowPropertiesToolTip() As String
+        Get
+            Return ResourceManager.GetString("CtxmShowPropertiesToolTip", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property AdminWinCode() As String
+        Get
+            Return ResourceManager.GetString("AdminWinCode", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property AdminWinBtnOk() As String
+        Get
+            Return ResourceManager.GetString("AdminWinBtnOk", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property AdminWinBtnCancel() As String
+        Get
+            Return ResourceManager.GetString("AdminWinBtnCancel", resourceCulture)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property EditVarWinBtnClose() As String
+        Get
+            Return ResourceManager.GetString("EditVarWinBtnClose", resourceCulture)
+        End Get
+    End Property
 End Class

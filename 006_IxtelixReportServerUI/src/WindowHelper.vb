@@ -1,6 +1,6 @@
 Imports System.Windows.Media.Imaging
 
-Module WindowHelper
+Public Module WindowHelper
 
     ''' <summary>
     ''' All windows share this; Nothing leaves each window's own icon in place.

@@ -123,6 +123,19 @@ Partial Public Class RptTreeViewControl
         dlg.Show()
     End Sub
 
+    Private Sub MnuTopParamTypes_Click(sender As Object, e As RoutedEventArgs)
+        Dim dlg As New RptParamTypesWindow With {.DataContext = ReportServerManager.ParameterTypes}
+        System.Windows.Forms.Integration.ElementHost.EnableModelessKeyboardInterop(dlg)
+        dlg.Show()
+    End Sub
+
+    Private Sub MnuTopVariables_Click(sender As Object, e As RoutedEventArgs)
+        ' Shows the current values of the @variables that reports read.
+        ReportServerManager.Variables.RefreshVariables()
+        Dim dlg As New EditVariablesWindow With {.DataContext = ReportServerManager.Variables}
+        dlg.ShowDialog()
+    End Sub
+
     Private Sub MnuTopAdminMode_Click(sender As Object, e As RoutedEventArgs)
         ' Modal, and shares this control's DataContext.
         Dim wnd = New AdminWindow With {.DataContext = DataContext}

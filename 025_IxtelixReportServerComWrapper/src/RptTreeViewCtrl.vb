@@ -147,16 +147,16 @@ Public Class RptTreeViewCtrl 'must be public to be exposed through COM
         If Not _repApp.Variables.Update(RptVariables.BusinessYearNr, number) Then
             isOk = False
         End If
-        If Not _repApp.Variables.Update(RptVariables.BusinessYearStartDate, startDate) Then
+        If Not _repApp.Variables.Update(RptVariables.BeginDateBY, startDate) Then
             isOk = False
         End If
-        If Not _repApp.Variables.Update(RptVariables.BusinessYearEndDate, endDate) Then
+        If Not _repApp.Variables.Update(RptVariables.EndDateBY, endDate) Then
             isOk = False
         End If
-        If Not _repApp.Variables.Update(RptVariables.CompanyYearStartDate, startDateCompany) Then
+        If Not _repApp.Variables.Update(RptVariables.BeginDateCompany, startDateCompany) Then
             isOk = False
         End If
-        If Not _repApp.Variables.Update(RptVariables.CompanyYearEndDate, endDateCompany) Then
+        If Not _repApp.Variables.Update(RptVariables.EndDateCompany, endDateCompany) Then
             isOk = False
         End If
 
