@@ -30,7 +30,7 @@ Public Class ExportProgressWindow2
   Private seg As Double = 0
   Private velocityThread As Int32 = 0
   Private velocityFile As Int32 = 0
-  Private dt As New Windows.Threading.DispatcherTimer()
+  Private dt As New System.Windows.Threading.DispatcherTimer()
   Private closeWin As Boolean = False
   Private closeWinFiles As Boolean = False
   Private matrixData As Common.DbDataReader
@@ -90,7 +90,7 @@ Public Class ExportProgressWindow2
 
   Private Function LongRunningMethodCopyDirectory(ByVal sourceDirectoryName As String, ByVal destinationDirectoryName As String) As Boolean
     Dim countFiles As Int32 = 0
-    Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32, String)(AddressOf SetStatusCopyDirectory), countFiles, sourceDirectoryName)
+    Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32, String)(AddressOf SetStatusCopyDirectory), countFiles, sourceDirectoryName)
     UtilsFile.CopyDirectories(sourceDirectoryName, destinationDirectoryName, False)
     Return True
   End Function
@@ -112,7 +112,7 @@ Public Class ExportProgressWindow2
     Dim countFiles As Int32 = 0
     For Each fileName In dirListFiles
       countFiles += 1
-      Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32, String)(AddressOf SetStatusCopyFile), countFiles, fileName)
+      Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32, String)(AddressOf SetStatusCopyFile), countFiles, fileName)
       UtilsFile.CopyFiles(fileName, destinationPath, rootSourcePath)
     Next
 
@@ -135,7 +135,7 @@ Public Class ExportProgressWindow2
   Private Function LongRunningMethodZip() As Boolean
     ' Invoke blocks the worker until the status is shown, so it appears before the long step
     ' starts.
-    Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32)(AddressOf SetStatusZip), 0)
+    Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Loaded, New Action(Of Int32)(AddressOf SetStatusZip), 0)
     FileExport.CleanupSrcDir(pathExport)
     FileExport.SaveFileToZip(pathExport, pathExportZip)
     Return True
@@ -157,7 +157,7 @@ Public Class ExportProgressWindow2
   End Function
 
   Private Function LongRunningMethodDeleteTempFiles(ByVal dir As String) As Boolean
-    Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Loaded, New Action(Of String)(AddressOf SetStatusDeleteTempFiles), dir)
+    Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Loaded, New Action(Of String)(AddressOf SetStatusDeleteTempFiles), dir)
     UtilsFile.DeleteDirectoryForce(dir, False)
     Return True
   End Function
@@ -262,7 +262,7 @@ Public Class ExportProgressWindow2
       ' velocityThread and velocityFile are Mod divisors, so SetVelocity must run before this loop
       ' and neither may ever be zero.
       If countBinaryFiles Mod velocityThread = 0 Then
-        Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExport), count, countAll)
+        Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExport), count, countAll)
       End If
 
       If countBinaryFiles Mod velocityFile = 0 Then
@@ -316,7 +316,7 @@ Public Class ExportProgressWindow2
         Next
         ' The max here is the table's row count read in LongRunningMethodExport, so this must stay
         ' called after maxDataForTable is set.
-        Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExportBinaryData), countBinaryFiles, maxDataForTable)
+        Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExportBinaryData), countBinaryFiles, maxDataForTable)
         If closeWin Then
           Exit Sub
         End If
@@ -343,7 +343,7 @@ Public Class ExportProgressWindow2
           Catch ex As Exception
           End Try
         Next
-        Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExportBinaryData), countBinaryFiles, maxDataForTable)
+        Me.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Send, New Action(Of Integer, Integer)(AddressOf SetStatusExportBinaryData), countBinaryFiles, maxDataForTable)
         If closeWin Then
           Exit Sub
         End If
