@@ -4,7 +4,8 @@ namespace System.Text
     /// Reversible text encoding of the encrypted columns and dump lines (the callers' Encode and
     /// Decode of Ixtelix.Coding). The text's UTF-8 bytes are combined (XOR) with the key's bytes
     /// and written as Base64 together with the key, so Decode needs no key: every stored value
-    /// reads back through the keyless Decode, as the callers do.
+    /// reads back through the keyless Decode, as the callers do. An encoded text starts with "#":
+    /// the dump reader knows an encoded dump by its first line starting so.
     /// </summary>
     public static class Crypting
     {
@@ -30,7 +31,7 @@ namespace System.Text
             {
                 result[1 + keyBytes.Length + i] = (byte)(data[i] ^ keyBytes[i % keyBytes.Length]);
             }
-            return Convert.ToBase64String(result);
+            return "#" + Convert.ToBase64String(result);
         }
 
         /// <summary>
@@ -39,7 +40,7 @@ namespace System.Text
         public static string Decode(string value)
         {
             if (value == null) return null;
-            byte[] raw = Convert.FromBase64String(value);
+            byte[] raw = Convert.FromBase64String(value.StartsWith("#", StringComparison.Ordinal) ? value.Substring(1) : value);
             int keyLength = raw.Length > 0 ? raw[0] : 0;
             if (keyLength == 0 || raw.Length < 1 + keyLength) throw new FormatException("Der Wert ist nicht codiert.");
 

@@ -180,6 +180,13 @@ Public Class DBExpImpTests
         SaveFiles.AddTextToFileDMP(dir, line)
         Assert.True(ReadFiles.VerifyIsCrypted(dir, False, True))
         Assert.Equal("V|1|a|", DecryptData.DecryptLine(New EncryptData().Encrypt("V|1|a|", True)))
+        ' A whole encoded dump is known by its first line and read back.
+        Dim args As Export = NewExportArgs()
+        Dim written As DumpHeader = args.CreateDumpHeader()
+        written.DBAppVersion = "10.11"
+        File.WriteAllLines(Path.Combine(dir, "data_dmp.txt"), {line, New EncryptData().Encrypt(
+            New ReadDatabaseName().ConvertDatabaseNameToMigrationFormat(written, args), True)})
+        Assert.True(New DumpHeader().ReadDumpHeader(Path.Combine(dir, "data_dmp.txt")))
     End Sub
 
     <Fact>
