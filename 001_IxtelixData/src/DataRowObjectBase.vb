@@ -413,8 +413,18 @@ Public MustInherit Class DataRowObject
 
     ''' <summary>
     ''' Gleicht abhängige Daten an, wenn die Liste speichert, verwirft oder löscht. False bricht ab.
+    ''' Die verbundenen Listen mit Änderungen werden gespeichert bzw. verworfen (die Liste setzt
+    ''' danach ihre Änderungs-Kennzeichen zurück); ihre Zeilen löscht DeleteReferenceData.
     ''' </summary>
     Protected Overridable Function UpdateReferenceData(ByVal action As UpdateAction, ByVal raiseChangeEvents As Boolean) As Boolean
+        If _refObjs Is Nothing OrElse action = UpdateAction.Delete Then Return True
+        For Each lst In _refObjs.RefObjList.Values.OfType(Of IDataTableObject)().Where(Function(itm) itm.HasChanges).ToList()
+            If action = UpdateAction.Save Then
+                If Not lst.Save() Then Return False
+            Else
+                lst.Cancel()
+            End If
+        Next
         Return True
     End Function
 #End Region

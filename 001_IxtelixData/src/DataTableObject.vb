@@ -1467,6 +1467,9 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
       rowList = DataTable.Rows
       For Each row As DataRow In rowList
+        ' A row whose item waits in _deletedItems stays in the table until Save deletes it; it is
+        ' not brought back into the list (Refresh with pending deletes).
+        If _deletedItems.Any(Function(itm) itm.DataRow Is row) Then Continue For
         'call DataRowObject
         nwItem = Activator.CreateInstance(Of T)
 

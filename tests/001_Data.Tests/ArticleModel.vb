@@ -71,6 +71,11 @@ Public Class Articles
         MyBase.New(manager, Nothing, Nothing, Nothing, False, False)
     End Sub
 
+    ' Other dbArgs give the list a working table of its own.
+    Public Sub New(manager As ArticleManager, dbArgs As Object())
+        MyBase.New(manager, dbArgs, Nothing, Nothing, False, False)
+    End Sub
+
     Protected Overrides ReadOnly Property DataSet As BaseDataSet
         Get
             Return TestDataSet.Instance
@@ -113,6 +118,16 @@ Public Class Article
         Set(value As Double)
             SetRowValue("Price", value)
         End Set
+    End Property
+
+    ''' <summary>
+    ''' A second list of the table, kept as a related list the way 005 Report keeps its children.
+    ''' </summary>
+    Public ReadOnly Property Related As Articles
+        Get
+            If GetRelObject(Of Articles)(NameOf(Related)) Is Nothing Then SetRelObject(NameOf(Related), New Articles(Manager, {Id}))
+            Return GetRelObject(Of Articles)(NameOf(Related))
+        End Get
     End Property
 
     Protected Overrides Function Validating() As Boolean

@@ -59,6 +59,9 @@ Public Class DataTests
 
         list(0).Name = "Apfelmus"
         list.Remove(list(1))
+        ' A refresh before the save does not bring the removed row back (026 ImportReport).
+        list.Refresh()
+        Assert.Equal({"Apfelmus", "Kirsche"}, list.Select(Function(a) a.Name).ToArray())
         Dim added = list.AddNew()
         added.Name = "Dattel"
         Assert.True(list.HasChanges)
@@ -121,6 +124,20 @@ Public Class DataTests
         Assert.True(list.Save())
         Assert.Equal({"before", "before", "after:True"}, events.ToArray())
         Assert.Equal({"Birne", "Kirsche"}, DbNames())
+    End Sub
+
+    <Fact>
+    Public Sub SavingOrCancellingAListDoesTheSameToItsRowsRelatedLists()
+        Dim list = NewManager("Apfel", "Birne").Articles
+        list(0).Related(1).Name = "Kirsche"
+        Assert.True(list.Save())
+        Assert.Equal({"Apfel", "Kirsche"}, DbNames())
+
+        ' Saving refreshed the list, so its first item is a new one.
+        Dim related = list(0).Related
+        related(0).Name = "Quitte"
+        list.Cancel()
+        Assert.Equal("Apfel", related(0).Name)
     End Sub
 
     <Fact>
