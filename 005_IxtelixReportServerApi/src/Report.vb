@@ -1294,6 +1294,40 @@ Public Class Report
         End Get
     End Property
 
+    ''' <summary>
+    ''' The image of the report in the tree (006 ReportTreesControl), a pack URI into the UI assembly.
+    ''' </summary>
+    Public ReadOnly Property ImgPath As String
+        Get
+            Return "pack://application:,,,/Ixtelix.ReportServer.UI;component/Resources/Images/Report.png"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True if the report has parameters; the tree shows its definition menu entry only then.
+    ''' </summary>
+    Public ReadOnly Property HasParameterDefinition As Boolean
+        Get
+            Return Parameters.Count > 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Text and tooltip of the tree's favourite menu entry, which removes a favourite and adds
+    ''' any other report.
+    ''' </summary>
+    Public ReadOnly Property FavoriteText As String
+        Get
+            Return If(IsFavorite, RptSrvApiStrings.FavoriteRemove, RptSrvApiStrings.FavoriteAdd)
+        End Get
+    End Property
+
+    Public ReadOnly Property FavoriteTooltip As String
+        Get
+            Return If(IsFavorite, RptSrvApiStrings.FavoriteRemoveToolTip, RptSrvApiStrings.FavoriteAddToolTip)
+        End Get
+    End Property
+
     Private _oldBtnNr As Integer
     Private _oldWindowId As String
 
@@ -1454,6 +1488,8 @@ Public Class Report
             ' The tree node is told so it can update its favourite display. Reports without a
             ' node are skipped.
             Case NameOf(IsFavorite)
+                MyBase.OnPropertyChanged(NameOf(FavoriteText))
+                MyBase.OnPropertyChanged(NameOf(FavoriteTooltip))
                 Dim n As ReportTree = ReportTree
                 If n Is Nothing Then Return
                 n.UpdateFavoriteProps()

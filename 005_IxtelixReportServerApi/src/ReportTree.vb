@@ -457,6 +457,15 @@ Public Class ReportTree
     End Property
 
     ''' <summary>
+    ''' The image of the group in the tree (006 ReportTreesControl), a pack URI into the UI assembly.
+    ''' </summary>
+    Public ReadOnly Property ImgPath As String
+        Get
+            Return "pack://application:,,,/Ixtelix.ReportServer.UI;component/Resources/Images/Group.png"
+        End Get
+    End Property
+
+    ''' <summary>
     ''' True if any child group or any report below this node is a favorite. Child groups are
     ''' checked through their own IsFavorite, so the check walks the whole subtree and loads each
     ''' level's Nodes.

@@ -257,4 +257,40 @@ Public Class RptSrvApiStrings
             Return ResourceManager.GetString("MsgTxtNotCorrectlyImportFile", resourceCulture)
         End Get
     End Property
+
+    '''<summary>
+    '''  Looks up a localized string similar to Zu Favoriten hinzufügen.
+    '''</summary>
+    Public Shared ReadOnly Property FavoriteAdd() As String
+        Get
+            Return ResourceManager.GetString("FavoriteAdd", resourceCulture)
+        End Get
+    End Property
+
+    '''<summary>
+    '''  Looks up a localized string similar to Fügt den Bericht zu den Favoriten hinzu.
+    '''</summary>
+    Public Shared ReadOnly Property FavoriteAddToolTip() As String
+        Get
+            Return ResourceManager.GetString("FavoriteAddToolTip", resourceCulture)
+        End Get
+    End Property
+
+    '''<summary>
+    '''  Looks up a localized string similar to Aus Favoriten entfernen.
+    '''</summary>
+    Public Shared ReadOnly Property FavoriteRemove() As String
+        Get
+            Return ResourceManager.GetString("FavoriteRemove", resourceCulture)
+        End Get
+    End Property
+
+    '''<summary>
+    '''  Looks up a localized string similar to Entfernt den Bericht aus den Favoriten.
+    '''</summary>
+    Public Shared ReadOnly Property FavoriteRemoveToolTip() As String
+        Get
+            Return ResourceManager.GetString("FavoriteRemoveToolTip", resourceCulture)
+        End Get
+    End Property
 End Class

@@ -89,6 +89,7 @@ Public Class CatalogueTests
         Dim report = DirectCast(folder.Nodes.Single(), Report)
         Assert.Equal("Umsatz", report.DisplayName)
         Assert.True(report.IsFavorite)
+        Assert.True(report.HasParameterDefinition)
         Assert.Equal("fl_p_Company", report.Parameters.Single().ParName)
         Assert.Equal("@CompanyNr", report.Parameters.Single().ParameterType.AppVarName)
         Assert.Equal("Datum", report.ReportSorts.Single().FieldName)
@@ -168,8 +169,11 @@ Public Class CatalogueTests
         report.DisplayName = "Lager"
         report.Save(False)
 
+        Assert.False(report.HasParameterDefinition)
+        Assert.Equal("Zu Favoriten hinzufügen", report.FavoriteText)
         report.AddToFavorite()
         Assert.True(report.IsFavorite)
+        Assert.Equal("Aus Favoriten entfernen", report.FavoriteText)
         Assert.Equal("tester", CStr(Scalar("SELECT [UserLogin] FROM [tblASFavorites] WHERE [ReportKey] = ?", report.Key.ToString())))
         report.AddToFavorite()
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM [tblASFavorites] WHERE [ReportKey] = ?", report.Key.ToString())))
