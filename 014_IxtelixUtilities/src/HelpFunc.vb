@@ -355,7 +355,7 @@ Public NotInheritable Class HelpFunc
         Get
             ' First try to get the path via the network deployment.
             Try
-                If IsNetworkDeployed() Then
+                If Ixtelix.Core.HelperFunctions.IsNetworkDeployed() Then
                     Dim networkDataPath As String = TryCast(AppDomain.CurrentDomain.GetData("DataDirectory"), String)
                     If networkDataPath IsNot Nothing Then
                         Return networkDataPath
@@ -372,15 +372,6 @@ Public NotInheritable Class HelpFunc
             Return GetDataPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))
         End Get
     End Property
-
-    ''' <summary>
-    ''' Kept apart so that a missing ClickOnce (System.Deployment, e.g. under Mono) fails inside the
-    ''' Try of LocalUserAppDataPath.
-    ''' </summary>
-    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-    Private Shared Function IsNetworkDeployed() As Boolean
-        Return ApplicationDeployment.IsNetworkDeployed
-    End Function
 
     Private Shared Function GetDataPath(ByVal basePath As String) As String
         Dim pathFormat As String = "{0}\{1}\{2}"

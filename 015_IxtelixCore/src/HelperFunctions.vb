@@ -103,10 +103,10 @@ Public Module HelperFunctions
     End Property
     ''' <summary>
     ''' Kept apart so that a missing ClickOnce (System.Deployment, e.g. under Mono) fails inside the
-    ''' Try of LocalUserAppDataPath.
+    ''' caller's Try (LocalUserAppDataPath here and in Ixtelix.Utilities.HelpFunc).
     ''' </summary>
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-    Private Function IsNetworkDeployed() As Boolean
+    Public Function IsNetworkDeployed() As Boolean
         Return ApplicationDeployment.IsNetworkDeployed
     End Function
     Private Function GetDataPath(basePath As String) As String
