@@ -686,6 +686,16 @@ Public Module DatabaseInfoExtensions
                     Using rdr As DbDataReader = cmd.ExecuteReader()
                         result.Load(rdr)
                     End Using
+                ElseIf collectionName = "DataTypes" Then
+                    ' The SQL Server names DataTypeConversion maps, with the ODBC type SQL Server's driver reports for each.
+                    result.Columns.Add("TypeName")
+                    result.Columns.Add("ProviderDbType", GetType(Integer))
+                    result.Columns.Add("DataType")
+                    For Each item In {AtDataType.VarChar, AtDataType.Int, AtDataType.Single, AtDataType.DateTime, AtDataType.SmallDateTime, AtDataType.Image, AtDataType.Guid, AtDataType.Boolean, AtDataType.Double, AtDataType.Decimal}.Zip(
+                        {Odbc.OdbcType.VarChar, Odbc.OdbcType.Int, Odbc.OdbcType.Real, Odbc.OdbcType.DateTime, Odbc.OdbcType.Date, Odbc.OdbcType.VarBinary, Odbc.OdbcType.UniqueIdentifier, Odbc.OdbcType.Bit, Odbc.OdbcType.Double, Odbc.OdbcType.Decimal},
+                        Function(atType, odbcType) New With {atType, odbcType})
+                        result.Rows.Add(DataTypeConversion.GetSqlDataType(item.atType, DBAppType.MSSql), CInt(item.odbcType), DataTypeConversion.GetDotNetType(item.atType).FullName)
+                    Next
                 Else
                     Return Nothing
                 End If

@@ -604,7 +604,7 @@ Public Class NewExportProgressViewModel
     ''' </summary>
     Async Sub InitComponent(ByVal tableList As TableInfoCollection, ByVal path As String)
         Title = $"{GlobalStrings.Export} [{Arguments.DbName}]"
-        UIHelper.SetWaitCursor()
+        If Utils.HasWpf Then UIHelper.SetWaitCursor()
 
         Dim listString As String = Utils.ConvertListToString(Utils.ConvertTableInfoToListString(tableList), ", ")
 
@@ -613,7 +613,7 @@ Public Class NewExportProgressViewModel
         Utils.Log.Info("Export")
         Utils.Log.Info("Table List: " + listString)
         Utils.Log.Info("Path Export: " + path)
-        ProcessWorking.SetProcessWorkingSetSize(ProcessWorking.GetCurrentProcess(), -1, -1)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then ProcessWorking.SetProcessWorkingSetSize(ProcessWorking.GetCurrentProcess(), -1, -1)
         Try
             ' Shows the information the table to export
             If tableList.Count = 0 Then
@@ -663,7 +663,7 @@ Public Class NewExportProgressViewModel
             SingletonPattern.RebootInstance()
             closeWin = True
             OnChangeStateRequested("Close")
-            UIHelper.RemoveWaitCursor()
+            If Utils.HasWpf Then UIHelper.RemoveWaitCursor()
         End Try
     End Sub
 

@@ -1116,7 +1116,7 @@ Public Class NewImportProgressViewModel
 
             Title = $"{GlobalStrings.Import} [{Arguments.DbName}]"
 
-            UIHelper.SetWaitCursor()
+            If Utils.HasWpf Then UIHelper.SetWaitCursor()
 
             'CAPTURO LOS PARAMETROS DEFINIDOS EN EL FORMULARIO Y CREO EL NOMBRE DEL ARCHIVO
             SetVelocity()
@@ -1209,7 +1209,7 @@ Public Class NewImportProgressViewModel
             CloseWin = True
             ArgumentsExtension.CloseLibrary = True
             OnChangeStateRequested("Close")
-            UIHelper.RemoveWaitCursor()
+            If Utils.HasWpf Then UIHelper.RemoveWaitCursor()
         End Try
     End Sub
 #End Region

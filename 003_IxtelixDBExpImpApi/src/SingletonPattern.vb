@@ -425,7 +425,7 @@ Friend Class SingletonPattern
                     command.Parameters(var).Value = New Guid(value.ToString)
                 Case Odbc.OdbcType.VarChar
                     command.Parameters(var).Value = value
-                Case Odbc.OdbcType.DateTime
+                Case Odbc.OdbcType.DateTime, Odbc.OdbcType.Date
                     command.Parameters(var).Value = ConvertStringToDateTime(value)
                 Case Else
                     command.Parameters(var).Value = value
@@ -494,7 +494,7 @@ Friend Class SingletonPattern
                             ' become "?". For example, "AB" gives {65, 66}.
                             value = New ASCIIEncoding().GetBytes(value.ToString)
                             param_res.Parameters(name).Value = value
-                        Case Odbc.OdbcType.DateTime
+                        Case Odbc.OdbcType.DateTime, Odbc.OdbcType.Date
                             param_res.Parameters(name).Value = ConvertStringToDateTime(value)
                         Case Else
                             param_res.Parameters(name).Value = value
@@ -576,7 +576,7 @@ Friend Class SingletonPattern
                         Case Odbc.OdbcType.VarBinary
                             value = New ASCIIEncoding().GetBytes(value.ToString)
                             currentCommand.Parameters.Add(paramContext, paramTypes(x)).Value = value
-                        Case Odbc.OdbcType.DateTime
+                        Case Odbc.OdbcType.DateTime, Odbc.OdbcType.Date
                             currentCommand.Parameters.Add(paramContext, paramTypes(x)).Value = ConvertStringToDateTime(value)
                         Case Else
                             currentCommand.Parameters.Add(paramContext, paramTypes(x)).Value = value

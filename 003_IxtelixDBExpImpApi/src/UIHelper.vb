@@ -2,7 +2,8 @@ Imports System.Windows.Input
 
 Module UIHelper
 
-    Private origCursor As Cursor
+    ' A Cursor, kept as Object so that the module loads where WPF is missing (Mono).
+    Private origCursor As Object
     Private waitCursorActive As Boolean
 
     Public Sub SetWaitCursor()

@@ -14,6 +14,12 @@ Friend Class Utils
 
     Private Shared _Log As SimpleLogger
 
+    ''' <summary>
+    ''' True where WPF is installed (Windows). Under Mono it is not: there the export and import run
+    ''' without the wait cursor.
+    ''' </summary>
+    Friend Shared ReadOnly HasWpf As Boolean = Type.GetType("System.Windows.Input.Mouse, PresentationCore, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35") IsNot Nothing
+
 #End Region
 
 #Region "Init..."

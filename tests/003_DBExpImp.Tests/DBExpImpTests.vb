@@ -71,9 +71,14 @@ Public Class DBExpImpTests
     Private Shared ReadOnly OdbcConnectionString As String = Environment.GetEnvironmentVariable("IXTELIX_TEST_ODBC")
 
     Private Shared Function Sql(ParamArray statements As String()) As Object
+        Return SqlIn("ixtest", statements)
+    End Function
+
+    Private Shared Function SqlIn(database As String, ParamArray statements As String()) As Object
         Dim result As Object = Nothing
         Using cn As New OdbcConnection(OdbcConnectionString)
             cn.Open()
+            cn.ChangeDatabase(database)
             For Each stmt As String In statements
                 Using cmd As New OdbcCommand(stmt, cn)
                     result = cmd.ExecuteScalar()
@@ -87,6 +92,8 @@ Public Class DBExpImpTests
     Public Sub CommandLine_PrintsHelpVersionLogo_AndRefusesWhatIsMissing()
         Dim out As String = Nothing
         Assert.Equal(0, RunTool(out, "-?"))
+        Assert.Contains("Usage:", out)
+        Assert.Equal(0, RunTool(out, "-h", "-silent:yes"))
         Assert.Contains("Usage:", out)
         Assert.Equal(0, RunTool(out, "-version", "-silent:yes"))
         Assert.Contains("DBExpImp Command Line Tool" & vbCrLf & "[Version ", out)
@@ -189,36 +196,50 @@ Public Class DBExpImpTests
         Assert.True(New DumpHeader().ReadDumpHeader(Path.Combine(dir, "data_dmp.txt")))
     End Sub
 
-    <Fact>
-    Public Sub ExportFromMariaDb_RunsUpToTheProgressWindow()
-        Sql("DROP TABLE IF EXISTS tblDbxExp", "CREATE TABLE tblDbxExp (TheKey INT PRIMARY KEY, mndnbr INT NOT NULL, Name VARCHAR(50) NULL)",
-            "INSERT INTO tblDbxExp VALUES (1, 3, 'a'), (2, 3, NULL), (3, 4, 'c')")
+    ''' <summary>
+    ''' Makes the checks that Export.Start and Import.Start(silent) make, then runs the view model
+    ''' that their progress window starts when loaded, and waits until it asks the window to close.
+    ''' </summary>
+    Private Shared Function RunEngine(args As Arguments) As Boolean
         Dim cs As New DbConnectionStringBuilder With {.ConnectionString = OdbcConnectionString}
-        Dim args As New Export With {.Flavour = FlavourType.Columna, .DbType = DataBaseType.MSSqlServer, .Conn = ConnType.ODBC,
-            .Odbc = CStr(cs("DSN")), .Login = CStr(cs("UID")), .Pw = CStr(cs("PWD")), .MndNbr = 3, .Silent = True,
-            .ImpexName = Path.Combine(NewDir(), "exp")}
-        args.TblNamesList.Add(New TableInfo("tblDbxExp"))
-        Try
-            ' Validation, connection and table checks run; the progress window is WPF, which Mono lacks.
-            Assert.ThrowsAny(Of IOException)(Function() args.Start())
-            Dim table As TableInfo = args.TblNamesList.Single()
-            Assert.Equal("[mndnbr] = 3", table.Where)
-            Assert.Equal("ixtest", args.DbName)
-            Assert.EndsWith("exp.zip", args.ImpexName)
-            Assert.Equal(0, args.DumpHeader.OptionCode)
-            ' The statements the export then runs on the open connection:
-            Assert.Equal(2, ReadInformationSchema.GetCountRowsOfTableInfo(table))
-            Assert.Equal("F|TheKey|mndnbr|Name|", New Context With {.DoAlgorithm = New ReadColumnNameOfTableStrategy}.ConvertToMigrationFormat("tblDbxExp"))
-            Assert.Equal("X|2|2|1,50|", New Context With {.DoAlgorithm = New ReadDataTypeOfTableStrategy}.ConvertToMigrationFormat("tblDbxExp"))
-            Using reader As DbDataReader = ReadDataOfTable.GetDataOfTableToDbDataReader(table)
-                Assert.True(reader.Read() AndAlso reader.Read() AndAlso Not reader.Read())
-            End Using
-            ' The dump header takes the server version from SERVERPROPERTY, which MariaDB lacks.
-            Assert.Throws(Of InvalidOperationException)(Function() ReadInformationSchema.GetVersionDatabase())
-        Finally
-            SingletonPattern.GetInstance().Rollback()
-            SingletonPattern.RebootInstance()
-        End Try
+        args.Conn = ConnType.ODBC : args.DbType = DataBaseType.MSSqlServer : args.Login = CStr(cs("UID")) : args.Pw = CStr(cs("PWD"))
+        args.Flavour = FlavourType.Vastum : args.MndNbr = 3 : args.Silent = True
+        args.TblNamesList.Add(New TableInfo("tblDbx"))
+        Assert.True(GlobalValidations.Validate(args, False, False))
+        ArgumentsExtension.SkipDialaog = True
+        Dim closed As New Threading.ManualResetEventSlim()
+        If TypeOf args Is Import Then
+            Dim importModel As New NewImportProgressViewModel(args)
+            AddHandler importModel.ChangeStateRequested, Sub(action) If action = "Close" Then closed.Set()
+            importModel.Start()
+            Assert.True(closed.Wait(60000))
+            Return importModel.IsSuccessfully
+        End If
+        Dim exportModel As New NewExportProgressViewModel(args)
+        AddHandler exportModel.ChangeStateRequested, Sub(action) If action = "Close" Then closed.Set()
+        exportModel.Start()
+        Assert.True(closed.Wait(60000))
+        Return exportModel.IsSuccessfully
+    End Function
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ExportAndImport_PutTheClientsRowsIntoAnotherDatabase(crypted As Boolean)
+        Dim create As String = "CREATE TABLE tblDbx (TheKey INT PRIMARY KEY, companynr INT NOT NULL, Name VARCHAR(50) NULL, Born DATE NULL, " &
+                               "Changed DATETIME NULL, Amount DECIMAL(10,2) NULL, Active BIT NOT NULL, Photo VARBINARY(100) NULL)"
+        Dim rows As String = "SELECT GROUP_CONCAT(CONCAT_WS('/', TheKey, companynr, IFNULL(Name, '-'), IFNULL(Born, '-'), IFNULL(Changed, '-'), " &
+                             "IFNULL(Amount, '-'), Active, IFNULL(HEX(Photo), '-')) ORDER BY TheKey SEPARATOR ';') FROM tblDbx WHERE companynr = 3"
+        ' SERVERPROPERTY stands in for SQL Server's built-in, which the dump header asks for the server version.
+        SqlIn("ixtest", "DROP FUNCTION IF EXISTS SERVERPROPERTY", "CREATE FUNCTION SERVERPROPERTY(name VARCHAR(128)) RETURNS VARCHAR(128) RETURN VERSION()",
+              "DROP TABLE IF EXISTS tblDbx", create, "INSERT INTO tblDbx VALUES (1, 3, CONCAT('a|b ""q""', CHAR(10), 'c'), '2024-02-29', " &
+              "'2024-02-29 13:45:10', 1234.5, 1, 0x00FF7C0A), (2, 3, NULL, NULL, NULL, NULL, 0, NULL), (3, 4, 'other', NULL, NULL, 1, 1, NULL)")
+        SqlIn("ixtest_imp", "DROP TABLE IF EXISTS tblDbx", create)
+        Dim zip As String = Path.Combine(NewDir(), "db1.zip")
+        Assert.True(RunEngine(New Export With {.Odbc = "ixtest", .ImpexName = zip, .Crypted = crypted}))
+        Assert.True(RunEngine(New Import With {.Odbc = "ixtest_imp", .ImpexName = zip, .Crypted = crypted, .LoadType = LoadType.Overwrite}))
+        Assert.Equal(SqlIn("ixtest", rows), SqlIn("ixtest_imp", rows))
+        Assert.Equal(2L, Convert.ToInt64(SqlIn("ixtest_imp", "SELECT COUNT(*) FROM tblDbx")))
     End Sub
 
     <Fact>
