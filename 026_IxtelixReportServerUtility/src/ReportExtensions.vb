@@ -205,7 +205,7 @@ Friend Module ReportExtensions
                 ' Sort order follows the parameter order in the file on every import. This
                 ' overwrites any order set in the catalog.
                 parameter.ParSort = sortNr
-                parameter.ParMandatory = crParameter.IsOptionalPrompt
+                parameter.ParMandatory = Not crParameter.IsOptionalPrompt
                 ' Stores the numeric value of the ParameterValueKind enum.
                 parameter.ParCrType = CType(crParameter.ParameterValueType, Integer)
                 parameter.EndEdit()

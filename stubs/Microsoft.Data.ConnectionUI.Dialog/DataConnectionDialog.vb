@@ -1,7 +1,8 @@
 ' A stand-in for Microsoft.Data.ConnectionUI.Dialog (the "Data Connection" dialog of Visual
 ' Studio), which is not to be had here. It holds only what 010's UIHelper uses: the SQL Server
-' and ODBC data sources with their providers, and a plain dialog in which the connection string
-' is typed. Names follow the original, since callers store them.
+' and ODBC data sources with their providers, and a plain dialog in which the data source and
+' its provider are chosen and the connection string is typed. Names follow the original, since
+' callers store them.
 Imports System.Windows.Forms
 
 Namespace Microsoft.Data.ConnectionUI
@@ -54,24 +55,27 @@ Namespace Microsoft.Data.ConnectionUI
     End Class
 
     ''' <summary>
-    ''' Shows the chosen data source and provider and lets the user type the connection string.
+    ''' Lets the user choose the data source and its provider and type the connection string.
     ''' </summary>
     Public Class DataConnectionDialog
         Inherits Form
 
-        Private ReadOnly lblSource As New Label With {.Dock = DockStyle.Top, .AutoSize = True, .Padding = New Padding(4)}
+        Private ReadOnly cboSource As New ComboBox With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
+        Private ReadOnly cboProvider As New ComboBox With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
         Private ReadOnly txtConnectionString As New TextBox With {.Dock = DockStyle.Top}
 
         Public Sub New()
             Text = "Verbindung hinzufügen"
             Width = 600
-            Height = 150
+            Height = 170
             StartPosition = FormStartPosition.CenterParent
             Dim btnOk As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
             Dim btnCancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel}
             Dim pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .AutoSize = True}
             pnlButtons.Controls.AddRange({btnCancel, btnOk})
-            Controls.AddRange({txtConnectionString, lblSource, pnlButtons})
+            Controls.AddRange({txtConnectionString, cboProvider, cboSource, pnlButtons})
+            AddHandler cboSource.SelectedIndexChanged, AddressOf CboSource_SelectedIndexChanged
+            AddHandler cboProvider.SelectedIndexChanged, Sub() SelectedDataProvider = CType(cboProvider.SelectedItem, DataProvider)
             AcceptButton = btnOk
             CancelButton = btnCancel
         End Sub
@@ -94,8 +98,21 @@ Namespace Microsoft.Data.ConnectionUI
         End Function
 
         Protected Overrides Sub OnShown(e As EventArgs)
-            lblSource.Text = String.Format("Datenquelle: {0}    Anbieter: {1}", SelectedDataSource, SelectedDataProvider)
+            cboSource.Items.AddRange(DataSources.ToArray())
+            If SelectedDataSource IsNot Nothing Then cboSource.SelectedItem = SelectedDataSource
             MyBase.OnShown(e)
+        End Sub
+
+        ''' <summary>
+        ''' Offers the chosen source's providers and keeps the selected provider where the source has
+        ''' it, else takes the source's default provider.
+        ''' </summary>
+        Private Sub CboSource_SelectedIndexChanged(sender As Object, e As EventArgs)
+            Dim provider = SelectedDataProvider
+            SelectedDataSource = CType(cboSource.SelectedItem, DataSource)
+            cboProvider.Items.Clear()
+            cboProvider.Items.AddRange(SelectedDataSource.Providers.ToArray())
+            cboProvider.SelectedItem = If(SelectedDataSource.Providers.Contains(provider), provider, SelectedDataSource.DefaultProvider)
         End Sub
     End Class
 

@@ -66,7 +66,7 @@ Public Class ImportTests
         Assert.Equal({"tblBelege", "tblKunden"}, report.Tables.Select(Function(t) t.TableName).OrderBy(Function(n) n).ToArray())
         Assert.Equal({"fl_t_Titel:Umsatz ""2024"":1", "fl_t_Fuss:Ende:2"},
                      report.TextVars.OrderBy(Function(t) t.VarSort).Select(Function(t) t.VarName & ":" & t.DisplayText & ":" & t.VarSort).ToArray())
-        Assert.Equal({"fl_p_Jahr:Jahr:True:0:1", "fl_p_Datum:Stichtag:False:3:2"},
+        Assert.Equal({"fl_p_Jahr:Jahr:False:0:1", "fl_p_Datum:Stichtag:True:3:2"},
                      report.Parameters.OrderBy(Function(p) p.ParSort).Select(Function(p) String.Join(":", p.ParName, p.DisplayName, p.ParMandatory, p.ParCrType, p.ParSort)).ToArray())
     End Sub
 
