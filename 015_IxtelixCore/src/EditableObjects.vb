@@ -48,7 +48,9 @@ Public MustInherit Class EditableObjects(Of T As EditableObject)
     Public Sub ApplySort()
         Dim parts = _sortString.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
         If parts.Length <= 1 Then
-            MyBase.Sort = If(parts.Length = 0, Nothing, parts(0).Trim().Replace("[", "").Replace("]", ""))
+            Dim words = If(parts.Length = 0, New String() {}, parts(0).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+            MyBase.Sort = If(words.Length = 0, Nothing, words(0).Replace("[", "").Replace("]", ""))
+            If words.Length > 1 Then Direction = If(words(words.Length - 1).Equals("DESC", StringComparison.OrdinalIgnoreCase), ListSortDirection.Descending, ListSortDirection.Ascending)
             Return
         End If
 

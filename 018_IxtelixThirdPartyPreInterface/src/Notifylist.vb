@@ -7,11 +7,12 @@ Public Class NotifyList(Of TType)
     Public Event ItemRemoved(ByVal item As TType)
 
     ''' <summary>
-    ''' ItemAdded fires before the item is in the list. Plain Add raises no event.
+    ''' ItemAdded fires before the item is in the list; an item that a handler has already added
+    ''' (NPlanNode's Parent) is not added again. Plain Add raises no event.
     ''' </summary>
     Public Shadows Sub NotifyAdd(Item As TType)
         RaiseEvent ItemAdded(Item)
-        MyBase.Add(Item)
+        If Not Contains(Item) Then MyBase.Add(Item)
     End Sub
 
     ''' <summary>

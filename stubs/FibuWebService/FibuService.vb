@@ -1,8 +1,8 @@
 ' Stand-in for the accounting web service that InterfaceMir (008) calls: an HttpListener on
 ' 127.0.0.1 with the paths {any prefix}/{category}_rest (GET) and {category}_rest/{mandantnr} (POST).
 ' It asks for Basic authentication (401 first, as HttpWebRequest with Credentials expects), serves
-' the arrays of its data (JSON: "user", "password" and one array per category) and keeps what is
-' posted (bookings, budgets), so a later GET serves it back.
+' the arrays of its data (JSON: "user", "password" and one array per category), filtered by the
+' query values, and keeps what is posted (bookings, budgets), so a later GET serves it back.
 Imports System.Net
 Imports System.Text
 Imports Newtonsoft.Json.Linq
@@ -85,14 +85,22 @@ Public Class FibuService
             Return
         End If
         ' A parameter that names a field of the items keeps those with that value; 0 stands for all.
+        ' moddatumvon/moddatumbis keep the items changed within those days (a booking's mdatum, a
+        ' deleted booking's datum); nurerfolg=1 keeps the bookings with a line on an account of
+        ' class 4 to 9 (income statement).
+        Dim query = request.QueryString
         Dim result As New JArray
         SyncLock _data
             For Each item As JObject In items
                 Dim keep = True
-                For Each key As String In request.QueryString.Keys
-                    Dim value = request.QueryString(key)
+                For Each key As String In query.Keys
+                    Dim value = query(key)
                     If item(key) IsNot Nothing AndAlso value <> "0" AndAlso CStr(item(key)) <> value Then keep = False
                 Next
+                Dim changed = CStr(If(item("mdatum"), item("datum")))
+                If query("moddatumvon") IsNot Nothing AndAlso String.CompareOrdinal(changed, query("moddatumvon")) < 0 Then keep = False
+                If query("moddatumbis") IsNot Nothing AndAlso String.CompareOrdinal(changed, query("moddatumbis")) > 0 Then keep = False
+                If query("nurerfolg") = "1" AndAlso Not item("positionen").Any(Function(line) "456789".Contains(CStr(line("kontonr")).Substring(0, 1))) Then keep = False
                 If keep Then result.Add(item)
             Next
         End SyncLock

@@ -145,7 +145,8 @@ Public Class MirusQueryTests
 
     <Fact>
     Public Sub BookingsAreRead()
-        Dim booking = query.GetBuchungList(True, #5/1/2024#, #5/31/2024#).Value.First(Function(b) b.BelegNr = "R-1")
+        ' R-2 was changed in June.
+        Dim booking = Assert.Single(query.GetBuchungList(True, #5/1/2024#, #5/31/2024#).Value)
         Assert.Equal(1001, booking.BelegId)
         Assert.Equal(#5/15/2024#, booking.Datum)
         Assert.Equal(New Guid("00000000-0000-0000-0000-000000000501"), booking.OidPeriode)

@@ -135,6 +135,8 @@ Public Class EditableObjectTests
         Assert.Equal({"A2", "B3", "B1"}, list.Select(Function(p) p.Name & p.Age).ToArray())
         list.Sort = "Age"
         Assert.Equal({1, 2, 3}, list.Select(Function(p) p.Age).ToArray())
+        list.Sort = "Age DESC"
+        Assert.Equal({3, 2, 1}, list.Select(Function(p) p.Age).ToArray())
     End Sub
 
     <Fact>

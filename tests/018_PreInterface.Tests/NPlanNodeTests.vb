@@ -13,5 +13,11 @@ Public Class NPlanNodeTests
         root.DirectChildren.NotifyRemove(b)
         Assert.Null(b.Parent)
         Assert.Equal({"D"}, root.AllChildren.Select(Function(n) n.Id))
+        ' A child added through the list gets its parent and stands in the list once.
+        root.DirectChildren.NotifyAdd(b)
+        Assert.Same(root, b.Parent)
+        Assert.Equal({"D", "B", "C"}, root.AllChildren.Select(Function(n) n.Id))
+        root.DirectChildren.NotifyRemove(b)
+        Assert.Equal({"D"}, root.AllChildren.Select(Function(n) n.Id))
     End Sub
 End Class
