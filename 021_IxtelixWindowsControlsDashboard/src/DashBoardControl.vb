@@ -6,8 +6,9 @@ Imports System.Runtime.CompilerServices
 ''' <summary>
 ''' A UserControl laid out as a header row, a group-name column as wide as ColumnWidth, and a
 ''' timelines area. That area holds a daily and a weekly visualizer in the same cell. Its
-''' settings are dependency properties. Most of them only raise a bubbling routed event named
-''' after the property plus "Changed", and only when the value really changes.
+''' settings are dependency properties, which the XAML binds onto the header and the visualizers.
+''' In code most of them only raise a bubbling routed event named after the property plus
+''' "Changed", and only when the value really changes.
 ''' </summary>
 Public Class DashBoardControl
 
