@@ -157,7 +157,7 @@ Friend Module ArgumentsExtension
                         args.Flavour = CType(arg.Substring("flavour:".Length + 1), FlavourType)
                     ElseIf arg.IndexOf("help", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.Help = True
-                    ElseIf arg.IndexOf("?", 1, StringComparison.OrdinalIgnoreCase) = 1 Then 'same as help
+                    ElseIf arg.IndexOf("?", 1, StringComparison.OrdinalIgnoreCase) = 1 OrElse (arg.IndexOf("h", 1, StringComparison.OrdinalIgnoreCase) = 1 AndAlso arg.Length = 2) Then 'same as help (-?, -h)
                         args.Help = True
                     ElseIf arg.IndexOf("mndname:", 1, StringComparison.OrdinalIgnoreCase) = 1 Then
                         args.MndNbr = CInt(arg.Substring("mndname:".Length + 1))

@@ -27,10 +27,8 @@ Friend Module Program
             Return 1
         End If
 
-        ' -h and /h, which Instantiate does not read, ask for the help as well.
-        Dim help As Boolean = args.Help OrElse clArgs.Intersect({"-h", "/h"}).Any()
-        If help OrElse clArgs.Intersect({"-version", "version", "-logo", "/logo"}).Any() Then
-            ShowArgs.ShowHelp(help, args.Silent)
+        If args.Help OrElse clArgs.Intersect({"-version", "version", "-logo", "/logo"}).Any() Then
+            ShowArgs.ShowHelp(args.Help, args.Silent)
             ShowArgs.ShowVersion(clArgs, args.Silent)
             ShowArgs.ShowLogo(clArgs, args.Silent)
             Return 0
