@@ -691,10 +691,12 @@ Public Module DatabaseInfoExtensions
                     result.Columns.Add("TypeName")
                     result.Columns.Add("ProviderDbType", GetType(Integer))
                     result.Columns.Add("DataType")
-                    For Each item In {AtDataType.VarChar, AtDataType.Int, AtDataType.Single, AtDataType.DateTime, AtDataType.SmallDateTime, AtDataType.Image, AtDataType.Guid, AtDataType.Boolean, AtDataType.Double, AtDataType.Decimal}.Zip(
-                        {Odbc.OdbcType.VarChar, Odbc.OdbcType.Int, Odbc.OdbcType.Real, Odbc.OdbcType.DateTime, Odbc.OdbcType.Date, Odbc.OdbcType.VarBinary, Odbc.OdbcType.UniqueIdentifier, Odbc.OdbcType.Bit, Odbc.OdbcType.Double, Odbc.OdbcType.Decimal},
-                        Function(atType, odbcType) New With {atType, odbcType})
-                        result.Rows.Add(DataTypeConversion.GetSqlDataType(item.atType, DBAppType.MSSql), CInt(item.odbcType), DataTypeConversion.GetDotNetType(item.atType).FullName)
+                    For Each item In New Dictionary(Of AtDataType, Odbc.OdbcType) From {
+                        {AtDataType.VarChar, Odbc.OdbcType.VarChar}, {AtDataType.Int, Odbc.OdbcType.Int}, {AtDataType.Single, Odbc.OdbcType.Real},
+                        {AtDataType.DateTime, Odbc.OdbcType.DateTime}, {AtDataType.SmallDateTime, Odbc.OdbcType.Date}, {AtDataType.Image, Odbc.OdbcType.VarBinary},
+                        {AtDataType.Guid, Odbc.OdbcType.UniqueIdentifier}, {AtDataType.Boolean, Odbc.OdbcType.Bit}, {AtDataType.Double, Odbc.OdbcType.Double},
+                        {AtDataType.Decimal, Odbc.OdbcType.Decimal}}
+                        result.Rows.Add(DataTypeConversion.GetSqlDataType(item.Key, DBAppType.MSSql), CInt(item.Value), DataTypeConversion.GetDotNetType(item.Key).FullName)
                     Next
                 Else
                     Return Nothing
