@@ -63,13 +63,13 @@ Namespace Microsoft.Data.ConnectionUI
         Private ReadOnly cboSource As New ComboBox With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
         Private ReadOnly cboProvider As New ComboBox With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
         Private ReadOnly txtConnectionString As New TextBox With {.Dock = DockStyle.Top}
+        Private ReadOnly btnOk As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Enabled = False}
 
         Public Sub New()
             Text = "Verbindung hinzufügen"
             Width = 600
             Height = 170
             StartPosition = FormStartPosition.CenterParent
-            Dim btnOk As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
             Dim btnCancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel}
             Dim pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .AutoSize = True}
             pnlButtons.Controls.AddRange({btnCancel, btnOk})
@@ -104,12 +104,13 @@ Namespace Microsoft.Data.ConnectionUI
         End Sub
 
         ''' <summary>
-        ''' Offers the chosen source's providers and keeps the selected provider where the source has
+        ''' Enables OK, offers the chosen source's providers and keeps the selected provider where the source has
         ''' it, else takes the source's default provider.
         ''' </summary>
         Private Sub CboSource_SelectedIndexChanged(sender As Object, e As EventArgs)
             Dim provider = SelectedDataProvider
             SelectedDataSource = CType(cboSource.SelectedItem, DataSource)
+            btnOk.Enabled = True
             cboProvider.Items.Clear()
             cboProvider.Items.AddRange(SelectedDataSource.Providers.ToArray())
             cboProvider.SelectedItem = If(SelectedDataSource.Providers.Contains(provider), provider, SelectedDataSource.DefaultProvider)
