@@ -413,6 +413,7 @@ Friend Class DailyPeriodTimelineVisualizerControl
     ''' </summary>
     Private Shared Sub OnHeadersSourceChanged(ByVal source As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         If Not Equals(e.OldValue, e.NewValue) Then
+            CType(source, DailyPeriodTimelineVisualizerControl).SetTimelineHeaders()
             CType(source, DailyPeriodTimelineVisualizerControl).OnHeadersSourceChanged()
         End If
     End Sub
@@ -426,8 +427,20 @@ Friend Class DailyPeriodTimelineVisualizerControl
     ''' </summary>
     Private Shared Sub OnTimelinesSourceChanged(ByVal source As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         If Not Equals(e.OldValue, e.NewValue) Then
+            CType(source, DailyPeriodTimelineVisualizerControl).SetTimelineHeaders()
             CType(source, DailyPeriodTimelineVisualizerControl).OnTimelinesSourceChanged()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Hands each timeline its cells for the current headers, so a header rebuild or a
+    ''' regrouping redraws the rows.
+    ''' </summary>
+    Private Sub SetTimelineHeaders()
+        If TimelinesSource Is Nothing Then Return
+        For Each aTimeline As Timeline In TimelinesSource.OfType(Of Timeline)()
+            aTimeline.SetHeaders(HeadersSource)
+        Next
     End Sub
 
 #End Region

@@ -57,4 +57,27 @@ Public Class TimelineArithmeticTests
         Assert.False(DayCalculationsHelper.AreEventDatesValid(Monday, Monday.AddDays(4), Monday.AddDays(5).AddHours(9), Monday.AddDays(5).AddHours(10), eight, seventeen))
     End Sub
 
+    Private Class AnEvent
+        Implements ISchedulableEvent
+        Public Sub New(fromHour As Double, toHour As Double)
+            FromDate = Monday.AddHours(fromHour)
+            ToDate = Monday.AddHours(toHour)
+        End Sub
+        Public ReadOnly Property FromDate As Date Implements ISchedulableEvent.FromDate
+        Public ReadOnly Property ToDate As Date Implements ISchedulableEvent.ToDate
+        Public ReadOnly Property DisplayText As String = "" Implements ISchedulableEvent.DisplayText
+    End Class
+
+    <Fact>
+    Public Sub DailyCellsHoldTheRowsEventsOfTheirSlot()
+        ' Slots 08:00, 09:00 and 10:00; the last runs an hour, like the one before it.
+        Dim headers = {8, 9, 10}.Select(Function(h) New Header(Monday.AddHours(h))).ToList
+        Dim across As New AnEvent(8.5, 9.5), before As New AnEvent(7, 8), atNine As New AnEvent(9, 9), late As New AnEvent(10.5, 11), after As New AnEvent(11, 12)
+        Dim cells = Header.CellsFor(headers, {across, before, atNine, late, after})
+        Assert.Equal(headers.Select(Function(h) h.HeaderTime), cells.Select(Function(c) c.HeaderTime))
+        Assert.Equal(New ISchedulableEvent() {across}, cells(0).Items)
+        Assert.Equal(New ISchedulableEvent() {across, atNine}, cells(1).Items)
+        Assert.Equal(New ISchedulableEvent() {late}, cells(2).Items)
+    End Sub
+
 End Class
