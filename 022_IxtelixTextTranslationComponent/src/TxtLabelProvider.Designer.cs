@@ -112,10 +112,13 @@ namespace Ixtelix.TextTranslation.Component {
             } else {
                 controls[ctrl] = ctrl;
                 this.txtLabels[ctrl] = value;
-                this.defaultValues[ctrl] = ctrl.Text;
+                if (!this.defaultValues.ContainsKey(ctrl)) {
+                    this.defaultValues[ctrl] = ctrl.Text;
+                }
                 this.SetTranslationText<Control>(ctrl);
 
                 //テキストが変更されたときに書き換えるイベントを登録
+                ctrl.TextChanged -= this.OnTextChanged;
                 ctrl.TextChanged += this.OnTextChanged;
             }
         }
@@ -146,10 +149,13 @@ namespace Ixtelix.TextTranslation.Component {
             } else {
                 controls[ctrl] = ctrl;
                 this.txtLabels[ctrl] = value;
-                this.defaultValues[ctrl] = ctrl.Text;
+                if (!this.defaultValues.ContainsKey(ctrl)) {
+                    this.defaultValues[ctrl] = ctrl.Text;
+                }
                 this.SetTranslationText<ToolStripItem>(ctrl);
 
                 //テキストが変更されたときに書き換えるイベントを登録
+                ctrl.TextChanged -= this.OnTextChanged;
                 ctrl.TextChanged += this.OnTextChanged;
             }
         }
@@ -179,7 +185,9 @@ namespace Ixtelix.TextTranslation.Component {
             } else {
                 controls[ctrl] = ctrl;
                 this.txtLabels[ctrl] = value;
-                this.defaultValues[ctrl] = ctrl.HeaderText;
+                if (!this.defaultValues.ContainsKey(ctrl)) {
+                    this.defaultValues[ctrl] = ctrl.HeaderText;
+                }
                 this.SetTranslationText<DataGridViewColumn>(ctrl);
             }
         }

@@ -42,6 +42,10 @@ Public Class TxtLabelProviderTests
             Assert.Equal("Enregistrer", cmd.Text)
             Assert.Equal("Montant", col.HeaderText)
 
+            ' Setting the key again keeps the original text as the default.
+            provider.SetTxtLabel1(lbl, New TxtLabelKey(1, 1))
+            Assert.Equal("Kunde", provider.GetTxtLabelDefault1(lbl))
+
             ' A new text is kept as the default and replaced again; an empty key restores it.
             lbl.Text = "Kundin"
             Assert.Equal("Client", lbl.Text)
