@@ -89,9 +89,8 @@ namespace Ixtelix.Data.Encryption
             }
             else
             {
-                // Invariant culture keeps numbers stable when written, e.g. 1.5 becomes "1.5", but
-                // ConvertValue reads them back with the current culture, so a comma-decimal
-                // culture may read it differently.
+                // Invariant culture keeps numbers stable when written, e.g. 1.5 becomes "1.5", and
+                // ConvertValue reads doubles, date-times and dates back with the same culture.
                 string value2 = System.Convert.ToString(value, CultureInfo.InvariantCulture);
 
                 // With no column key the single-argument Encode is used; with a key that key is
@@ -140,7 +139,7 @@ namespace Ixtelix.Data.Encryption
                     {
                         double newValue;
 
-                        if (!(double.TryParse(value, NumberStyles.Any, CultureInfo.CurrentCulture, out newValue)))
+                        if (!(double.TryParse(value, NumberStyles.Any, CultureInfo.InvariantCulture, out newValue)))
                         {
                             throw new InvalidOperationException(string.Format("Der Wert \"{0}\" konnte nicht in den Typ \"{1}\" umgewandelt werden.", value, nameof(Double)));
                         }
@@ -152,7 +151,7 @@ namespace Ixtelix.Data.Encryption
                     {
                         DateTime newValue;
 
-                        if (!(DateTime.TryParse(value, out newValue)))
+                        if (!(DateTime.TryParse(value, CultureInfo.InvariantCulture, DateTimeStyles.None, out newValue)))
                         {
                             throw new InvalidOperationException(string.Format("Der Wert \"{0}\" konnte nicht in den Typ \"{1}\" umgewandelt werden.", value, nameof(DateTime)));
                         }
@@ -164,7 +163,7 @@ namespace Ixtelix.Data.Encryption
                     {
                         DateTime newValue;
 
-                        if (!(DateTime.TryParse(value, out newValue)))
+                        if (!(DateTime.TryParse(value, CultureInfo.InvariantCulture, DateTimeStyles.None, out newValue)))
                         {
                             throw new InvalidOperationException(string.Format("Der Wert \"{0}\" konnte nicht in den Typ \"{1}\" umgewandelt werden.", value, "Date"));
                         }
