@@ -90,8 +90,8 @@ namespace Ixtelix.Data.Encryption
                     rows.AddRange(this.DataTable.Select());
 
                     // Every row's Id is decrypted with the keyless Decode and parsed as an
-                    // integer, so this needs at least one row; Max on an empty table throws.
-                    int maxId = rows.Max((r) => Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(System.Text.Crypting.Decode(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(r["id"]))));
+                    // integer; an empty table starts counting from zero.
+                    int maxId = rows.Count == 0 ? 0 : rows.Max((r) => Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(System.Text.Crypting.Decode(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(r["id"]))));
 
                     // Neuen Primary Key festlegen:
                     maxId = checked(maxId + 1);
