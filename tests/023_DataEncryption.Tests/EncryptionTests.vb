@@ -113,6 +113,63 @@ Public Class Secret
         End Set
     End Property
 
+    Public Property Due As Date
+        Get
+            Return GetRowValue(Of Date)("Due")
+        End Get
+        Set(value As Date)
+            SetRowValue("Due", value)
+        End Set
+    End Property
+
+    Protected Overrides Function Validating() As Boolean
+        Return True
+    End Function
+End Class
+
+' A list whose Id column is itself encrypted, so DataTableObjectEncryption numbers its rows.
+<EntityClassMetadata(TableName:="t023_codes", DataTableName:="Codes")>
+Public Class Codes
+    Inherits DataTableObjectEncryption(Of Code)
+
+    Public Sub New()
+        MyBase.New(Nothing, Nothing, Nothing, False, False)
+    End Sub
+
+    Protected Overrides ReadOnly Property DataSet As BaseDataSet
+        Get
+            Return SecretDataSet.Instance
+        End Get
+    End Property
+
+    Protected Overrides ReadOnly Property Connection As Object
+        Get
+            Return DataSet.Connection
+        End Get
+    End Property
+End Class
+
+Public Class Code
+    Inherits DataRowObjectEncryption
+
+    Private Shared _schema As DataTable
+
+    Protected Overrides ReadOnly Property TableSchema As DataTable
+        Get
+            If _schema Is Nothing Then
+                _schema = New DataTable("Codes")
+                _schema.ReadXmlSchema(New StringReader(SecretDataSet.Schemas.GetString("Codes")))
+            End If
+            Return _schema
+        End Get
+    End Property
+
+    Public ReadOnly Property Id As Integer
+        Get
+            Return GetRowValue(Of Integer)("Id")
+        End Get
+    End Property
+
     Protected Overrides Function Validating() As Boolean
         Return True
     End Function
@@ -129,7 +186,7 @@ Public Class EncryptionTests
     Public Sub EncryptedColumnsAreStoredEncodedAndReadBackEqual()
         Using conn As New OdbcConnection(ConnStr)
             OdbcAdapter.ExecuteNonQuery("DROP TABLE IF EXISTS [t023_secrets]", conn, Nothing)
-            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_secrets] ([Id] INT AUTO_INCREMENT PRIMARY KEY, [Label] VARCHAR(50), [Pin] VARCHAR(100), [Note] VARCHAR(200))", conn, Nothing)
+            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_secrets] ([Id] INT AUTO_INCREMENT PRIMARY KEY, [Label] VARCHAR(50), [Pin] VARCHAR(100), [Note] VARCHAR(200), [Due] VARCHAR(200))", conn, Nothing)
         End Using
         Assert.True(SecretDataSet.Instance.SetConnection(ProviderName.Odbc, ConnStr, Nothing))
 
@@ -138,6 +195,7 @@ Public Class EncryptionTests
         item.Label = "Tresor"
         item.Pin = 4711
         item.Note = "geheim"
+        item.Due = New Date(2020, 5, 1, 13, 0, 0)
         Assert.True(list.Save())
 
         Using conn As New OdbcConnection(ConnStr)
@@ -153,6 +211,31 @@ Public Class EncryptionTests
         Assert.Equal(4711, reloaded(0).Pin)
         Assert.Equal("geheim", reloaded(0).Note)
         Assert.Equal("Tresor", reloaded(0).Label)
+
+        ' Written with the invariant culture, the date reads back the same in a day-first culture.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(New Date(2020, 5, 1, 13, 0, 0), reloaded(0).Due)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheFirstRowOfAnEmptyListGetsEncryptedIdOne()
+        Using conn As New OdbcConnection(ConnStr)
+            OdbcAdapter.ExecuteNonQuery("DROP TABLE IF EXISTS [t023_codes]", conn, Nothing)
+            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_codes] ([Id] VARCHAR(100) PRIMARY KEY)", conn, Nothing)
+        End Using
+        Assert.True(SecretDataSet.Instance.SetConnection(ProviderName.Odbc, ConnStr, Nothing))
+
+        Dim list As New Codes()
+        For expected = 1 To 2
+            Dim item = list.AddNew()
+            item.EndEdit()
+            Assert.Equal(expected, item.Id)
+        Next
     End Sub
 
 End Class
