@@ -20,20 +20,20 @@ Friend Class EventDayStartConverter
     ''' not set.
     ''' </summary>
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
-        Dim trueStartTime As DateTime = CDate(values(0))
-        Dim trueEndTime As DateTime = CDate(values(1))
+        Dim startTimeVisualized As DateTime = CDate(values(0))
+        Dim endTimeVisualized As DateTime = CDate(values(1))
 
         Dim dailyStartTimeShown As TimeSpan = CType(values(2), TimeSpan)
         Dim dailyEndTimeShown As TimeSpan = CType(values(3), TimeSpan)
 
-        Dim startTimeVisualized As DateTime = CDate(values(4))
-        Dim endTimeVisualized As DateTime = CDate(values(5))
+        Dim trueStartTime As DateTime = CDate(values(4))
+        Dim trueEndTime As DateTime = CDate(values(5))
         Dim columnWidth As Double = CDbl(values(6))
         Dim timeUnit As TimeSpan = CType(values(7), TimeSpan)
         ' DirectCast of Nothing gives Nothing, so the element is checked before use.
         Dim uiElement As UIElement = DirectCast(values(8), UIElement)
 
-        Dim leftMargin = CalculateLeftMargin(trueStartTime, trueEndTime, startTimeVisualized, endTimeVisualized, columnWidth, timeUnit, dailyStartTimeShown, dailyEndTimeShown)
+        Dim leftMargin = CalculateLeftMargin(startTimeVisualized, endTimeVisualized, trueStartTime, trueEndTime, columnWidth, timeUnit, dailyStartTimeShown, dailyEndTimeShown)
 
 
         If uiElement IsNot Nothing Then
