@@ -805,11 +805,7 @@ Partial Public Class BrowserControl
         Dim txt As TextBlock = New TextBlock With {.Text = text, .Style = Resources("SearchTxbStyle")}
 
 
-        Dim b As Binding = CreateBinding(displayIndex)
-
-        Dim y As BindingBase = b
-
-        txt.SetBinding(WidthProperty, y)
+        txt.SetBinding(WidthProperty, CreateBinding(displayIndex))
 
         Return txt
     End Function
@@ -1023,15 +1019,15 @@ Partial Public Class BrowserControl
                 ctrl02.Text = ctrl.Text
             End If
 
-            Dim b1 As Double
-            If Not Double.TryParse(ctrl.Text, b1) Then Return 0
+            Dim startValue As Double
+            If Not Double.TryParse(ctrl.Text, startValue) Then Return 0
 
-            Dim b2 As Double
-            If Not Double.TryParse(ctrl02.Text, b2) Then Return 0
+            Dim endValue As Double
+            If Not Double.TryParse(ctrl02.Text, endValue) Then Return 0
 
             Dim val As Double = CDbl(prp.GetValue(itm))
 
-            If NumericFilter(b1, b2, val) Then Return 1
+            If NumericFilter(startValue, endValue, val) Then Return 1
 
             Return 2
         ElseIf prp.PropertyType.IsDateType Then
@@ -1046,15 +1042,15 @@ Partial Public Class BrowserControl
                 ctrl02.Text = ctrl.Text
             End If
 
-            Dim b1 As Date
-            If Not Date.TryParse(ctrl.Text, b1) Then Return 0
+            Dim startValue As Date
+            If Not Date.TryParse(ctrl.Text, startValue) Then Return 0
 
-            Dim b2 As Date
-            If Not Date.TryParse(ctrl02.Text, b2) Then Return 0
+            Dim endValue As Date
+            If Not Date.TryParse(ctrl02.Text, endValue) Then Return 0
 
             Dim val As Date = CDate(prp.GetValue(itm))
 
-            If DateFilter(b1, b2, val) Then Return 1
+            If DateFilter(startValue, endValue, val) Then Return 1
 
             Return 2
         Else
@@ -1062,12 +1058,12 @@ Partial Public Class BrowserControl
             If ctrl Is Nothing Then Return 0
             If String.IsNullOrWhiteSpace(ctrl.Text) Then Return 0
 
-            Dim b As String = ctrl.Text
+            Dim searchText As String = ctrl.Text
             Dim propValue As Object = prp.GetValue(itm)
             Dim val As String = If(propValue Is Nothing, "", propValue.ToString())
 
 
-            If Contains(val, b) Then Return 1
+            If Contains(val, searchText) Then Return 1
             Return 2
         End If
     End Function
@@ -1257,11 +1253,11 @@ Partial Public Class BrowserControl
                 num = num + 3
 
             ElseIf props(i).PropertyType.IsBooleanType Then
-                Dim propString As Boolean? = CType(grid0.Children(num), CheckBox).IsChecked
+                Dim isChecked As Boolean? = CType(grid0.Children(num), CheckBox).IsChecked
                 ' A Nullable Boolean's ToString writes "True" or "False", the form that
                 ' Boolean.Parse in ApplyFilter reads back. An indeterminate CheckBox adds no
                 ' entry.
-                If propString.HasValue Then filterString += $"{propName}={propString.ToString}{filterDelimiter}"
+                If isChecked.HasValue Then filterString += $"{propName}={isChecked.ToString}{filterDelimiter}"
                 num = num + 2
 
             Else
@@ -1513,7 +1509,7 @@ Partial Public Class BrowserControl
 
         ' Search reads tbxSearch.Text each time it runs, not when this predicate is built, so
         ' a later refresh uses whatever the box holds then.
-        Dim x As New Predicate(Of Object)(Function(item) Search(item))
+        Dim searchPredicate As New Predicate(Of Object)(Function(item) Search(item))
 
         ' With Default checked, the search is ANDed onto the current filter so the saved
         ' filter stays in force. Otherwise the search replaces every filter, including field
@@ -1521,11 +1517,11 @@ Partial Public Class BrowserControl
         If chkDefault.IsChecked Then
             Dim currentFilter As Predicate(Of Object) = listView.Filter
             If currentFilter IsNot Nothing Then
-                listView.Filter = Function(item) currentFilter.Invoke(item) AndAlso x.Invoke(item)
+                listView.Filter = Function(item) currentFilter.Invoke(item) AndAlso searchPredicate.Invoke(item)
             End If
         Else
             'Clear all existing filter, because searchtext gets cleared!!!
-            listView.Filter = x
+            listView.Filter = searchPredicate
         End If
 
         ' If nothing matches and the text did not come from typing, the search is dropped so

@@ -35,14 +35,12 @@ Public Class ConverterXamlToFlowDocument
     Implements IValueConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
         'convert xaml string to flowDocument
-        Dim doc As New FlowDocument
         ' Null, non-string and whitespace-only values all give an empty document, so
         ' XamlReader.Parse only sees text with content. A parse error or a root that is not a
         ' FlowDocument throws, and the exception reaches the binding.
         If TypeOf (value) Is String AndAlso Not String.IsNullOrWhiteSpace(CStr(value)) Then
             ' Create FlowDocument using Xaml as input
-            doc = CType(Markup.XamlReader.Parse(CStr(value)), FlowDocument)
-            Return doc
+            Return CType(Markup.XamlReader.Parse(CStr(value)), FlowDocument)
         Else
             Return New FlowDocument
         End If

@@ -73,10 +73,10 @@ Public Module DataGridExcelExport
                 Dim workbookpart As WorkbookPart = spreadsheet.AddWorkbookPart()
                 workbookpart.Workbook = New Workbook()
 
-                ' GenerateStylesheet2 writes StyleIndex into these helpers, so it has to run
+                ' GenerateStylesheet writes StyleIndex into these helpers, so it has to run
                 ' before the same list is handed to InsertValuesInWorksheet.
                 Dim dgColExpHelpers = DgHelper.GetDgColExpHelpers(dataGrid, Nothing)
-                Dim stylesheet As Stylesheet = GenerateStylesheet2(dgColExpHelpers)
+                Dim stylesheet As Stylesheet = GenerateStylesheet(dgColExpHelpers)
                 workbookpart.AddNewPart(Of WorkbookStylesPart)().Stylesheet = stylesheet
                 Dim worksheetPart As WorksheetPart = workbookpart.AddNewPart(Of WorksheetPart)
                 worksheetPart.Worksheet = New Worksheet(New SheetData)
@@ -123,7 +123,7 @@ Public Module DataGridExcelExport
     '<v>Umsatz pro 12/02/2011</v>
     '</x:cell>
     '<xf numFmtId="165" fontId="0" fillId="0" borderId="0" xfId="0" applyNumberFormat="1"/>
-    Private Function GenerateStylesheet2(dgCols As List(Of DgColExpHelper)) As Stylesheet
+    Private Function GenerateStylesheet(dgCols As List(Of DgColExpHelper)) As Stylesheet
         Dim stylesheet As New Stylesheet
 
         Dim fonts As New Fonts
@@ -320,7 +320,7 @@ Public Module DataGridExcelExport
     End Function
 
 
-    Private Sub SetColWith(dict As Dictionary(Of String, Double), key As String, width As Double)
+    Private Sub SetColWidth(dict As Dictionary(Of String, Double), key As String, width As Double)
         If dict Is Nothing Then
             Exit Sub
         End If
@@ -343,8 +343,7 @@ Public Module DataGridExcelExport
             ' The pixel width is converted to Excel character units. For example, 100 px gives
             ' (100 - 12 + 5) / 7 + 1 + 0.4 ≈ 14.69. The result is never below 7.6, the value also
             ' returned for blank text.
-            Dim width As Double = System.Math.Max((Graphics.MeasureString(text, Font).Width - 12 + 5) / 7 + 1 + 0.4, 7.6)
-            Return width
+            Return System.Math.Max((Graphics.MeasureString(text, Font).Width - 12 + 5) / 7 + 1 + 0.4, 7.6)
         End If
     End Function
 
@@ -527,7 +526,7 @@ Public Module DataGridExcelExport
                 .DataType = CellValues.String,
                 .CellValue = New CellValue(text),
                 .StyleIndex = 1UI})
-            SetColWith(colWidths, colHelper.PropertyName, GetWidth(text))
+            SetColWidth(colWidths, colHelper.PropertyName, GetWidth(text))
         Next
         sheetData.Append(headerRow)
 
@@ -562,7 +561,7 @@ Public Module DataGridExcelExport
                     cell.StyleIndex = colHelper.StyleIndex
                 End If
                 row.Append(cell)
-                SetColWith(colWidths, colHelper.PropertyName, GetWidth(text))
+                SetColWidth(colWidths, colHelper.PropertyName, GetWidth(text))
             Next
             sheetData.Append(row)
         Next

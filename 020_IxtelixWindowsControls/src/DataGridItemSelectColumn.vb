@@ -328,7 +328,7 @@ Public Class DataGridItemSelectColumn
 #Region "AllowManualEntries"
 
     Public Shared ReadOnly AllowManualEntriesProperty As DependencyProperty = ItemSelectControl.AllowManualEntriesProperty.AddOwner(
-              GetType(DataGridItemSelectColumn), New FrameworkPropertyMetadata(CType(False, Object), AddressOf NotifyPropertyChangeForRefreshContent))
+              GetType(DataGridItemSelectColumn), New FrameworkPropertyMetadata(False, AddressOf NotifyPropertyChangeForRefreshContent))
 
     Public Property AllowManualEntries As Boolean
         Get
@@ -344,7 +344,7 @@ Public Class DataGridItemSelectColumn
 #Region "DisplayToString"
 
     Public Shared ReadOnly DisplayToStringProperty As DependencyProperty = ItemSelectControl.DisplayToStringProperty.AddOwner(
-              GetType(DataGridItemSelectColumn), New FrameworkPropertyMetadata(CType(False, Object), AddressOf NotifyPropertyChangeForRefreshContent))
+              GetType(DataGridItemSelectColumn), New FrameworkPropertyMetadata(False, AddressOf NotifyPropertyChangeForRefreshContent))
 
     Public Property DisplayToString As Boolean
         Get

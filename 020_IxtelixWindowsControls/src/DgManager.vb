@@ -441,10 +441,10 @@ Public NotInheritable Class DgManager
         For Each dgUsr As DgUser In Settings.DgUsers
             dgUsr.Manager = Me
             dgUsr.DgSettings.Manager = Me
-            For Each dgMngrSetting As DgSetting In dgUsr.DgSettings
-                dgMngrSetting.Manager = Me
-                dgMngrSetting.Columns.Manager = Me
-                For Each ColSetting As DgColSetting In dgMngrSetting.Columns
+            For Each dgSetting As DgSetting In dgUsr.DgSettings
+                dgSetting.Manager = Me
+                dgSetting.Columns.Manager = Me
+                For Each ColSetting As DgColSetting In dgSetting.Columns
                     ColSetting.Manager = Me
                     If ColSetting.DisplayIndex < 0 Then ColSetting.DisplayIndex = ColSetting.Index
                 Next
@@ -480,7 +480,7 @@ Public NotInheritable Class DgManager
 
     Private Function IsOldVersion() As Boolean
         ' A missing Settings counts as current.
-        Return If(Settings Is Nothing, False, If(Equals(1, Settings.Version), False, True))
+        Return If(Settings Is Nothing, False, If(Equals(CurVersion, Settings.Version), False, True))
     End Function
 
 
@@ -503,8 +503,7 @@ Public NotInheritable Class DgManager
                     stream.DtdProcessing = DtdProcessing.Prohibit
                     stream.XmlResolver = Nothing
                     Dim serializer As New XmlSerializer(GetType(DgSetting))
-                    Dim dgMngrSetting As DgSetting = CType(serializer.Deserialize(stream), DgSetting)
-                    Return dgMngrSetting
+                    Return CType(serializer.Deserialize(stream), DgSetting)
                 End Using
             Catch ex As Exception
                 ' A missing or unreadable file gives Nothing. The imported layout has no manager

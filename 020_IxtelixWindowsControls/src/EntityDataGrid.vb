@@ -25,7 +25,7 @@ Public Class EntityDataGrid
          New PropertyChangedCallback(AddressOf OnDgNameHasPriorityChanged))
         )
 
-    <Category("Other"), Bindable(True), DefaultValue(CBool(False))>
+    <Category("Other"), Bindable(True), DefaultValue(False)>
     Public Property DgNameHasPriority As Boolean
         Get
             Return CBool(Me.GetValue(DgNameHasPriorityProperty))
@@ -176,7 +176,6 @@ Public Class EntityDataGrid
                 e.Column = newCol
             End If
         ElseIf TypeOf e.Column Is DataGridComboBoxColumn Then
-            Dim _colCombo As DataGridComboBoxColumn = TryCast(e.Column, DataGridComboBoxColumn)
             uiBinding = DgHelper.GetBinding(e.Column)
 
         End If

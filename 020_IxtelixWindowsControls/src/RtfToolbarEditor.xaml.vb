@@ -16,9 +16,7 @@ Partial Public Class RtfToolbarEditor
     ''' A- buttons and SetFontSize pick from these values.
     ''' </summary>
     Private Sub RtbToolbarEditor_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Dim start As Double = 1
-
-        start = 6
+        Dim start As Double = 6
 
         Do
             fontSizeRtf.Items.Add(start)
