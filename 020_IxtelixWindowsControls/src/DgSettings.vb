@@ -54,8 +54,8 @@ Public Class DgSettings
     Friend Sub SetDefaultSort()
         ' An empty list returns here, so no sort expression is set on it.
         If Me.Count = 0 Then Exit Sub
-        For Each DgMngrSetting As DgSetting In Me
-            DgMngrSetting.SetDefaultSort()
+        For Each dgSetting As DgSetting In Me
+            dgSetting.SetDefaultSort()
         Next
         Me.Sort = "[NameSpace], WindowName, Name"
         Me.ApplySort()

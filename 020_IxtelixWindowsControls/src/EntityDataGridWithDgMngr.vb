@@ -59,8 +59,8 @@ Partial Public Class EntityDataGridWithDgMngr
     Private Sub EntityDataGridWithDgMngr_MouseRightButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseRightButtonUp
         ' OriginalSource is usually an element inside the header, so the code walks up to the
         ' header. Right-clicks on cells do not open the dialog.
-        Dim isCoulmnHeaderClick As Boolean = FindVisualParent(Of DataGridColumnHeader)(TryCast(e.OriginalSource, DependencyObject)) IsNot Nothing
-        If isCoulmnHeaderClick Then OpenDgManagerWindow()
+        Dim isColumnHeaderClick As Boolean = FindVisualParent(Of DataGridColumnHeader)(TryCast(e.OriginalSource, DependencyObject)) IsNot Nothing
+        If isColumnHeaderClick Then OpenDgManagerWindow()
     End Sub
 
     Private Sub InitDgSetting()

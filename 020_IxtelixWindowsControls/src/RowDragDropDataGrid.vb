@@ -35,7 +35,7 @@ Public Class RowDragDropDataGrid
     ''' Attached as a visual child in OnInitialized. Shows the dragged item's text next to the
     ''' pointer.
     ''' </summary>
-    Private ReadOnly popup1 As New RowDragDropPopup
+    Private ReadOnly dragPopup As New RowDragDropPopup
 
     ''' <summary>
     ''' Lets GetCurrentRowIndex use the position source of the drag event it is called from.
@@ -65,7 +65,7 @@ Public Class RowDragDropDataGrid
     End Sub
 
     Protected Overrides Sub OnInitialized(e As EventArgs)
-        AddVisualChild(popup1)
+        AddVisualChild(dragPopup)
         ' The changed callback fires only on a change, so scrolling is set here from the
         ' initial value.
         DragDropExtension.SetScrollOnDragDrop(Me, AllowDragDrop)
@@ -122,7 +122,7 @@ Public Class RowDragDropDataGrid
 
     Private Sub ResetDrag()
         ' Undoes what starting a drag set: the popup, read-only mode and the drag state.
-        popup1.IsOpen = False
+        dragPopup.IsOpen = False
         IsReadOnly = False
         _target = Nothing
         draggedItem = Nothing
@@ -130,11 +130,11 @@ Public Class RowDragDropDataGrid
     End Sub
 
     Private Sub PlacePopup(ByVal currentPosition As Point)
-        Dim popupSize As New Size(popup1.ActualWidth, popup1.ActualHeight)
+        Dim popupSize As New Size(dragPopup.ActualWidth, dragPopup.ActualHeight)
         ' Offset 20 pixels to the right. Example: with the pointer at (100, 40) the popup
         ' rectangle starts at (120, 40).
         Dim newPos As New Point(currentPosition.X + 20, currentPosition.Y)
-        popup1.PlacementRectangle = New Rect(newPos, popupSize)
+        dragPopup.PlacementRectangle = New Rect(newPos, popupSize)
     End Sub
 
     Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
@@ -163,10 +163,10 @@ Public Class RowDragDropDataGrid
                         _isDragged = True
                     End If
 
-                    If Not popup1.IsOpen Then
+                    If Not dragPopup.IsOpen Then
                         'Popup Information
-                        If draggedItem IsNot Nothing Then popup1.tbPopup.Text = draggedItem.Item.ToString()
-                        popup1.IsOpen = True
+                        If draggedItem IsNot Nothing Then dragPopup.tbPopup.Text = draggedItem.Item.ToString()
+                        dragPopup.IsOpen = True
                         IsReadOnly = True
                         PlacePopup(currentMouse)
                     End If

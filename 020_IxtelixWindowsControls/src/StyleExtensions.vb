@@ -33,17 +33,17 @@ Friend Module StyleExtensions
         Dim tabStopSetter As New Setter With {.Property = Control.IsTabStopProperty,
                                               .Value = isTabStopValue}
         Dim style As New Style(localStyle.TargetType, localStyle.BasedOn) With {.Resources = localStyle.Resources}
-        For Each tabStopSetterValue As TriggerBase In localStyle.Triggers
-            style.Triggers.Add(tabStopSetterValue)
+        For Each trigger As TriggerBase In localStyle.Triggers
+            style.Triggers.Add(trigger)
         Next
         If localStyle.Setters.Count > 0 Then
-            For Each tabStopSetterValue As Setter In localStyle.Setters
+            For Each existingSetter As Setter In localStyle.Setters
                 ' An existing IsTabStop setter is replaced by the new value, and all other
                 ' setters are carried over unchanged.
-                If tabStopSetterValue.Property.Name.Equals("IsTabStop") Then
+                If existingSetter.Property.Name.Equals("IsTabStop") Then
                     style.Setters.Add(tabStopSetter)
                 Else
-                    style.Setters.Add(tabStopSetterValue)
+                    style.Setters.Add(existingSetter)
                 End If
             Next
         Else
