@@ -140,7 +140,7 @@ Public MustInherit Class BaseDataSet
     ''' <remarks></remarks>
     Public Function SetConnection(ByVal provider As Ixtelix.Data.Core.ProviderName, ByVal connString As String, ByVal dbMigOptions As DBMigrationOptions) As Boolean
 
-        If provider = 0 Then Throw New ArgumentException("Es wurde kein Provider angegeben.", "provider")
+        If provider = Ixtelix.Data.Core.ProviderName.None Then Throw New ArgumentException("Es wurde kein Provider angegeben.", "provider")
         If String.IsNullOrWhiteSpace(connString) Then Throw New ArgumentNullException("connString")
 
         'Wenn der Connectionstring immer noch der selbe ist, dann gibt es nichts zu tun!
@@ -271,7 +271,7 @@ Public MustInherit Class BaseDataSet
 
     Protected Function CreateDbConnection() As System.Data.Common.DbConnection
 
-        If ProviderName = 0 Then Return Nothing
+        If ProviderName = Ixtelix.Data.Core.ProviderName.None Then Return Nothing
         If String.IsNullOrWhiteSpace(ConnectionString) Then Return Nothing
 
         Return DbProviderExtensions.CreateDbConnection(ProviderName, ConnectionString)

@@ -38,7 +38,7 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
         ' handlers.
         WeakEventManager(Of T, PropertyChangingEventArgs).AddHandler(_DS, "PropertyChanging", AddressOf Ds_PropertyChanging)
         ' String.Empty subscribes to changes of every property name.
-        PropertyChangedEventManager.AddHandler(DirectCast(_DS, INotifyPropertyChanged), AddressOf Ds_PropertyChanged, String.Empty)
+        PropertyChangedEventManager.AddHandler(_DS, AddressOf Ds_PropertyChanged, String.Empty)
         WeakEventManager(Of T, ConnectionStringEventArgs).AddHandler(_DS, "ConnectionStringChanging", AddressOf Ds_ConnectionStringChanging)
         WeakEventManager(Of T, ConnectionStringEventArgs).AddHandler(_DS, "ConnectionStringChanged", AddressOf Ds_ConnectionStringChanged)
         WeakEventManager(Of T, EventArgs).AddHandler(_DS, "DSDestroyed", AddressOf Ds_DSDestroyed)
@@ -602,7 +602,7 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
                 ResetCollections(False)
                 If _DS IsNot Nothing Then
                     WeakEventManager(Of T, PropertyChangingEventArgs).RemoveHandler(_DS, "PropertyChanging", AddressOf Ds_PropertyChanging)
-                    PropertyChangedEventManager.RemoveHandler(DirectCast(_DS, INotifyPropertyChanged), AddressOf Ds_PropertyChanged, String.Empty)
+                    PropertyChangedEventManager.RemoveHandler(_DS, AddressOf Ds_PropertyChanged, String.Empty)
                     WeakEventManager(Of T, ConnectionStringEventArgs).RemoveHandler(_DS, "ConnectionStringChanging", AddressOf Ds_ConnectionStringChanging)
                     WeakEventManager(Of T, ConnectionStringEventArgs).RemoveHandler(_DS, "ConnectionStringChanged", AddressOf Ds_ConnectionStringChanged)
                 End If

@@ -170,7 +170,7 @@ Friend Module BinaryDataHelper
             If binData Is Nothing OrElse binData.Length = 0 Then
                 param.Value = DBNull.Value
             Else
-                param.Value = CType(binData, Object)
+                param.Value = binData
             End If
             dbCmd.Parameters.Add(param)
 

@@ -90,7 +90,7 @@ Public Module DataRowObjectExtensions
 
         ' Stops at the first empty row. Entries that are Nothing are ignored.
         For i As Integer = 0 To dtObj.Count - 1
-            Dim dataRowObj As IDataRowObject = DirectCast(dtObj(i), IDataRowObject)
+            Dim dataRowObj As IDataRowObject = dtObj(i)
             If dataRowObj Is Nothing Then Continue For
             If dataRowObj.IsEmptyRow Then Return True
         Next
@@ -426,9 +426,9 @@ Public Module DataRowObjectExtensions
     <Global.System.Runtime.CompilerServices.Extension()>
     Public Function CreateWhereUIndexes(dataRow As DataRowObject) As String
         If dataRow Is Nothing Then Throw New ArgumentNullException(NameOf(dataRow))
-        ' Here pKCount counts the unique-index properties. The clause is built exactly as in
+        ' Here uixCount counts the unique-index properties. The clause is built exactly as in
         ' CreateWhereByPkeys.
-        Dim pKCount = dataRow.UixProperties.Length
+        Dim uixCount = dataRow.UixProperties.Length
         If dataRow.UixProperties.Length = 0 Then Return ""
 
         Dim sb As New System.Text.StringBuilder
@@ -436,7 +436,7 @@ Public Module DataRowObjectExtensions
         For Each uixKeyProp In dataRow.UixProperties
 
             If sb.Length > 0 Then sb.Append(" AND ")
-            If pKCount > 1 Then sb.Append("(")
+            If uixCount > 1 Then sb.Append("(")
             sb.Append("[")
             sb.Append(dataRow.SourceColumnInfo(uixKeyProp.Name))
             sb.Append("]")
@@ -463,7 +463,7 @@ Public Module DataRowObjectExtensions
                 End Select
 
             End If
-            If pKCount > 1 Then
+            If uixCount > 1 Then
                 sb.Append(")")
             End If
 

@@ -1201,8 +1201,8 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
     ' Weak handlers let the source list raise DataReloaded and DataRefreshed to this sub-list
     ' without keeping the sub-list alive.
-    WeakEventManager(Of IDataTableObject, EventArgs).AddHandler(CType(_sourceList, IDataTableObject), "DataReloaded", AddressOf SourceList_UpdateList)
-    WeakEventManager(Of IDataTableObject, EventArgs).AddHandler(CType(_sourceList, IDataTableObject), "DataRefreshed", AddressOf SourceList_UpdateList)
+    WeakEventManager(Of IDataTableObject, EventArgs).AddHandler(_sourceList, "DataReloaded", AddressOf SourceList_UpdateList)
+    WeakEventManager(Of IDataTableObject, EventArgs).AddHandler(_sourceList, "DataRefreshed", AddressOf SourceList_UpdateList)
 
     ' A sub-list takes over the source's InstanceId, table name, filter and sort. DataHelper
     ' events carrying that id are therefore ignored by both lists alike.
@@ -1676,8 +1676,8 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
   ''' "(A=1) AND (B=2)". If both are equal, ignoring spaces and case, only the fixed filter is
   ''' returned.
   ''' </summary>
-  Private Function GetFilterString(ByVal intFilterOnly As Boolean) As String
-    If intFilterOnly Then
+  Private Function GetFilterString(ByVal initFilterOnly As Boolean) As String
+    If initFilterOnly Then
       Return _initFilterExpression
     Else
       If String.IsNullOrWhiteSpace(_filterExpression) Then
@@ -2167,9 +2167,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
   Private Function GetNextId() As Integer Implements IAutoNumber.GetNextId
     If DataTable Is Nothing Then Return -1
 
-    Dim nextId As Integer
-    nextId = TableIdStore.GetNextId(DataSet, TableName, _currentDBArgs, DataTable)
-    Return nextId
+    Return TableIdStore.GetNextId(DataSet, TableName, _currentDBArgs, DataTable)
   End Function
 
 #End Region
@@ -2456,13 +2454,13 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
 #Region "IDataTableObject(Of T)"
 
-  Private ReadOnly Property IdataTaleObjectItem(ByVal index As Integer) As T Implements IDataTableObject(Of T).Item
+  Private ReadOnly Property IDataTableObjectOfT_Item(ByVal index As Integer) As T Implements IDataTableObject(Of T).Item
     Get
       Return Me(index)
     End Get
   End Property
 
-  Private ReadOnly Property IdataTaleObjectIndexItem(ByVal index As Integer) As IDataRowObject Implements IDataTableObject.Item
+  Private ReadOnly Property IDataTableObject_Item(ByVal index As Integer) As IDataRowObject Implements IDataTableObject.Item
     Get
       Return Me(index)
     End Get
@@ -2532,7 +2530,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       Return IsListInstance
     End Get
   End Property
-  Private ReadOnly Property IRefCollectionUpdater_SorceList As IRefCollectionUpdater Implements IRefCollectionUpdater.SourceList
+  Private ReadOnly Property IRefCollectionUpdater_SourceList As IRefCollectionUpdater Implements IRefCollectionUpdater.SourceList
     Get
       Return _sourceList
     End Get
@@ -2560,7 +2558,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       If raiseChangeEvent = True Then OnPropertyChanged(propertyName)
     End If
   End Sub
-  Private Function DocFun_CheckHasChanges() As Boolean Implements IRefCollectionUpdater.CheckHasChanges
+  Private Function RefColUpdater_CheckHasChanges() As Boolean Implements IRefCollectionUpdater.CheckHasChanges
     _hasChanges = False
     Return HasChanges
   End Function
@@ -2590,8 +2588,8 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
           Me.DisposeOrigInstanceList()
 
           If Not _sourceList Is Nothing Then
-            WeakEventManager(Of IDataTableObject, EventArgs).RemoveHandler(CType(_sourceList, IDataTableObject), "DataReloaded", AddressOf SourceList_UpdateList)
-            WeakEventManager(Of IDataTableObject, EventArgs).RemoveHandler(CType(_sourceList, IDataTableObject), "DataRefreshed", AddressOf SourceList_UpdateList)
+            WeakEventManager(Of IDataTableObject, EventArgs).RemoveHandler(_sourceList, "DataReloaded", AddressOf SourceList_UpdateList)
+            WeakEventManager(Of IDataTableObject, EventArgs).RemoveHandler(_sourceList, "DataRefreshed", AddressOf SourceList_UpdateList)
 
             _sourceList = Nothing
           End If

@@ -33,9 +33,7 @@ Public Module MetaDataHelperExtensions
             ' requested type. The PropertyInfo overloads go through GetCustomAttribute below,
             ' which matches only the exact type, so the two overloads can disagree for a derived
             ' attribute.
-            Dim displayAttribute = TryCast(propertyDescriptor.Attributes(GetType(DisplayAttribute)), DisplayAttribute)
-
-        Return displayAttribute
+            Return TryCast(propertyDescriptor.Attributes(GetType(DisplayAttribute)), DisplayAttribute)
     End Function
 
     ''' <summary>
@@ -523,9 +521,7 @@ Public Module MetaDataHelperExtensions
             Throw New ArgumentNullException("propertyInfo")
         End If
 
-        Dim attrib As EntityMemberMetadataAttribute = GetCustomAttribute(Of EntityMemberMetadataAttribute)(propertyInfo)
-
-            Return attrib
+        Return GetCustomAttribute(Of EntityMemberMetadataAttribute)(propertyInfo)
 
     End Function
 
@@ -632,9 +628,7 @@ Public Module MetaDataHelperExtensions
 
         ' This reads the class-level attribute off the property itself. It is found only when
         ' EntityClassMetadataAttribute was placed on this very property.
-        Dim attrib As EntityClassMetadataAttribute = GetCustomAttribute(Of EntityClassMetadataAttribute)(propertyInfo)
-
-            Return attrib
+        Return GetCustomAttribute(Of EntityClassMetadataAttribute)(propertyInfo)
 
     End Function
 

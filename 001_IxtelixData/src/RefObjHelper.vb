@@ -119,10 +119,10 @@ Friend NotInheritable Class RefObjHelper(Of TSource As IRefObjHelper, TRefObj)
                 RefCollectionUpdater.RefCollectionUnregister(DirectCast(refObj, IDataTableObject))
             End If
 
-            Dim icc = TryCast(CObj(refObj), INotifyHasChanges)
+            Dim hcRefObj = TryCast(CObj(refObj), INotifyHasChanges)
 
-            If icc IsNot Nothing Then
-                RemoveHandlerInternal(icc)
+            If hcRefObj IsNot Nothing Then
+                RemoveHandlerInternal(hcRefObj)
             End If
 
             Dim disp = TryCast(CObj(refObj), IDisposable)

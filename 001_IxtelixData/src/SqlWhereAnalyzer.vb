@@ -206,11 +206,11 @@ Public Module SqlWhereAnalyzer
                 End If
             End If
 
-            Dim scr As String = col.GetSource(0)
+            Dim src As String = col.GetSource(0)
 
-            If Not String.Equals(fld.FieldName, scr, StringComparison.InvariantCultureIgnoreCase) Then
+            If Not String.Equals(fld.FieldName, src, StringComparison.InvariantCultureIgnoreCase) Then
                 ' Replacement is case-sensitive and hits every occurrence of the field text.
-                whereStatement = whereStatement.Replace(fld.FieldName, scr)
+                whereStatement = whereStatement.Replace(fld.FieldName, src)
             End If
 
         Next

@@ -45,9 +45,7 @@ Friend Module TableNameStore
         If String.IsNullOrWhiteSpace(dataTableName) Then Throw New ArgumentNullException(NameOf(dataTableName))
         ' The caller's own entry is excluded and the name comparison ignores case. The result
         ' is True only when another instance uses the name.
-        Dim unique = (From itm In usedDtNamesPerInstancId Where (itm.Key <> instanceId) AndAlso String.Equals(itm.Value, dataTableName, StringComparison.InvariantCultureIgnoreCase)).Count()
-
-        Return unique <> 0
+        Return (From itm In usedDtNamesPerInstancId Where (itm.Key <> instanceId) AndAlso String.Equals(itm.Value, dataTableName, StringComparison.InvariantCultureIgnoreCase)).Count() <> 0
     End Function
 
     ''' <summary>
