@@ -39,11 +39,11 @@ Public Class DBInfoBase
     End Get
   End Property
 
-  Private _ConnErrMessage As Exception
+  Private _ConnException As Exception
 
   Public ReadOnly Property ConnException As Exception
     Get
-      Return _ConnErrMessage
+      Return _ConnException
     End Get
   End Property
 
@@ -224,13 +224,13 @@ Public Class DBInfoBase
     If Not Connection.State.HasFlag(ConnectionState.Open) Then
       Try
         _ConnectionIsValid = False
-        _ConnErrMessage = Nothing
+        _ConnException = Nothing
 
         Connection.Open()
 
         _ConnectionIsValid = True
       Catch ex As Exception
-        _ConnErrMessage = ex
+        _ConnException = ex
       End Try
     End If
   End Sub
@@ -363,7 +363,7 @@ Public Class DBInfoBase
         If Connection IsNot Nothing Then CloseConnection()
         ' Assigning Nothing to a Boolean sets it to False.
         _ConnectionIsValid = Nothing
-        _ConnErrMessage = Nothing
+        _ConnException = Nothing
         _DBAppInfo = Nothing
         _DBName = Nothing
         _DBServerName = Nothing

@@ -132,7 +132,7 @@ Public Module DataTypeConversion
     ' FindDataType returns the enum default when no map value matches, so this fallback runs
     ' only for names that are not in the map. A name that matches none of these checks comes
     ' back unchanged, as that default.
-    If dataType = 0 Then
+    If dataType = AtDataType.None Then
       ' Comparisons here and in FindDataType ignore case under the current culture. "IMAGE" and
       ' "Image" are treated the same.
       If String.Equals("image", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then

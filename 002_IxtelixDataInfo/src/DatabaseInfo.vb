@@ -222,11 +222,11 @@ Public NotInheritable Class DatabaseInfo
     ''' (Ausgenommen sind alle internen Tabellen als MSys...)
     ''' </summary>
     Private Function GetTables() As ReadOnlyCollection(Of String)
-        Dim ColList As New List(Of String)
+        Dim tableNames As New List(Of String)
         ' An empty schema list yields an empty list, and the Tables property caches it.
-        If ShemaTables.Count = 0 Then Return New ReadOnlyCollection(Of String)(ColList)
-        ColList.AddRange(ShemaTables.ToTableNameArray)
-        Return New ReadOnlyCollection(Of String)(ColList)
+        If ShemaTables.Count = 0 Then Return New ReadOnlyCollection(Of String)(tableNames)
+        tableNames.AddRange(ShemaTables.ToTableNameArray)
+        Return New ReadOnlyCollection(Of String)(tableNames)
     End Function
     ''' <summary>
     ''' Prüfen ob die View existiert
@@ -274,10 +274,10 @@ Public NotInheritable Class DatabaseInfo
         Return New ReadOnlyCollection(Of ShemaView)(lst)
     End Function
     Private Function GetViews() As ReadOnlyCollection(Of String)
-        Dim ColList As New List(Of String)
-        If ShemaViews.Count = 0 Then Return New ReadOnlyCollection(Of String)(ColList)
-        ColList.AddRange(ShemaViews.ToViewNameArray)
-        Return New ReadOnlyCollection(Of String)(ColList)
+        Dim viewNames As New List(Of String)
+        If ShemaViews.Count = 0 Then Return New ReadOnlyCollection(Of String)(viewNames)
+        viewNames.AddRange(ShemaViews.ToViewNameArray)
+        Return New ReadOnlyCollection(Of String)(viewNames)
     End Function
 #End Region
 
@@ -431,24 +431,24 @@ Public NotInheritable Class DatabaseInfo
         End Using
     End Function
     Private Function FillRelList(ByVal reader As DbDataReader) As ReadOnlyCollection(Of ForeignKey)
-        Dim ColList As New List(Of ForeignKey)
-        If reader Is Nothing Then Return New ReadOnlyCollection(Of ForeignKey)(ColList)
+        Dim fkList As New List(Of ForeignKey)
+        If reader Is Nothing Then Return New ReadOnlyCollection(Of ForeignKey)(fkList)
         Try
             While reader.Read
-                Dim Col As New ForeignKey(DBAppType)
+                Dim fk As New ForeignKey(DBAppType)
                 ' Ordinals are fixed by the resource query: 0 name, 1 FK table, 2 FK column, 3
                 ' PK table, 4 PK column, 7 disabled, 8 not trusted, 9 sequence. Ordinals 5 and
                 ' 6 are not read. GetString and GetBoolean throw on DBNull, so these columns
                 ' must never be null.
-                Col.Name = reader.GetString(0)
-                Col.FKTableName = reader.GetString(1)
-                Col.FKColumnName = reader.GetString(2)
-                Col.PKTableName = reader.GetString(3)
-                Col.PKColumnName = reader.GetString(4)
-                Col.IsDisabled = CBool(reader.GetValue(7))
-                Col.IsNotTrusted = CBool(reader.GetValue(8))
-                Col.Sequence = DbProviderExtensions.GetSqlInt32(reader, 9)
-                ColList.Add(Col)
+                fk.Name = reader.GetString(0)
+                fk.FKTableName = reader.GetString(1)
+                fk.FKColumnName = reader.GetString(2)
+                fk.PKTableName = reader.GetString(3)
+                fk.PKColumnName = reader.GetString(4)
+                fk.IsDisabled = CBool(reader.GetValue(7))
+                fk.IsNotTrusted = CBool(reader.GetValue(8))
+                fk.Sequence = DbProviderExtensions.GetSqlInt32(reader, 9)
+                fkList.Add(fk)
             End While
         Catch ex As Exception
             ' Any read failure discards the partial list. The original exception is kept as
@@ -457,8 +457,8 @@ Public NotInheritable Class DatabaseInfo
         End Try
         ' The full list is sorted once here, so the cached ForeignKeys are already in
         ' ForeignKey order.
-        ColList.Sort()
-        Return New ReadOnlyCollection(Of ForeignKey)(ColList)
+        fkList.Sort()
+        Return New ReadOnlyCollection(Of ForeignKey)(fkList)
     End Function
 
 #End Region
@@ -623,24 +623,24 @@ Public NotInheritable Class DatabaseInfo
     ''' <param name="reader">The dr read.</param>
     ''' <returns>The list</returns>
     Private Function FillPkList(ByVal reader As DbDataReader) As ReadOnlyCollection(Of PrimaryKey)
-        Dim ColList As New List(Of PrimaryKey)
-        If reader Is Nothing Then Return New ReadOnlyCollection(Of PrimaryKey)(ColList)
+        Dim pkList As New List(Of PrimaryKey)
+        If reader Is Nothing Then Return New ReadOnlyCollection(Of PrimaryKey)(pkList)
         Try
             While reader.Read
-                Dim Col As New PrimaryKey(DBAppType)
+                Dim pk As New PrimaryKey(DBAppType)
                 ' Ordinal 0 is not read. The mapping is 1 key name, 2 composite value, 3
                 ' column, 4 table. GetInt32 needs ordinal 2 to be a 32-bit integer.
-                Col.Name = reader.GetString(1)
-                Col.CompositeKey = reader.GetInt32(2)
-                Col.ColumnName = reader.GetString(3)
-                Col.TableName = reader.GetString(4)
-                ColList.Add(Col)
+                pk.Name = reader.GetString(1)
+                pk.CompositeKey = reader.GetInt32(2)
+                pk.ColumnName = reader.GetString(3)
+                pk.TableName = reader.GetString(4)
+                pkList.Add(pk)
             End While
         Catch ex As Exception
             ' Failure discards all rows read so far. The cause is kept as InnerException.
             Throw New InvalidOperationException("FillPkList - Fehler beim laden der Primary keys:" & vbNewLine & ex.Message, ex)
         End Try
-        Return New ReadOnlyCollection(Of PrimaryKey)(ColList)
+        Return New ReadOnlyCollection(Of PrimaryKey)(pkList)
     End Function
 #End Region
 
@@ -767,21 +767,21 @@ Public NotInheritable Class DatabaseInfo
         End Using
     End Function
     Private Function FillUkList(ByVal reader As DbDataReader) As ReadOnlyCollection(Of UniqueKey)
-        Dim ColList As New List(Of UniqueKey)
-        If reader Is Nothing Then Return New ReadOnlyCollection(Of UniqueKey)(ColList)
+        Dim ukList As New List(Of UniqueKey)
+        If reader Is Nothing Then Return New ReadOnlyCollection(Of UniqueKey)(ukList)
         Try
             While reader.Read
-                Dim Col As New UniqueKey(DBAppType)
+                Dim uk As New UniqueKey(DBAppType)
                 ' Ordinals: 0 key name, 1 table, 2 column. None of them may be DBNull.
-                Col.Name = reader.GetString(0)
-                Col.TableName = reader.GetString(1)
-                Col.ColumnName = reader.GetString(2)
-                ColList.Add(Col)
+                uk.Name = reader.GetString(0)
+                uk.TableName = reader.GetString(1)
+                uk.ColumnName = reader.GetString(2)
+                ukList.Add(uk)
             End While
         Catch ex As Exception
             Throw New InvalidOperationException("FillUkList - Fehler beim laden der Unique keys:" & vbNewLine & ex.Message, ex)
         End Try
-        Return New ReadOnlyCollection(Of UniqueKey)(ColList)
+        Return New ReadOnlyCollection(Of UniqueKey)(ukList)
     End Function
 #End Region
 
@@ -825,23 +825,23 @@ Public NotInheritable Class DatabaseInfo
     ''' <param name="reader">The dr read.</param>
     ''' <returns>The list</returns>
     Private Function FillConstraintList(ByVal reader As DbDataReader) As ReadOnlyCollection(Of Constraint)
-        Dim ColList As New List(Of Constraint)
-        If reader Is Nothing Then Return New ReadOnlyCollection(Of Constraint)(ColList)
+        Dim constraintList As New List(Of Constraint)
+        If reader Is Nothing Then Return New ReadOnlyCollection(Of Constraint)(constraintList)
         Try
             While reader.Read
-                Dim Col As New Constraint(DBAppType)
+                Dim constraintItem As New Constraint(DBAppType)
                 ' Ordinals: 0 table, 1 column, 2 constraint name, 3 definition. Only the
                 ' definition is read through GetSqlString instead of GetString.
-                Col.TableName = reader.GetString(0)
-                Col.ColumnName = reader.GetString(1)
-                Col.Name = reader.GetString(2)
-                Col.Definition = DbProviderExtensions.GetSqlString(reader, 3)
-                ColList.Add(Col)
+                constraintItem.TableName = reader.GetString(0)
+                constraintItem.ColumnName = reader.GetString(1)
+                constraintItem.Name = reader.GetString(2)
+                constraintItem.Definition = DbProviderExtensions.GetSqlString(reader, 3)
+                constraintList.Add(constraintItem)
             End While
         Catch ex As Exception
             Throw New InvalidOperationException("FillConstraintsList - Fehler beim laden der Constraints:" & vbNewLine & ex.Message, ex)
         End Try
-        Return New ReadOnlyCollection(Of Constraint)(ColList)
+        Return New ReadOnlyCollection(Of Constraint)(constraintList)
     End Function
 #End Region
 
@@ -1023,22 +1023,22 @@ Public NotInheritable Class DatabaseInfo
         End Using
     End Function
     Private Function FillPropList(ByVal reader As DbDataReader) As ReadOnlyCollection(Of ExtendedProperty)
-        Dim ColList As New List(Of ExtendedProperty)
-        If reader Is Nothing Then Return New ReadOnlyCollection(Of ExtendedProperty)(ColList)
+        Dim propList As New List(Of ExtendedProperty)
+        If reader Is Nothing Then Return New ReadOnlyCollection(Of ExtendedProperty)(propList)
         Try
             While reader.Read
-                Dim Col As New ExtendedProperty(DBAppType)
-                Col.Schema = reader.GetString(0)
-                Col.ObjectName = reader.GetString(1)
-                Col.ColumnName = reader.GetString(2)
-                Col.Name = reader.GetString(3)
-                Col.Value = DbProviderExtensions.GetSqlString(reader, 4)
-                ColList.Add(Col)
+                Dim prop As New ExtendedProperty(DBAppType)
+                prop.Schema = reader.GetString(0)
+                prop.ObjectName = reader.GetString(1)
+                prop.ColumnName = reader.GetString(2)
+                prop.Name = reader.GetString(3)
+                prop.Value = DbProviderExtensions.GetSqlString(reader, 4)
+                propList.Add(prop)
             End While
         Catch ex As Exception
             Throw New InvalidOperationException("FillPropList - Fehler beim laden der Extended Properties:" & vbNewLine & ex.Message, ex)
         End Try
-        Return New ReadOnlyCollection(Of ExtendedProperty)(ColList)
+        Return New ReadOnlyCollection(Of ExtendedProperty)(propList)
     End Function
 #End Region
 

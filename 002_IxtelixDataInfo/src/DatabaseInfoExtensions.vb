@@ -70,13 +70,11 @@ Public Module DatabaseInfoExtensions
         If String.IsNullOrWhiteSpace(columnName) Then _
             Return Nothing
 
-        Dim col As ShemaColumn = (From itm As ShemaColumn In colList
+        Return (From itm As ShemaColumn In colList
                                   Where
                                       String.Equals(itm.TableName, tableName, StringComparison.CurrentCultureIgnoreCase) AndAlso
                                       String.Equals(itm.ColumnName, columnName, StringComparison.CurrentCultureIgnoreCase)
                                 Select itm).FirstOrDefault
-
-        Return col
     End Function
 
     <Runtime.CompilerServices.Extension()>
@@ -92,12 +90,10 @@ Public Module DatabaseInfoExtensions
         If String.IsNullOrWhiteSpace(tableName) Then _
             Return Nothing
 
-        Dim tbl As ShemaTable = (From itm As ShemaTable In tblList
+        Return (From itm As ShemaTable In tblList
                                  Where
                                     String.Equals(itm.Name, tableName, StringComparison.CurrentCultureIgnoreCase)
                             Select itm).FirstOrDefault
-
-        Return tbl
     End Function
 
     <Runtime.CompilerServices.Extension()>
@@ -291,11 +287,8 @@ Public Module DatabaseInfoExtensions
 
         If Not File.Exists(filePath) Then Return Nothing
 
-        Dim result As ReadOnlyCollection(Of ForeignKey) =
-            LoadForeignKeys(dbInfo,
-                            filePath)
-
-        Return result
+        Return LoadForeignKeys(dbInfo,
+                               filePath)
 
         '<fertig>
     End Function

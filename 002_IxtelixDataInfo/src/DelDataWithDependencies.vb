@@ -223,11 +223,10 @@ Public Module DelDataWithDependencies
                     ' resolved recursively.
                     While dbDataReader.Read
                         For Each fkTbl In fkTbls
-                            Dim tmpFkTbl As String = fkTbl
                             ' All relations from this child table are combined into one
                             ' expression joined with AND, so a composite foreign key becomes a
                             ' single condition over all its columns.
-                            Dim relListFkTbl = (From itm In relList Where String.Equals(itm.FKTableName, tmpFkTbl, StringComparison.CurrentCultureIgnoreCase)).ToList
+                            Dim relListFkTbl = (From itm In relList Where String.Equals(itm.FKTableName, fkTbl, StringComparison.CurrentCultureIgnoreCase)).ToList
                             Dim dic As New Dictionary(Of ShemaColumn, Object)
                             For Each fkListFkTbl In relListFkTbl
                                 ' pkCols fixes the column order of the SELECT built by
@@ -240,10 +239,10 @@ Public Module DelDataWithDependencies
                                 Dim val = dbDataReader.GetValue(index)
                                 ' Dictionary.Add throws if the same child column appears twice
                                 ' for one child table.
-                                dic.Add(dbInfo.GetColumn(tmpFkTbl, fkListFkTbl.FKColumnName), val)
+                                dic.Add(dbInfo.GetColumn(fkTbl, fkListFkTbl.FKColumnName), val)
                             Next
                             Dim delStmnt As String = CreateDelWhereExpression(dbInfo, dic)
-                            result.Add(New FkTblDelWhereExpr(tmpFkTbl, delStmnt))
+                            result.Add(New FkTblDelWhereExpr(fkTbl, delStmnt))
                         Next
                     End While
                     dbDataReader.Close()
@@ -365,8 +364,7 @@ Public Module DelDataWithDependencies
             sb.Append(" = ")
             ' Values are written into the SQL as literals, formatted according to the provider
             ' type of the child column's DataType.
-            Dim tmpSqlVal = SqlSringHelper.SqlGetValueString(keyVal.Value, dbInfo.GetProviderDotNetType(keyVal.Key.DataType))
-            sb.Append(tmpSqlVal)
+            sb.Append(SqlSringHelper.SqlGetValueString(keyVal.Value, dbInfo.GetProviderDotNetType(keyVal.Key.DataType)))
             sb.Append(")")
         Next
         Return sb.ToString

@@ -89,13 +89,13 @@ Public Class ShemaTable
         If obj Is Nothing OrElse Not Me.GetType() Is obj.GetType() Then
             Return False
         End If
-        Dim tmp As ShemaTable = CType(obj, ShemaTable)
+        Dim other As ShemaTable = CType(obj, ShemaTable)
 
         ' Equality uses only catalog, schema and name, ignoring case under the current culture;
         ' hierarchy and sort fields play no part.
-        If Not String.Equals(Catalog, tmp.Catalog, StringComparison.CurrentCultureIgnoreCase) Then Return False
-        If Not String.Equals(Schema, tmp.Schema, StringComparison.CurrentCultureIgnoreCase) Then Return False
-        If Not String.Equals(Name, tmp.Name, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Catalog, other.Catalog, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Schema, other.Schema, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Name, other.Name, StringComparison.CurrentCultureIgnoreCase) Then Return False
 
         Return True
     End Function

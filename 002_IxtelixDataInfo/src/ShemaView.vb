@@ -52,13 +52,13 @@ Public Class ShemaView
         If obj Is Nothing OrElse Not Me.GetType() Is obj.GetType() Then
             Return False
         End If
-        Dim tmp As ShemaView = CType(obj, ShemaView)
+        Dim other As ShemaView = CType(obj, ShemaView)
 
         ' Matching ignores case under the current culture, so "dbo" and "DBO" count as the same
         ' schema.
-        If Not String.Equals(Catalog, tmp.Catalog, StringComparison.CurrentCultureIgnoreCase) Then Return False
-        If Not String.Equals(Schema, tmp.Schema, StringComparison.CurrentCultureIgnoreCase) Then Return False
-        If Not String.Equals(Name, tmp.Name, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Catalog, other.Catalog, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Schema, other.Schema, StringComparison.CurrentCultureIgnoreCase) Then Return False
+        If Not String.Equals(Name, other.Name, StringComparison.CurrentCultureIgnoreCase) Then Return False
 
         Return True
     End Function
