@@ -564,9 +564,7 @@ Public Module DbProviderExtensions
             ' CInt rounds rather than truncates, using banker's rounding: a Decimal 2.5
             ' becomes 2 and 3.5 becomes 4. Values outside the Int32 range, such as a BIGINT of
             ' 3000000000, throw an OverflowException, which is wrapped below.
-            Dim val As Integer = CInt(reader.GetValue(ordinal))
-
-            Return val
+            Return CInt(reader.GetValue(ordinal))
         Catch ex As Exception
             Throw New InvalidOperationException($"GetSqlInt32 - Error: " & ex.Message, ex)
         End Try
@@ -589,7 +587,7 @@ Public Module DbProviderExtensions
             If reader.IsDBNull(ordinal) Then Return ""
             ' GetString does not convert, so a numeric or date column throws an
             ' InvalidCastException, which is wrapped below.
-            Return CType(reader.GetString(ordinal), String)
+            Return reader.GetString(ordinal)
         Catch ex As Exception
             Throw New InvalidOperationException($"GetSqlString - Error: " & ex.Message, ex)
         End Try
