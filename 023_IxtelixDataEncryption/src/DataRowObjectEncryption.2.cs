@@ -83,7 +83,7 @@ namespace Ixtelix.Data.Encryption
             bool changeEvent = this.RaiseChangeEvents;
             this.RaiseChangeEvents = false;
             T result = new T();
-            ((DataRowObjectEncryption<TManager>)result)._manager = this._manager;
+            result._manager = this._manager;
             this.CopyPrps(result);
             this.RaiseChangeEvents = changeEvent;
             return result;

@@ -91,17 +91,17 @@ namespace Ixtelix.Data.Encryption
             {
                 // Invariant culture keeps numbers stable when written, e.g. 1.5 becomes "1.5", and
                 // ConvertValue reads doubles, date-times and dates back with the same culture.
-                string value2 = System.Convert.ToString(value, CultureInfo.InvariantCulture);
+                string plainText = System.Convert.ToString(value, CultureInfo.InvariantCulture);
 
                 // With no column key the single-argument Encode is used; with a key that key is
                 // passed on.
                 if (string.IsNullOrWhiteSpace(settings.EncryptionKey))
                 {
-                    base.SetRowValue<string>(fieldName, System.Text.Crypting.Encode(value2), relPropertyName);
+                    base.SetRowValue<string>(fieldName, System.Text.Crypting.Encode(plainText), relPropertyName);
                 }
                 else
                 {
-                    base.SetRowValue<string>(fieldName, System.Text.Crypting.Encode(value2, settings.EncryptionKey), relPropertyName);
+                    base.SetRowValue<string>(fieldName, System.Text.Crypting.Encode(plainText, settings.EncryptionKey), relPropertyName);
                 }
             }
         }
@@ -118,7 +118,7 @@ namespace Ixtelix.Data.Encryption
                 // Each case matches one DBType constant held in the DecryptionDataType setting.
                 case (int)DBType.String:
                     {
-                        result = value.ToString();
+                        result = value;
                         break;
                     }
                 case (int)DBType.Integer:
