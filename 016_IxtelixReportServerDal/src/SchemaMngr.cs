@@ -52,7 +52,7 @@ namespace Ixtelix.ReportServer.Dal
                     }
                     else
                     {
-                        throw new InvalidOperationException(string.Format("Schema für die Tabelle wurde nicht gefunden!"));
+                        throw new InvalidOperationException("Schema für die Tabelle wurde nicht gefunden!");
                     }
                 }
             }

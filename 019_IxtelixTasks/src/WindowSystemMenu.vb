@@ -79,10 +79,10 @@ Public Module WindowSystemMenu
         Dim hMenu = GetSystemMenu(hWnd, False)
         If hMenu = IntPtr.Zero Then Exit Sub
 
-        Dim state As UInt32 = If(Not enabled, CUInt(MF_GRAYED), MF_ENABLED)
+        Dim state As UInt32 = If(Not enabled, MF_GRAYED, MF_ENABLED)
         ' MF_BYCOMMAND picks the item by its SC_CLOSE ID, not by position. DrawMenuBar then
         ' redraws so the change shows.
-        EnableMenuItem(hMenu, SC_CLOSE, CUInt(MF_BYCOMMAND Or state))
+        EnableMenuItem(hMenu, SC_CLOSE, MF_BYCOMMAND Or state)
         DrawMenuBar(hWnd)
 
     End Sub

@@ -94,9 +94,8 @@ Public Class RptTreeViewCtrl 'must be public to be exposed through COM
 
         ' Forces style template 0. The theme is applied here only to a tree that already exists,
         ' because that tree is not rebuilt by this check.
-        If Not ReportServerManager.StyleTemplateNr = 0 Then
-            Const styleTemplateNr As Api.TemplateName = CType(0, Api.TemplateName)
-            ReportServerManager.StyleTemplateNr = styleTemplateNr
+        If Not ReportServerManager.StyleTemplateNr = Api.TemplateName.Classic Then
+            ReportServerManager.StyleTemplateNr = Api.TemplateName.Classic
             If RptTreeViewControl1 IsNot Nothing Then
                 ThemeSelector.ApplyTheme(RptTreeViewControl1, ReportServerManager.StyleTemplateNr)
             End If
@@ -288,12 +287,8 @@ Public Class RptTreeViewCtrl 'must be public to be exposed through COM
     Private Shared Function RegFileGen(
             ByVal t As Type, ByVal customCodeBasePath As String) _
             As String
-        Dim result As String
-
-        result = ComRegistration.RegFileGenControl(
+        Return ComRegistration.RegFileGenControl(
             t, customCodeBasePath, BitmapId.ToString)
-
-        Return result
     End Function
 
     Private Sub InteropUserControl_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Click
