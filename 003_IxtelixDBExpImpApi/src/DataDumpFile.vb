@@ -191,8 +191,7 @@ Public Class DataDumpFile
     Friend Function CreateRowReader(impTable As ImportData) As RowReader
         If impTable Is Nothing Then Throw New ArgumentNullException(NameOf(impTable))
 
-        Dim rowReader As New RowReader(Me, impTable, False)
-        Return rowReader
+        Return New RowReader(Me, impTable, False)
     End Function
 
     ''' <summary>
@@ -356,8 +355,7 @@ Public Class DataDumpFile
             dataDmpFile = DumpFile.OpenDataDump()
         End If
         ' UTF-8 is used until a header supplies its own encoding.
-        Dim reader As New StreamReader(dataDmpFile, If(Me.Header?.TextEncoding, Encoding.UTF8))
-        Return reader
+        Return New StreamReader(dataDmpFile, If(Me.Header?.TextEncoding, Encoding.UTF8))
     End Function
 
     Friend Sub UpdateTargetInfos(dbInfo As DatabaseInfo)

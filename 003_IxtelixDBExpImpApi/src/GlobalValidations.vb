@@ -236,8 +236,7 @@ Public Module GlobalValidations
 
     Private Function DefaultValueIfNotExist(ByVal dbName As String) As String
         CreateDirectory($"{GetTempPath()}IxtelixLogFile")
-        Dim res As String = $"{GetTempPath()}IxtelixLogFile\{CreateLogFileName(dbName)}"
-        Return res
+        Return $"{GetTempPath()}IxtelixLogFile\{CreateLogFileName(dbName)}"
     End Function
     ''' <summary>
     ''' The base name is "LogDBExpImp", or "LogDBExpImp_&lt;dbName&gt;" when a database name is
@@ -549,7 +548,7 @@ Public Module GlobalValidations
 
                     Try
                         Dim manager = SingletonPattern.GetInstance(strConn, args)
-                        If Not manager.OpenConnection2() Then
+                        If Not manager.TryOpenConnection() Then
                             Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)
                             Return False
                         Else
@@ -576,7 +575,7 @@ Public Module GlobalValidations
         SingletonPattern.RebootInstance()
         Try
             Dim manager = SingletonPattern.GetInstance(strConn, args)
-            If Not manager.OpenConnection2() Then
+            If Not manager.TryOpenConnection() Then
                 Select Case args.Conn
                     Case ConnType.ODBC
                         Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-odbc : {args.Odbc}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)

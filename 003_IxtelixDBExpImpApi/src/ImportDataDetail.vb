@@ -133,7 +133,7 @@ Friend Class ImportDataDetail
 
         Me._DataTypeString = New DataTypeString(strValue)
         ' An unrecognised type falls back to a string type but keeps the parsed maximum length.
-        If Me._DataTypeString.IdDataType = 0 Then
+        If Me._DataTypeString.IdDataType = AtDataType.Undefined Then
             Me._DataTypeString = New DataTypeString(AtDataType.DbString, Me._DataTypeString.CharacterMax)
         End If
 

@@ -228,7 +228,7 @@ Public Class ImportTask
 
             ' Uses the same filter as the data load, so keys are only set up for tables that will
             ' later be imported.
-            If dataFile.TableFilteringActive AndAlso DirectCast(tableData, ImportData).TableInfo.FromTextfile Then
+            If dataFile.TableFilteringActive AndAlso tableData.TableInfo.FromTextfile Then
                 If Not tableData.IsExistsInDB Then
                     Log.WarningFormat("Die Tabelle ""{0}"" ist in der Zieldatenbank nicht vorhanden.", tableData.TableName)
                 ElseIf tableData.RowCount = 0 Then
@@ -285,7 +285,7 @@ Public Class ImportTask
 
                     ' A table is only imported when filtering is active and its TableInfo is
                     ' marked FromTextfile. Every other table is skipped with a warning.
-                    If dataFile.TableFilteringActive AndAlso DirectCast(tableData, ImportData).TableInfo.FromTextfile Then
+                    If dataFile.TableFilteringActive AndAlso tableData.TableInfo.FromTextfile Then
                         If Not tableData.IsExistsInDB Then
                             Log.WarningFormat("Die Tabelle ""{0}"" ist in der Zieldatenbank nicht vorhanden.", tableData.TableName)
                         ElseIf tableData.RowCount = 0 Then
@@ -357,7 +357,7 @@ Public Class ImportTask
                     End If
 
 
-                    If dataFile.TableFilteringActive AndAlso DirectCast(tableData, ImportData).TableInfo.FromTextfile Then
+                    If dataFile.TableFilteringActive AndAlso tableData.TableInfo.FromTextfile Then
                         If Not tableData.IsExistsInDB Then
                             Log.WarningFormat("Die Tabelle ""{0}"" ist in der Zieldatenbank nicht vorhanden.", tableData.TableName)
                         ElseIf tableData.RowCount = 0 Then

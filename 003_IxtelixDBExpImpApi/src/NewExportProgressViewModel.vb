@@ -271,36 +271,36 @@ Public Class NewExportProgressViewModel
             RegulateSpeed(remaining)
             ' Each row line starts with "V|" and every field is followed by "|". Fields 5 and abc
             ' give "V|5|abc|", encrypted as a whole when Crypted is set.
-            Dim sourceFieldValue As String = "V|"
+            Dim rowLine As String = "V|"
             For i As Integer = 0 To matrixData.FieldCount - 1
                 If closeWin Then
                     Return IsSuccessfully
                 End If
-                Dim sourceFieldName As Object = matrixData.GetValue(i)
-                sourceFieldName = Utils.FormatingLineBreakText(sourceFieldName.ToString)
-                sourceFieldName = Utils.ConvertIfBooleanToString(sourceFieldName.ToString)
-                sourceFieldName = Utils.FormatingDelimiters(sourceFieldName.ToString)
-                If sourceFieldName.Equals("System.Byte[]") Then
+                Dim fieldText As Object = matrixData.GetValue(i)
+                fieldText = Utils.FormatingLineBreakText(fieldText.ToString)
+                fieldText = Utils.ConvertIfBooleanToString(fieldText.ToString)
+                fieldText = Utils.FormatingDelimiters(fieldText.ToString)
+                If fieldText.Equals("System.Byte[]") Then
                     ' A Byte() value prints as its type name and is replaced by a non-negative
                     ' hash, built with the same expression that names the files of tables without
                     ' a primary key. Math.Abs throws OverflowException if the hash is
                     ' Integer.MinValue.
-                    sourceFieldName = Math.Abs(String.Join(",", matrixData.GetValue(i)).GetHashCode)
+                    fieldText = Math.Abs(String.Join(",", matrixData.GetValue(i)).GetHashCode)
                 End If
                 ' This check comes after the text conversions, so NULL and the fixed day-first
                 ' date with milliseconds replace whatever those conversions produced.
                 If Equals(matrixData.GetValue(i), DBNull.Value) Then
-                    sourceFieldName = "NULL"
+                    fieldText = "NULL"
                 ElseIf matrixData.GetFieldType(i) Is GetType(DateTime) Then
                     Dim date1 As Date = CDate(matrixData.GetValue(i))
-                    sourceFieldName = date1.ToString("dd.MM.yyyy HH:mm:ss.fff")
+                    fieldText = date1.ToString("dd.MM.yyyy HH:mm:ss.fff")
                 End If
-                sourceFieldValue &= $"{sourceFieldName}|"
+                rowLine &= $"{fieldText}|"
                 If closeWin Then
                     Return IsSuccessfully
                 End If
             Next
-            listData.Add(CryptedTextIsYes(sourceFieldValue))
+            listData.Add(CryptedTextIsYes(rowLine))
             countRows += 1
             count += 1
 
@@ -359,7 +359,7 @@ Public Class NewExportProgressViewModel
                         ' Both readers must return one leading column. File columns start at index
                         ' 1, in the order of listColumnWithFiles.
                         Dim binaryData As Object = matrixDataFiles.GetValue(cell + 1)
-                        Dim binaryData2 As Byte() = CType(binaryData, Byte())
+                        Dim bytes As Byte() = CType(binaryData, Byte())
                         If Not isPk Then
                             newHash = Math.Abs(String.Join(",", binaryData).GetHashCode).ToString
                         End If
@@ -367,7 +367,7 @@ Public Class NewExportProgressViewModel
                         ' table Orders gives BinaryData\Orders\42.Photo. Only the first primary
                         ' key column names the file.
                         Dim fileNameWithExtension As String = $"{newHash}.{listColumnWithFiles(cell)}"
-                        UtilsFile.CreateFile($"{pathExport}\BinaryData\{table.TableName}\{fileNameWithExtension}", binaryData2)
+                        UtilsFile.CreateFile($"{pathExport}\BinaryData\{table.TableName}\{fileNameWithExtension}", bytes)
                     Catch ex As Exception
 
                     End Try
@@ -410,16 +410,16 @@ Public Class NewExportProgressViewModel
     ''' asking; once closeWin is set it returns False.
     ''' </summary>
     Friend Function TryClose() As Boolean
-        Dim closewin2 As Boolean
+        Dim canClose As Boolean
         If closeWinFiles Then
-            closewin2 = True
+            canClose = True
         ElseIf closeWin Then
             Return False
         Else
             Utils.Log.Debug("Window_Closing: Press")
             Try
                 If Utils.QuestionError(GlobalStrings.AreYouReallyWantToClose, GlobalStrings.Closing) Then
-                    closewin2 = True
+                    canClose = True
                 Else
                     ArgumentsExtension.CloseConsole(Arguments.Silent)
                 End If
@@ -437,7 +437,7 @@ Public Class NewExportProgressViewModel
                 End If
             End Try
         End If
-        Return closewin2
+        Return canClose
     End Function
 
 #End Region

@@ -287,7 +287,7 @@ Public Class NewImportProgressViewModel
                         Dim data As List(Of String) = Utils.ConvertStringToArray(line)
 
                         'Obtener el id del elemento en la primera posicion
-                        Dim id As String = data.Item(0).ToString
+                        Dim id As String = data.Item(0)
                         data.RemoveAt(0)
 
                         'Procesar la linea
@@ -346,7 +346,7 @@ Public Class NewImportProgressViewModel
                                             strInsValues += "?,"
                                         End If
                                     Next
-                                    strInsValues = Utils.RemoveFirstChar(strInsValues)
+                                    strInsValues = Utils.RemoveLastChar(strInsValues)
                                     strInsValues += "),"
 
                                     Call AddTableWithSkippableColumnsToFile(importData)
@@ -436,7 +436,7 @@ Public Class NewImportProgressViewModel
                     Dim data = Utils.ConvertStringToArray(line)
 
                     'Obtener el id del elemento en la primera posicion
-                    Dim id = data.Item(0).ToString
+                    Dim id = data.Item(0)
                     data.RemoveAt(0)
 
                     'Procesar la linea
@@ -718,7 +718,7 @@ Public Class NewImportProgressViewModel
                     Dim data = Utils.ConvertStringToArray(line)
 
                     'Obtener el id del elemento en la primera posicion
-                    Dim id = data.Item(0).ToString
+                    Dim id = data.Item(0)
                     data.RemoveAt(0)
 
                     'Procesar la linea
@@ -844,7 +844,7 @@ Public Class NewImportProgressViewModel
                     Dim data = Utils.ConvertStringToArray(line)
 
                     'Obtener el id del elemento en la primera posicion
-                    Dim id = data.Item(0).ToString
+                    Dim id = data.Item(0)
                     data.RemoveAt(0)
 
                     'Procesar la linea
@@ -967,8 +967,7 @@ Public Class NewImportProgressViewModel
     Public Function DecryptedTextIsYes(value As String) As String
 
         If Arguments.Crypted Then
-            Dim line = DecryptData.DecryptLine(value)
-            Return line
+            Return DecryptData.DecryptLine(value)
         Else
             Return value
         End If
@@ -977,8 +976,7 @@ Public Class NewImportProgressViewModel
 
     Private Function CryptedTextIsYes(value As String) As String
         If Arguments.Crypted Then
-            Dim line = New EncryptData().Encrypt(value, Arguments.Silent)
-            Return line
+            Return New EncryptData().Encrypt(value, Arguments.Silent)
         Else
             Return value
         End If

@@ -9,16 +9,13 @@ Friend Module ReadDataOfTable
     Public Function GetDataOfTableToDbDataReader(ByVal table As TableInfo) As DbDataReader
         Dim strSql As String = String.Format("SELECT * FROM {0}", Utils.GetClausule(table))
 
-        Dim dbReader As DbDataReader = SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
-
-        Return dbReader
+        Return SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
     End Function
 
     Friend Function GetFileOfFileStorageToDbDataReader(primaryKey As String, columListWithFiles As List(Of String), table As TableInfo) As DbDataReader
         ' Only the key name is bracketed. The file column names are joined exactly as passed.
         Dim strSql As String = String.Format("SELECT [{0}], {1} FROM {2}", primaryKey, Utils.ConvertListToString(columListWithFiles, ","), Utils.GetClausule(table))
-        Dim dbReader As DbDataReader = SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
-        Return dbReader
+        Return SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
     End Function
     Friend Function GetFileOfFileStorageToDbDataReaderNotPK(columListWithFiles As List(Of String), table As TableInfo) As DbDataReader
         ' Without a key, the first file column is the sort column, and an empty list throws here.
@@ -27,8 +24,7 @@ Friend Module ReadDataOfTable
 
         Dim strSql As String = String.Format("SELECT  RANK() OVER (ORDER BY {0} ASC) as NRO, {1} FROM {2}", primaryKey, Utils.ConvertListToString(columListWithFiles, ","), Utils.GetClausule(table))
 
-        Dim dbReader As DbDataReader = SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
-        Return dbReader
+        Return SingletonPattern.GetInstance().GetSqlDataReaderbyQuery(strSql)
     End Function
 
 End Module

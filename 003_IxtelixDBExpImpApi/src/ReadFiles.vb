@@ -7,9 +7,7 @@ Friend Class ReadFiles
     ' The file is read outside the Try, so a missing file is not wrapped in the error below.
     Dim content As String = File.ReadAllText($"{path}\data_sta.txt", Encoding.Default)
     Try
-      Dim breite As Integer
-      breite = CInt(content)
-      Return breite
+      Return CInt(content)
     Catch ex As Exception
       Utils.Log.Error(ex)
       Throw New Exception($"File: {path}\data_sta.txt{vbNewLine}Not is Integer")

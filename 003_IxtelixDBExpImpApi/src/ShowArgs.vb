@@ -11,8 +11,8 @@ Friend Class ShowArgs
   ''' <summary>
   ''' This overload takes a flag the caller has already parsed.
   ''' </summary>
-  Public Shared Sub ShowLogo(clArgs As Boolean, silent As Boolean)
-    If clArgs Then
+  Public Shared Sub ShowLogo(show As Boolean, silent As Boolean)
+    If show Then
       Console.WriteLine(GlobalStrings.Logo)
       ArgumentsExtension.CloseConsole(silent)
     End If
@@ -26,8 +26,8 @@ Friend Class ShowArgs
     End If
   End Sub
 
-  Public Shared Sub ShowHelp(clArgs As Boolean, silent As Boolean)
-    If clArgs Then
+  Public Shared Sub ShowHelp(show As Boolean, silent As Boolean)
+    If show Then
       Console.WriteLine(GlobalStrings.HelpText)
       ArgumentsExtension.CloseConsole(silent)
     End If
@@ -44,8 +44,8 @@ Friend Class ShowArgs
     End If
   End Sub
 
-  Public Shared Sub ShowVersion(clArgs As Boolean, silent As Boolean)
-    If clArgs Then
+  Public Shared Sub ShowVersion(show As Boolean, silent As Boolean)
+    If show Then
       Dim exeVer As String = Utils.GetExeVersion()
       Dim exeName As String = Utils.GetExeName()
       Dim exeYear As String = Utils.GetYear()

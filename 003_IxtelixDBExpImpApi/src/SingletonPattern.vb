@@ -69,7 +69,7 @@ Friend Class SingletonPattern
     ''' Returns False only on an OdbcException. Any other exception from BeginTransaction reaches
     ''' the caller.
     ''' </summary>
-    Public Function OpenConnection2() As Boolean
+    Public Function TryOpenConnection() As Boolean
         Try
             BeginTransaction()
 
@@ -87,13 +87,13 @@ Friend Class SingletonPattern
     Public Sub Rollback()
         DBInfo.RollbackTransaction()
         ' Closing after rollback means the next unit of work must call BeginTransaction again.
-        Me.CloseConnection2()
+        Me.CloseConnection()
     End Sub
 
     Public Sub Commit()
         DBInfo.CommitTransaction()
         ' Closing after commit means the next unit of work must call BeginTransaction again.
-        Me.CloseConnection2()
+        Me.CloseConnection()
     End Sub
 
     Public Function GetServer() As String
@@ -101,7 +101,7 @@ Friend Class SingletonPattern
             Return DBInfo.Connection.DataSource
         Catch ex As Odbc.OdbcException
             Utils.Log.Error(ex)
-            ShowError(ex.Message.ToString, isSilent)
+            ShowError(ex.Message, isSilent)
             Return String.Empty
         End Try
     End Function
@@ -111,12 +111,12 @@ Friend Class SingletonPattern
             Return DBInfo.Connection.Database
         Catch ex As Odbc.OdbcException
             Utils.Log.Error(ex)
-            ShowError(ex.Message.ToString, isSilent)
+            ShowError(ex.Message, isSilent)
             Return String.Empty
         End Try
     End Function
 
-    Public Sub CloseConnection2()
+    Public Sub CloseConnection()
         Try
             ' A connection that is not open is left alone, so calling this twice is harmless.
             If DBInfo.Connection.State = ConnectionState.Open Then
@@ -144,8 +144,8 @@ Friend Class SingletonPattern
         Catch ex As Odbc.OdbcException
             Utils.Log.Debug("QueryError: " & query)
             Utils.Log.Error(ex)
-            ShowError(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message.ToString), isSilent)
-            Throw New InvalidOperationException(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message.ToString))
+            ShowError(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message), isSilent)
+            Throw New InvalidOperationException(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message))
         End Try
     End Function
 
@@ -234,8 +234,8 @@ Friend Class SingletonPattern
         Catch ex As Odbc.OdbcException
             success = False
             Utils.Log.Error(ex)
-            ShowError(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message.ToString), isSilent)
-            Throw New InvalidOperationException(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message.ToString))
+            ShowError(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message), isSilent)
+            Throw New InvalidOperationException(String.Format("Error while executing the query: {0}{1}Error: {2} {3}", vbCrLf, vbCrLf, vbCrLf, ex.Message))
         End Try
         Return result
     End Function
@@ -255,8 +255,8 @@ Friend Class SingletonPattern
                 sValues = sValues & "?,"
             End If
         Next
-        sColumns = RemoveFirstChar(sColumns)
-        sValues = RemoveFirstChar(sValues)
+        sColumns = RemoveLastChar(sColumns)
+        sValues = RemoveLastChar(sValues)
         sColumns = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}); ", impData.TableName, sColumns, sValues)
         ' Binary files are looked up in <path>\BinaryData\<TableName>.
         pathImport = String.Format("{0}\BinaryData\{1}", path, impData.TableName)
@@ -358,7 +358,7 @@ Friend Class SingletonPattern
                 End If
             End If
         Next
-        iColumns = RemoveFirstChar(iColumns)
+        iColumns = RemoveLastChar(iColumns)
         Dim strQuery As String = String.Format("UPDATE [{0}] SET {1} WHERE [{2}] = ?", impData.TableName,
                                              iColumns, primaryKeyImportDataDetail.ColumnName)
 
@@ -445,8 +445,8 @@ Friend Class SingletonPattern
             sValues = sValues & "?,"
         Next
 
-        sColumns = RemoveFirstChar(sColumns)
-        sValues = RemoveFirstChar(sValues)
+        sColumns = RemoveLastChar(sColumns)
+        sValues = RemoveLastChar(sValues)
 
         sColumns = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}); ", impData.TableName, sColumns, sValues)
 
@@ -516,7 +516,7 @@ Friend Class SingletonPattern
                 strCommand = strCommand & String.Format("[{0}],", impData(sc).ColumnName)
             End If
         Next
-        strCommand = RemoveFirstChar(strCommand)
+        strCommand = RemoveLastChar(strCommand)
         ' Ends with "VALUES " so the caller can append one value group per row. Those groups are
         ' bound by AddAndAssingParameters.
         strCommand = String.Format("INSERT INTO [{0}] ({1}) VALUES ", impData.TableName, strCommand)

@@ -75,8 +75,7 @@ Public Class TableInfoCollection
     Public Function Find(tableName As String) As TableInfo
         If String.IsNullOrWhiteSpace(tableName) Then Return Nothing
         ' Returns the first match when a name occurs more than once.
-        Dim foundItem = Me.Where(Function(itm) String.Equals(itm.TableName, tableName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault
-        Return foundItem
+        Return Me.Where(Function(itm) String.Equals(itm.TableName, tableName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault
     End Function
 
 

@@ -177,9 +177,7 @@ Public Class ColumnInfoCollection : Inherits Collections.ObjectModel.Collection(
     End If
 
     ' Uses the same case-insensitive name match as Equals and returns the first hit, or Nothing.
-    Dim dti As ColumnInfo = (From itm As ColumnInfo In Me Where String.Equals(itm.ColName, colName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
-
-    Return dti
+    Return (From itm As ColumnInfo In Me Where String.Equals(itm.ColName, colName, StringComparison.CurrentCultureIgnoreCase)).FirstOrDefault()
   End Function
 
   Protected Overrides Sub InsertItem(index As Integer, item As ColumnInfo)

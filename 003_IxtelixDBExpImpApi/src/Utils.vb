@@ -378,7 +378,7 @@ Friend Class Utils
         Return line
     End Function
 
-    Public Shared Function RemoveFirstChar(ByVal value As String) As String
+    Public Shared Function RemoveLastChar(ByVal value As String) As String
         ' Drops the final character of the text. An empty string throws.
         Return value.Remove(value.Length - 1)
     End Function
@@ -424,15 +424,15 @@ Friend Class Utils
     Public Shared Function GetFlavour(flavour As Integer) As String
         Dim msg As String = String.Empty
         Select Case flavour
-            Case 1
+            Case FlavourType.Obolus
                 msg = "Obolus"
-            Case 2
+            Case FlavourType.Columna
                 msg = "Columna"
-            Case 3
+            Case FlavourType.Vastum
                 msg = "Vastum"
-            Case 4
+            Case FlavourType.Sage50
                 msg = "Sage 50"
-            Case 5
+            Case FlavourType.ReportServer
                 msg = "Report Server"
             Case Else
                 msg = "Unknown"
@@ -443,11 +443,11 @@ Friend Class Utils
     Public Shared Function GetTypeDB(dbType As Integer) As String
         Dim msg As String = String.Empty
         Select Case dbType
-            Case 1
+            Case DataBaseType.MSSqlServer
                 msg = "MS SQL Server"
-            Case 2
+            Case DataBaseType.Sybase
                 msg = "Sybase"
-            Case 3
+            Case DataBaseType.Postgress
                 msg = "Postgress"
             Case Else
                 msg = "Unknown"
@@ -500,7 +500,7 @@ Friend Class Utils
     Public Overloads Shared Function ConvertIdToDotNetType(index As String, dbAppType As DBAppType) As Type
         Dim dt As DataTypeString = New DataTypeString(index)
         ' An id of 0 falls back to VarChar and keeps the parsed length.
-        If dt.IdDataType = 0 Then
+        If dt.IdDataType = AtDataType.Undefined Then
             dt = New DataTypeString(AtDataType.VarChar, dt.CharacterMax)
         End If
         Dim dataType As String = Ixtelix.Data.Info.DatabaseInfo.GetDataType(dt.IdDataType, dbAppType)
@@ -509,14 +509,14 @@ Friend Class Utils
 
     Public Shared Function ConvertIdToLength(index As String) As Integer
         Dim dt As DataTypeString = New DataTypeString(index)
-        If dt.IdDataType = 0 Then
+        If dt.IdDataType = AtDataType.Undefined Then
             dt = New DataTypeString(AtDataType.VarChar, dt.CharacterMax)
         End If
         Return dt.CharacterMax
     End Function
     Public Shared Function ConvertIdToTypeName(index As String, dbAppType As DBAppType) As String
         Dim dt As DataTypeString = New DataTypeString(index)
-        If dt.IdDataType = 0 Then
+        If dt.IdDataType = AtDataType.Undefined Then
             dt = New DataTypeString(AtDataType.VarChar, dt.CharacterMax)
         End If
         Return Ixtelix.Data.Info.DatabaseInfo.GetDataType(dt.IdDataType, dbAppType)

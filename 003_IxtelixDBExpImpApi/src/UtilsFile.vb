@@ -353,7 +353,7 @@ Friend Class UtilsFile
         ' Returns full paths of top-level files only.
         Dim lista As String() = IO.Directory.GetFiles(path)
         For Each item As String In lista
-            result.Add(item.ToString)
+            result.Add(item)
         Next
         Return result
     End Function
