@@ -91,7 +91,7 @@ Friend Class SourceCodeGeneration
 
 		For Each paramType As ParameterType In paramsTypes
 			' Only parameter kind 1 (Variable in ParTypes) becomes an enum member.
-			If paramType.ParType = 1 Then
+			If paramType.ParType = ParType.Variable Then
 				' A leading "@" is dropped to get a valid member name, and GetRptVariableName adds
 				' it back. For example, "@Customer" becomes member Customer, which maps back to
 				' "@Customer".

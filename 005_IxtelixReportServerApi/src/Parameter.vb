@@ -47,7 +47,7 @@ Public Class Parameter
             If ParameterType Is Nothing Then
                 Return Nothing
             Else
-                If ParameterType.ParType = 3 OrElse ParameterType.ParType = 8 Then
+                If ParameterType.ParType = ParType.TableComboBox OrElse ParameterType.ParType = ParType.ChkTableComboBox Then
                     ' The first entry is linked lazily, and only when nothing is linked yet.
                     ' With an empty list this returns Nothing and creates no entry.
                     If GetRelObject(Of ParameterDetail)("ParameterDetail") Is Nothing AndAlso ParameterDetails IsNot Nothing AndAlso
@@ -170,9 +170,9 @@ Public Class Parameter
     ''' </summary>
     Private Sub CheckAndUpdateParameterDetail()
         If ParameterType IsNot Nothing Then
-            If ParameterType.ParType = 3 OrElse ParameterType.ParType = 8 Then
+            If ParameterType.ParType = ParType.TableComboBox OrElse ParameterType.ParType = ParType.ChkTableComboBox Then
                 ' neu auswählbarer Parameter
-                If oldParType = 2 OrElse oldParType = 7 Then
+                If oldParType = ParType.ManualComboBox OrElse oldParType = ParType.ChkManualComboBox Then
                     ' vorher Liste
                     ' Liste löschen
                     For i As Integer = ParameterDetails.Count - 1 To 0 Step -1
@@ -198,7 +198,7 @@ Public Class Parameter
                 End If
             Else
                 ' nicht auswählbarer Parameter
-                If oldParType = 3 OrElse oldParType = 8 Then
+                If oldParType = ParType.TableComboBox OrElse oldParType = ParType.ChkTableComboBox Then
                     ' vorher festgehalten
                     ' festgehaltenen Eintrag löschen
                     For i As Integer = ParameterDetails.Count - 1 To 0 Step -1
@@ -251,7 +251,7 @@ Public Class Parameter
         End If
         If ParameterType IsNot Nothing Then
             ' List types 2 and 7 cannot be saved without at least one entry.
-            If ParameterType.ParType = 2 OrElse ParameterType.ParType = 7 Then
+            If ParameterType.ParType = ParType.ManualComboBox OrElse ParameterType.ParType = ParType.ChkManualComboBox Then
                 If ParameterDetails.Count = 0 Then
                     SetError(RptSrvApiStrings.ErrorNoEntriesFotCbo)
                     retVal = False
@@ -286,7 +286,7 @@ Public Class Parameter
         If ParameterType IsNot Nothing Then
             Dim saveDetailsRequired As Boolean = False
             Select Case ParameterType.ParType
-                Case 3, 8
+                Case ParType.TableComboBox, ParType.ChkTableComboBox
                     ' festgehalten, nur ein Detaileintrag
                     If ParameterDetails.Count > 1 Then
                         ' The loop stops at index 1, so entry 0 survives as the single entry.
@@ -295,7 +295,7 @@ Public Class Parameter
                             If saveDetailsRequired = False Then saveDetailsRequired = True
                         Next
                     End If
-                Case 2, 7
+                Case ParType.ManualComboBox, ParType.ChkManualComboBox
                     ' Listentypen: nichts zu tun
                 Case Else
                     ' alles andere: keine Details zulässig

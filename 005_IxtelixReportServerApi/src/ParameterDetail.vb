@@ -81,7 +81,7 @@ Partial Public Class ParameterDetail
 
     ' Types 3 and 8 read their choices from a table. Every check runs even after a failure, so
     ' each missing field gets its own error.
-    If Param.ParameterType.ParType = 3 OrElse Param.ParameterType.ParType = 8 Then
+    If Param.ParameterType.ParType = ParType.TableComboBox OrElse Param.ParameterType.ParType = ParType.ChkTableComboBox Then
       If String.IsNullOrWhiteSpace(DetTable) Then
         SetColumnError(RptSrvApiStrings.ErrorMustSelectTable, NameOf(DetTable))
         isOk = False
@@ -103,7 +103,7 @@ Partial Public Class ParameterDetail
         isOk = False
       End If
 
-    ElseIf Param.ParameterType.ParType = 2 OrElse Param.ParameterType.ParType = 7 Then
+    ElseIf Param.ParameterType.ParType = ParType.ManualComboBox OrElse Param.ParameterType.ParType = ParType.ChkManualComboBox Then
       If String.IsNullOrWhiteSpace(DisplayName) Then
         SetColumnError(RptSrvApiStrings.ErrorMustEnterName, NameOf(DisplayName))
         isOk = False
@@ -128,7 +128,7 @@ Partial Public Class ParameterDetail
 
   ''' <remark>
   ''' otherwise Foreign Key-Constraint ( -> constraint in datebase) 
-  ''' violation  (Backlog 96.2 Beim Löschen einer detail Paramzeile -> foreign Key-Constraint)
+  ''' violation  (Beim Löschen einer detail Paramzeile -> foreign Key-Constraint)
   ''' </remark>
   Protected Overrides Function DeleteReferenceData() As Boolean
     ' Counting down keeps the remaining indexes valid if Delete removes the item from the list.

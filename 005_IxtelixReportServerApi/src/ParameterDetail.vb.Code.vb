@@ -61,7 +61,7 @@ Partial Public Class ParameterDetail
       If Manager Is Nothing Then
         DetSelectionDesc = Value
         ' Without a manager only DetSelectionDesc is written, whatever the language.
-        GoTo c ' skip change of other fields, not required for client 
+        GoTo SetCache ' skip change of other fields, not required for client 
       End If
       Select Case Manager.DisplayLanguage
         Case "E"c
@@ -75,7 +75,7 @@ Partial Public Class ParameterDetail
       End Select
 
 ' The cache is set directly, so the next read skips the field lookup.
-c:      _displayName = Value
+SetCache: _displayName = Value
       MyBase.OnPropertyChanged(NameOf(DisplayName))
     End Set
   End Property

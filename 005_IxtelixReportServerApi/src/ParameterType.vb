@@ -179,7 +179,7 @@ Public Class ParameterDetails
         ' has ParType 2. They are ordered by the parameter's ParSort and then by DetailSort,
         ' so the details of one parameter stay together. Every detail needs a Param with a
         ' ParameterType here, or the lookup throws a NullReferenceException.
-        Return report.Manager.ParameterDetails.Where(Function(itm) itm.Param.ReportKey = report.Key And itm.Param.ParameterType.ParType = 2 _
+        Return report.Manager.ParameterDetails.Where(Function(itm) itm.Param.ReportKey = report.Key And itm.Param.ParameterType.ParType = ParType.ManualComboBox _
                                             ).OrderBy(Function(itm) itm.Param.ParSort).ThenBy(Function(itm) itm.DetailSort).ToList()
     End Function
 

@@ -1120,7 +1120,7 @@ Public Class Report
             If _paramDetForLanguages Is Nothing Then
                 _paramDetForLanguages = New ObservableCollection(Of ParameterDetail)
                 For Each par In Parameters.Where(Function(itm As Parameter)
-                                                     Return itm.ParameterType.ParType = 2 OrElse itm.ParameterType.ParType = 7 'Normal or Filter
+                                                     Return itm.ParameterType.ParType = ParType.ManualComboBox OrElse itm.ParameterType.ParType = ParType.ChkManualComboBox 'Normal or Filter
                                                  End Function)
                     For Each detail In par.ParameterDetails
                         _paramDetForLanguages.Add(detail)
@@ -1553,16 +1553,16 @@ Public Class Report
         ' The loops walk backwards so the indices stay valid if Delete takes the row out of
         ' the collection.
         For i As Integer = Parameters.Count - 1 To 0 Step -1
-            If Not DirectCast(Parameters(i), DataRowObject).Delete Then Return False
+            If Not Parameters(i).Delete Then Return False
         Next
         For i As Integer = ReportSorts.Count - 1 To 0 Step -1
-            If Not DirectCast(ReportSorts(i), DataRowObject).Delete Then Return False
+            If Not ReportSorts(i).Delete Then Return False
         Next
         For i As Integer = Tables.Count - 1 To 0 Step -1
-            If Not DirectCast(Tables(i), DataRowObject).Delete Then Return False
+            If Not Tables(i).Delete Then Return False
         Next
         For i As Integer = TextVars.Count - 1 To 0 Step -1
-            If Not DirectCast(TextVars(i), DataRowObject).Delete Then Return False
+            If Not TextVars(i).Delete Then Return False
         Next
         ' Children are saved before the report row itself goes, so no child still points at
         ' the deleted key.
@@ -1573,7 +1573,7 @@ Public Class Report
 
         'Delete Favorites
         For Each favItem In (From fav In Manager.Favorites Where fav.ReportKey = Key).ToArray
-            DirectCast(favItem, DataRowObject).Delete()
+            favItem.Delete()
         Next
         Manager.Favorites.Save(False)
         Return ret 'Return success

@@ -501,7 +501,7 @@ Public Class ReportServerManager
 		If RootGrpUser Is Nothing Then
 			RootGrpUser = ReportTrees.AddNew
 			RootGrpUser.Key = RootGrpUserGuid
-			RootGrpUser.NodeSecurity = 2
+			RootGrpUser.NodeSecurity = ReportTreeNodeSecurity.UserEditable
 			RootGrpUser.NodeNbr = 2
 			RootGrpUser.NodeFather = 0
 			RootGrpUser.NodeLevel = 0
@@ -522,7 +522,7 @@ Public Class ReportServerManager
 		If RootGrpDef Is Nothing Then
 			RootGrpDef = ReportTrees.AddNew
 			RootGrpDef.Key = RootGrpDefaultGuid
-			RootGrpDef.NodeSecurity = 1
+			RootGrpDef.NodeSecurity = ReportTreeNodeSecurity.UserReadOnly
 			RootGrpDef.NodeNbr = 1
 			RootGrpDef.NodeFather = 0
 			RootGrpDef.NodeLevel = 0

@@ -115,7 +115,7 @@ Public Class ReportTree
                 If Manager Is Nothing Then
                     Return Nothing
                 End If
-                Me.SetRelObject("ParentNode", DirectCast(Manager.ReportTrees, DataTableObject(Of ReportTree)).FindItem("Key", Me.ParentNodeKey))
+                Me.SetRelObject("ParentNode", Manager.ReportTrees.FindItem("Key", Me.ParentNodeKey))
             End If
             Return Me.GetRelObject(Of ReportTree)("ParentNode")
         End Get
@@ -335,7 +335,7 @@ Public Class ReportTree
         Get
             ' This lookup needs a Manager, unlike ParentNode, which returns Nothing when the
             ' Manager is missing.
-            Return DirectCast(Manager.Reports, DataTableObject(Of Report)).FindItem("ReportTreeKey", Key)
+            Return Manager.Reports.FindItem("ReportTreeKey", Key)
         End Get
     End Property
 
@@ -413,7 +413,7 @@ Public Class ReportTree
             ' Only 1 maps to DefaultTree. Every other stored value, including 0 or any unknown
             ' number, counts as a user tree.
             Select Case Me.NodeSecurity
-                Case 1 : Return ReportTreeType.DefaultTree
+                Case ReportTreeNodeSecurity.UserReadOnly : Return ReportTreeType.DefaultTree
                 Case Else : Return ReportTreeType.UserTree
             End Select
         End Get
@@ -422,14 +422,14 @@ Public Class ReportTree
             ' written and no change events are raised.
             Select Case value
                 Case ReportTreeType.DefaultTree
-                    If Me.NodeSecurity = 1 Then Exit Select
+                    If Me.NodeSecurity = ReportTreeNodeSecurity.UserReadOnly Then Exit Select
                     Me.OnPropertyChanging("TreeType")
-                    Me.NodeSecurity = 1
+                    Me.NodeSecurity = ReportTreeNodeSecurity.UserReadOnly
                     Me.OnPropertyChanged("TreeType")
                 Case Else
-                    If Me.NodeSecurity = 2 Then Exit Select
+                    If Me.NodeSecurity = ReportTreeNodeSecurity.UserEditable Then Exit Select
                     Me.OnPropertyChanging("TreeType")
-                    Me.NodeSecurity = 2
+                    Me.NodeSecurity = ReportTreeNodeSecurity.UserEditable
                     Me.OnPropertyChanged("TreeType")
             End Select
         End Set
@@ -546,7 +546,7 @@ Public Class ReportTree
                 MyBase.OnPropertyChanged("TreeType")
                 'sync reports
                 For Each rp As Report In Me.Reports
-                    If Me.NodeSecurity = 1 Then
+                    If Me.NodeSecurity = ReportTreeNodeSecurity.UserReadOnly Then
                         rp.SystemReport = True
                     Else
                         rp.SystemReport = False

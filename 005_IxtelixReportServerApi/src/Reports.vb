@@ -84,7 +84,7 @@ Public Class Reports
         If item IsNot Nothing AndAlso ReportTree IsNot Nothing Then
             ' Only folders with NodeSecurity 1 mark new reports as system reports. Without a
             ' folder the flag stays unchanged.
-            If (ReportTree.NodeSecurity = 1) Then
+            If (ReportTree.NodeSecurity = ReportTreeNodeSecurity.UserReadOnly) Then
                 item.SystemReport = True
             Else
                 item.SystemReport = False
