@@ -48,7 +48,7 @@ Class ComboBoxWithCheckBoxControl
 
             ' An inactive input returns the "ATNOVALUE" marker, never Nothing. The setter ignores
             ' the checkbox, so a value set while inactive is returned once the box is checked.
-            Return "ATNOVALUE"
+            Return ParameterExtensions.DefaultText
         End Get
         Set(value As Object)
             cboParamSelection.SelectedValue = value

@@ -44,15 +44,15 @@ Partial Class ConditionDGControl
   ''' <summary>
   ''' Despite their names, Handles Me binds these three handlers to this control.
   ''' </summary>
-  Private Sub RptManualCboDefinitionControl_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
+  Private Sub ConditionDGControl_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
     Me.cmdRemove.IsEnabled = True
   End Sub
 
-  Private Sub RptManualCboDefinitionControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+  Private Sub ConditionDGControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
     Me.cmdRemove.IsEnabled = False
   End Sub
 
-  Private Sub RptManualCboDefinitionControl_LostFocus(sender As Object, e As RoutedEventArgs) Handles Me.LostFocus
+  Private Sub ConditionDGControl_LostFocus(sender As Object, e As RoutedEventArgs) Handles Me.LostFocus
     Me.cmdRemove.IsEnabled = False
   End Sub
 

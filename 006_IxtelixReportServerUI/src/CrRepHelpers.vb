@@ -123,8 +123,7 @@ Public Module CrRepHelpers
             Return -1
         End If
         Dim reportContext As New ReportPageRequestContext
-        Dim nPages As Integer = rep.FormatEngine.GetLastPageNumber(reportContext)
-        Return nPages
+        Return rep.FormatEngine.GetLastPageNumber(reportContext)
     End Function
 
     Private Function AutoSetParams(report As Report) As ReportDocument
@@ -240,8 +239,7 @@ Public Module CrRepHelpers
 
     Private Function HundredthsOfInchToMilimeters(value As Single) As Decimal
         ' 100 hundredths of an inch gives 25.4 mm, rounded to four decimals.
-        Dim retval As Decimal = CDec((System.Math.Round(value / 100 * 25.4, 4)))
-        Return retval
+        Return CDec((System.Math.Round(value / 100 * 25.4, 4)))
     End Function
 
     Private Function MilimetersToCRUnit(value As Decimal) As Integer
@@ -251,7 +249,7 @@ Public Module CrRepHelpers
 
     Private Function MilimetersToHundredthsOfInch(value As Decimal) As Integer
         ' Rounds up, e.g. 25.4 * 0.03937 * 100 = 99.9998 gives 100.
-        Return System.Convert.ToInt32(System.Math.Ceiling(CDec(value) * MilimeterToInch * 100D))
+        Return System.Convert.ToInt32(System.Math.Ceiling(value * MilimeterToInch * 100D))
     End Function
 
     ' http://en.wikipedia.org/wiki/Conversion_of_units

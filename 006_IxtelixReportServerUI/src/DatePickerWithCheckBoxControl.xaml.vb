@@ -26,7 +26,7 @@ Class DatePickerWithCheckBoxControl
             End If
             ' The inactive marker for dates is 1 Jan 2222. An active picker with no date chosen
             ' returns Nothing instead.
-            Return New DateTime(2222, 1, 1)
+            Return ParameterExtensions.DefaultDate
         End Get
         Set(value As Nullable(Of DateTime))
             dtpParamSelection.SelectedDate = value

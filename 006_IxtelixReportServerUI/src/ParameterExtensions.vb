@@ -57,15 +57,15 @@ Friend Module ParameterExtensions
 
         ' 2 and 3 are drop-down lists. 3 takes its rows from a DataTable with
         ' DisplayMember/ValueMember columns, and 2 takes them from ParameterDetails.
-        If param.ParameterType.ParType = 2 OrElse
-            param.ParameterType.ParType = 3 Then
+        If param.ParameterType.ParType = ParType.ManualComboBox OrElse
+            param.ParameterType.ParType = ParType.TableComboBox Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
             Dim inputControl As New Controls.ComboBox()
             inputControl.SetResourceReference(FrameworkElement.StyleProperty, "AtRptComboBoxStyle")
             inputControl.Name = param.ParName
-            If param.ParameterType.ParType = 3 Then
+            If param.ParameterType.ParType = ParType.TableComboBox Then
                 inputControl.DisplayMemberPath = "DisplayMember"
                 inputControl.SelectedValuePath = "ValueMember"
                 Dim _dt As DataTable = param.GetItemsSource()
@@ -92,7 +92,7 @@ Friend Module ParameterExtensions
                 inputControl.SelectedValue = defValue
             End If
             ret = New ParamControls(label, inputControl, GetType(Controls.ComboBox), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 4 Then
+        ElseIf param.ParameterType.ParType = ParType.Textbox Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
@@ -104,7 +104,7 @@ Friend Module ParameterExtensions
                 inputControl.Text = defValue.ToString
             End If
             ret = New ParamControls(label, inputControl, GetType(Controls.TextBox), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 5 Then
+        ElseIf param.ParameterType.ParType = ParType.Datepicker Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
@@ -118,7 +118,7 @@ Friend Module ParameterExtensions
                 inputControl.SelectedDate = CDate(defValue)
             End If
             ret = New ParamControls(label, inputControl, GetType(Controls.DatePicker), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 6 Then
+        ElseIf param.ParameterType.ParType = ParType.Checkbox Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
@@ -133,15 +133,15 @@ Friend Module ParameterExtensions
                 inputControl.IsChecked = CBool(defValue)
             End If
             ret = New ParamControls(label, inputControl, GetType(Controls.CheckBox), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 7 OrElse
-            param.ParameterType.ParType = 8 Then
+        ElseIf param.ParameterType.ParType = ParType.ChkManualComboBox OrElse
+            param.ParameterType.ParType = ParType.ChkTableComboBox Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
             Dim inputControl As New ComboBoxWithCheckBoxControl()
             inputControl.SetResourceReference(FrameworkElement.StyleProperty, "AtRptChkComboBoxStyle")
             inputControl.Name = param.ParName
-            If param.ParameterType.ParType = 8 Then
+            If param.ParameterType.ParType = ParType.ChkTableComboBox Then
                 inputControl.DisplayMemberPath = "DisplayMember"
                 inputControl.SelectedValuePath = "ValueMember"
                 Dim _dt As DataTable = param.GetItemsSource()
@@ -167,7 +167,7 @@ Friend Module ParameterExtensions
                 inputControl.SelectedValue = defValue
             End If
             ret = New ParamControls(label, inputControl, GetType(ComboBoxWithCheckBoxControl), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 9 Then
+        ElseIf param.ParameterType.ParType = ParType.ChkTextbox Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
@@ -180,7 +180,7 @@ Friend Module ParameterExtensions
                 inputControl.Text = defValue.ToString
             End If
             ret = New ParamControls(label, inputControl, GetType(TextBoxWithCheckBoxControl), param.ParCrType)
-        ElseIf param.ParameterType.ParType = 10 Then
+        ElseIf param.ParameterType.ParType = ParType.ChkDatepicker Then
             Dim label As New Controls.Label
             label.Content = param.DisplayName
             label.SetResourceReference(FrameworkElement.StyleProperty, "AtRptLabelStyle")
@@ -206,8 +206,7 @@ Friend Module ParameterExtensions
         ' ParDefVal is "true" (any case) or when a default value can be resolved.
         If param.ParameterType IsNot Nothing AndAlso param.ParameterType.ParType >= 7 Then
             If String.Equals(param.ParDefVal, "true", StringComparison.InvariantCultureIgnoreCase) Then Return True
-            Dim DefaultValue As Object = param.GetParamDefaultValue()
-            If DefaultValue IsNot Nothing Then Return True
+            If param.GetParamDefaultValue() IsNot Nothing Then Return True
         End If
 
         Return False

@@ -133,7 +133,7 @@ Partial Friend Class ReportBasedataControl
 
     Private Sub ImportReport()
 
-        Dim fileA = New OpenFileDialog() With {
+        Dim fileDialog = New OpenFileDialog() With {
         .Title = "Report auswählen",
         .RestoreDirectory = False,
         .Filter = "Crystal Reports (*.rpt)|*.rpt|" &
@@ -149,23 +149,23 @@ Partial Friend Class ReportBasedataControl
         ' The setting holds the last selected file, not a folder, so its directory is used as the
         ' start folder.
         If Not String.IsNullOrWhiteSpace(ControlSettings.Default.LastSelectedReportPath) AndAlso Directory.Exists(Path.GetDirectoryName(ControlSettings.Default.LastSelectedReportPath)) Then
-            fileA.InitialDirectory = Path.GetDirectoryName(ControlSettings.Default.LastSelectedReportPath)
+            fileDialog.InitialDirectory = Path.GetDirectoryName(ControlSettings.Default.LastSelectedReportPath)
         Else
-            fileA.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+            fileDialog.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
         End If
 
-        If fileA.ShowDialog() Then
+        If fileDialog.ShowDialog() Then
             Try
                 UIHelper.SetWaitCursor()
                 UIHelper.GetWindow(Me).IsEnabled = False
                 Thread.Sleep(25)
 
                 ' Saved before the copy, so the folder is remembered even if the copy fails.
-                ControlSettings.Default.LastSelectedReportPath = fileA.FileName
+                ControlSettings.Default.LastSelectedReportPath = fileDialog.FileName
                 ControlSettings.Default.Save()
 
-                Dim fileName As String = Path.GetFileName(fileA.FileName)
-                Dim userSelectedFolderPath As String = Path.GetDirectoryName(fileA.FileName)
+                Dim fileName As String = Path.GetFileName(fileDialog.FileName)
+                Dim userSelectedFolderPath As String = Path.GetDirectoryName(fileDialog.FileName)
 
                 Dim newFilePath As String = DefineFolderForReport(fileName, userSelectedFolderPath)
 

@@ -60,7 +60,7 @@ Module ReportExtensions
                         ' AppVarName. Every other parameter gets a fixed value chosen by its
                         ' Crystal type, so each existing parameter is set.
                         Select Case param.ParameterType.ParType
-                            Case 1
+                            Case ParType.Variable
                                 parValueTemp = report.Manager.Variables.Item(param.ParameterType.AppVarName)
                             Case Else
                                 Select Case param.ParCrType
@@ -125,7 +125,7 @@ Module ReportExtensions
 
                     If Not rParam Is Nothing Then
                         Dim parValue As Object = Nothing
-                        If param.ParameterType.ParType = 1 Then
+                        If param.ParameterType.ParType = ParType.Variable Then
                             parValue = report.Manager.Variables.Item(param.ParameterType.AppVarName)
                         Else
                             ' A parameter with no entry in paramControls throws

@@ -72,7 +72,7 @@ Friend Class ReportParameterControl
                     ' ParType 1 parameters take their value from the manager's variables. All
                     ' others come from the dialog control keyed by ParName. A missing key
                     ' throws and lands in the Catch below.
-                    If p.ParameterType.ParType = 1 Then
+                    If p.ParameterType.ParType = ParType.Variable Then
                         val = Report.Manager.Variables(p.ParameterType.AppVarName)
                     Else
                         val = paramControlMap(p.ParName).GetValue()
@@ -86,7 +86,7 @@ Friend Class ReportParameterControl
                     cmdLine = cmdLine.Replace(placeHolder, argument)
                 Next
             End If
-            Dim backupProc As Process = Process.Start(New ProcessStartInfo() With {
+            Dim externalProcess As Process = Process.Start(New ProcessStartInfo() With {
                 .FileName = Report.ExportOpenWith,
                 .Arguments = cmdLine,
                 .UseShellExecute = True,
@@ -94,8 +94,8 @@ Friend Class ReportParameterControl
             })
             ' This blocks the UI thread until the external program exits. The control stays
             ' disabled until then.
-            backupProc.WaitForExit()
-            If backupProc.ExitCode = 0 Then
+            externalProcess.WaitForExit()
+            If externalProcess.ExitCode = 0 Then
                 MessageBox.Show("The external process finsihed successfully.", UIHelper.GetWindowTitle(Me), MessageBoxButton.OK, MessageBoxImage.Information)
             Else
                 MessageBox.Show("Thre was an error in the external process.", UIHelper.GetWindowTitle(Me), MessageBoxButton.OK, MessageBoxImage.Error)

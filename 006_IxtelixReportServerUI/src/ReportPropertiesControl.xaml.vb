@@ -15,7 +15,7 @@ Friend Class ReportPropertiesControl
     ''' </summary>
     Public Sub New()
         ' Apply Theme
-        ThemeSelector.ApplyTheme(CType(Me, FrameworkElement), ReportServerManager.StyleTemplateNr)
+        ThemeSelector.ApplyTheme(Me, ReportServerManager.StyleTemplateNr)
 
         InitializeComponent()
     End Sub

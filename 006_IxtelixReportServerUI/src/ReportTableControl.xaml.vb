@@ -14,7 +14,7 @@ Friend Class ReportTableControl
 
     Public Sub New()
         ' Apply Theme
-        ThemeSelector.ApplyTheme(CType(Me, FrameworkElement), ReportServerManager.StyleTemplateNr)
+        ThemeSelector.ApplyTheme(Me, ReportServerManager.StyleTemplateNr)
 
         InitializeComponent()
     End Sub

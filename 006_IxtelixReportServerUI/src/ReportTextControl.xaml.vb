@@ -13,7 +13,7 @@ Friend Class ReportTextControl
 
     Public Sub New()
         ' Apply Theme
-        ThemeSelector.ApplyTheme(CType(Me, FrameworkElement), ReportServerManager.StyleTemplateNr)
+        ThemeSelector.ApplyTheme(Me, ReportServerManager.StyleTemplateNr)
 
         InitializeComponent()
     End Sub

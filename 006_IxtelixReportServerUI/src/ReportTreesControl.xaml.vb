@@ -68,7 +68,7 @@ Partial Public Class ReportTreesControl
     End Property
     Private _copiedReport As Report
 
-    Private _oldReportName As String
+    Private _copiedReportSourcePath As String
 
     Private ReadOnly Property SelectedGroup As ReportTree
         Get
@@ -218,8 +218,8 @@ Partial Public Class ReportTreesControl
             ' The file is copied only when the source still exists; otherwise the user has already
             ' agreed to add the copy without a file. The destination is the copy's ReportPath as
             ' it stands after the name dialog.
-            If File.Exists(_oldReportName) Then
-                FileCopy(_oldReportName, _copiedReport.ReportPath)
+            If File.Exists(_copiedReportSourcePath) Then
+                FileCopy(_copiedReportSourcePath, _copiedReport.ReportPath)
             End If
             AddRptToTree(SelectedGroup)
         End If
@@ -276,7 +276,7 @@ Partial Public Class ReportTreesControl
         ' A deep copy is taken so the name dialog on paste edits the copy, not the original. The
         ' original path is kept for copying the report file.
         _copiedReport = SelectedReport.DeepCopy()
-        _oldReportName = SelectedReport.ReportPath
+        _copiedReportSourcePath = SelectedReport.ReportPath
 
         ReportServerManager.CopyClicked = True
 
@@ -320,8 +320,7 @@ Partial Public Class ReportTreesControl
     ''' </summary>
     Public Function DoesReportExists(ByVal currRep As Report) As MessageBoxResult
         If File.Exists(currRep.ReportPath) Then
-            Dim response = MessageBox.Show(String.Format(RptSrvUIStrings.MsgQstnDeleteThisFileAlso, currRep.ReportFileName), RptSrvUIStrings.MsgTitleInformation, MessageBoxButton.YesNo, MessageBoxImage.Question)
-            Return response
+            Return MessageBox.Show(String.Format(RptSrvUIStrings.MsgQstnDeleteThisFileAlso, currRep.ReportFileName), RptSrvUIStrings.MsgTitleInformation, MessageBoxButton.YesNo, MessageBoxImage.Question)
         End If
     End Function
 
@@ -365,14 +364,14 @@ Partial Public Class ReportTreesControl
 
     Private Sub ResetCopy()
         _copiedReport = Nothing
-        _oldReportName = Nothing
+        _copiedReportSourcePath = Nothing
         ReportServerManager.CopyClicked = False
     End Sub
 
     Private Sub CheckFolder()
         ' For a target folder with NodeSecurity 2, the copy is marked as not a system report. A
         ' "User" folder under ReportPath is created when it is missing.
-        If SelectedGroup.NodeSecurity = 2 Then
+        If SelectedGroup.NodeSecurity = ReportTreeNodeSecurity.UserEditable Then
             Me._copiedReport.SystemReport = False
             Dim reportPath = Path.Combine(ReportServerManager.ReportPath, "User")
             If Directory.Exists(reportPath) = False Then Directory.CreateDirectory(reportPath)
@@ -384,7 +383,7 @@ Partial Public Class ReportTreesControl
     ''' Nothing path counts as missing.
     ''' </summary>
     Private Function CheckSourceFileExistence() As Boolean
-        If Not File.Exists(_oldReportName) Then
+        If Not File.Exists(_copiedReportSourcePath) Then
 
             Dim response = MessageBox.Show(RptSrvUIStrings.MsgQstnReportFileNotFoundStillAddCopy, RptSrvUIStrings.MsgTitleInformation, MessageBoxButton.YesNo, MessageBoxImage.Question)
             If response = MessageBoxResult.No Then
@@ -726,7 +725,7 @@ Partial Public Class ReportTreesControl
                         ' onto the item itself.
                         If GetKey(draggedItem).Equals(GetKey(_target)) = False Then
                             If CheckDropTarget(draggedItem, Me._target) = True Then
-                                CopyItem(draggedItem, Me._target)
+                                MoveItem(draggedItem, Me._target)
                                 Me._target = Nothing
                                 Me.draggedItem = Nothing
                             End If
@@ -865,7 +864,7 @@ Partial Public Class ReportTreesControl
     ''' duplicated. Only report-on-report, report-on-folder and folder-on-folder drops are handled.
     ''' A folder dropped on a report exits without changes.
     ''' </summary>
-    Private Sub CopyItem(ByVal sourceItem As TreeViewItem, ByVal targetItem As TreeViewItem)
+    Private Sub MoveItem(ByVal sourceItem As TreeViewItem, ByVal targetItem As TreeViewItem)
         UIServices.SetBusyState()
 
         If sourceItem Is Nothing OrElse targetItem Is Nothing OrElse sourceItem.DataContext Is Nothing OrElse targetItem.DataContext Is Nothing Then

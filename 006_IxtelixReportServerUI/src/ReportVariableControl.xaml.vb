@@ -112,7 +112,7 @@ Partial Class ReportVariableControl
 
         If Report IsNot Nothing Then
             Dim param As Parameter = Report.Parameters.AddNew
-            param.ParCrType = 4 ' String
+            param.ParCrType = CRParTypeEnum.cString
             ' Selecting the new row first is what lets SetFocusOnSelectedCellDgParams find its
             ' cell by SelectedIndex.
             dgParams.SelectedItem = param

@@ -71,7 +71,7 @@ Public Class RptButtonsControl
 
         For Each rpt In rptWinBtns
 
-            Dim btn As New ImageButton With {.Content = SetBtnText(rpt)}
+            Dim btn As New ImageButton With {.Content = GetBtnText(rpt)}
             btn.SetResourceReference(FrameworkElement.StyleProperty, "AtImageButtonStyle")
             btn.SetResourceReference(ImageButton.ImgPathProperty, "DetailsSymbol")
             btn.Tag = rpt
@@ -82,7 +82,7 @@ Public Class RptButtonsControl
 
     End Sub
 
-    Private Function SetBtnText(rpt As Report) As String
+    Private Function GetBtnText(rpt As Report) As String
         Dim retValue As String
 
         Dim rptText As String = If(String.IsNullOrWhiteSpace(rpt.BtnText), rpt.DisplayName, rpt.BtnText)

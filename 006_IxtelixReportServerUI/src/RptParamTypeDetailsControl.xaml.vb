@@ -50,7 +50,7 @@ Class RptParamTypeDetailsControl
         ' Nothing happens until DataContext is a ParameterType.
         If ParameterType IsNot Nothing Then
             Select Case ParameterType.ParType
-                Case 1 'Text
+                Case ParType.Variable
                     cboAppType.IsEnabled = True
                 Case Else
                     cboAppType.IsEnabled = False

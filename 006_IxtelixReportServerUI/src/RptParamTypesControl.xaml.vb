@@ -41,17 +41,17 @@ Class RptParamTypesControl
 
         ' Reselects an existing entry with an empty AppVarName instead of adding a second blank
         ' one.
-        For Each ft As ParameterType In Me.edgParamTypes.Items
-            If ft.AppVarName = "" Then
-                Me.edgParamTypes.SelectedItem = ft
+        For Each paramType As ParameterType In Me.edgParamTypes.Items
+            If paramType.AppVarName = "" Then
+                Me.edgParamTypes.SelectedItem = paramType
                 SetFocusOnSelectedCell()
                 Me.ctrlParamDetails.Focus()
                 Exit Sub
             End If
         Next
 
-        Dim bk As ParameterType = Me.ParameterTypes.AddNew()
-        Me.edgParamTypes.SelectedItem = bk
+        Dim newType As ParameterType = Me.ParameterTypes.AddNew()
+        Me.edgParamTypes.SelectedItem = newType
 
         SetFocusOnSelectedCell()
         Me.ctrlParamDetails.Focus()

@@ -26,7 +26,7 @@ Class TextBoxWithCheckBoxControl
                 Return txtParamSelection.Text
             End If
 
-            Return "ATNOVALUE"
+            Return ParameterExtensions.DefaultText
         End Get
         Set(value As String)
             ' Writes through even while inactive.
