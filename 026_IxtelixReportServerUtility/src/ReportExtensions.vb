@@ -26,7 +26,6 @@ Friend Module ReportExtensions
     <Runtime.CompilerServices.Extension>
     Friend Sub ImportReport(ByVal report As Report)
         If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
-        If report Is Nothing Then Throw New ArgumentNullException(NameOf(report))
         ImportReport(report, report.ReportPath)
     End Sub
 
