@@ -45,7 +45,7 @@ Public Class Security
     End Sub
     Public Sub New(ByVal product As Products)
         MyBase.New()
-        If product = 0 Then Throw New ArgumentException("Es muss ein Produkt angegeben werden.", "product")
+        If product = Products.None Then Throw New ArgumentException("Es muss ein Produkt angegeben werden.", "product")
         _product = product
     End Sub
 
@@ -160,7 +160,7 @@ Public Class Security
         Return LoginCore(Product, userName, password, profileName)
     End Function
 
-    Friend Function Login2(userName As String, password As String) As Integer
+    Friend Function LoginWithCurrentProfile(userName As String, password As String) As Integer
         Return LoginCore(Product, userName, password, ProfileName)
     End Function
 

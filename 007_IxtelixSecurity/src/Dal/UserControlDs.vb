@@ -80,24 +80,24 @@ Public NotInheritable Class UserControlDs
         If type = SqlStringTypes.SelectAll Then
             Return MyBase.GetSqlStatment(tableName, type, args)
         Else
-            Dim pips = New Object() {}
+            Dim leadingArgs = New Object() {}
             If args IsNot Nothing Then
-                Dim newPips = pips.Concat(args).ToArray()
-                Return MyBase.GetSqlStatment(tableName, type, newPips)
+                Dim allArgs = leadingArgs.Concat(args).ToArray()
+                Return MyBase.GetSqlStatment(tableName, type, allArgs)
             Else
-                Return MyBase.GetSqlStatment(tableName, type, pips)
+                Return MyBase.GetSqlStatment(tableName, type, leadingArgs)
             End If
         End If
 
     End Function
     'Gibt ein Dynamisches Sql-Statment zurück, basierend auf tableName und customSuffix
     Protected Overloads Overrides Function GetSqlStatment(ByVal tableName As String, ByVal customSuffix As String, ByVal args() As Object) As String
-        Dim pips = New Object() {}
+        Dim leadingArgs = New Object() {}
         If args IsNot Nothing Then
-            Dim newPips = pips.Concat(args).ToArray()
-            Return MyBase.GetSqlStatment(tableName, customSuffix, newPips)
+            Dim allArgs = leadingArgs.Concat(args).ToArray()
+            Return MyBase.GetSqlStatment(tableName, customSuffix, allArgs)
         Else
-            Return MyBase.GetSqlStatment(tableName, customSuffix, pips)
+            Return MyBase.GetSqlStatment(tableName, customSuffix, leadingArgs)
         End If
     End Function
     'Generische Funktion zum Laden der Daten in eine DataTable

@@ -125,7 +125,7 @@ Namespace UI
 
         Me.ControlLoginGroup1.ErrorMessage = ""
         ' The checks run in the order name, profile, password. Each failure raises
-        ' LoggingUnsuccessfull without calling Login2, and _loginState keeps its previous value.
+        ' LoggingUnsuccessfull without calling LoginWithCurrentProfile, and _loginState keeps its previous value.
         If String.IsNullOrWhiteSpace(Me.ControlLoginGroup1.UserName) Then
 
           Me.ControlLoginGroup1.ErrorMessage = GlobalStrings.LoginControl_NameNotSetMsg
@@ -152,10 +152,10 @@ Namespace UI
           Return
         End If
 
-        ' The chosen profile is set on Security before Login2, so the credentials are checked
+        ' The chosen profile is set on Security before LoginWithCurrentProfile, so the credentials are checked
         ' against that profile.
         _security.ProfileName = Me.ControlLoginGroup1.SelectedProfile.Name
-        _loginState = _security.Login2(Me.ControlLoginGroup1.UserName, Me.ControlLoginGroup1.Password)
+        _loginState = _security.LoginWithCurrentProfile(Me.ControlLoginGroup1.UserName, Me.ControlLoginGroup1.Password)
         ' Only 0 counts as success. Any other value clears _isLogged but leaves the name, password
         ' and profile from an earlier success in place.
         If _loginState = 0 Then
@@ -254,7 +254,7 @@ Namespace UI
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
     Public ReadOnly Property LoginState As Integer
       Get
-        ' 3 until an attempt reaches Login2 and after a cancel. After that it holds Login2's
+        ' 3 until an attempt reaches LoginWithCurrentProfile and after a cancel. After that it holds LoginWithCurrentProfile's
         ' return value, where 0 means success.
         Return _loginState
       End Get
