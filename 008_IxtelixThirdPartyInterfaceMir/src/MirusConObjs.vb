@@ -139,8 +139,7 @@ Public Class Gjahr
     ''' A fresh instance has both at 0, so it throws until both are set.
     ''' </summary>
     Public Function GetFromDate() As DateTime
-        Dim dt As New DateTime(startjahr, startmonat, 1)
-        Return dt
+        Return New DateTime(startjahr, startmonat, 1)
     End Function
 
     Public Function GetToDate() As DateTime
@@ -509,13 +508,13 @@ Public Class ConnectionHolder
     Private Sub LoadMandanten()
         ' The request has to be prepared before GetMirusList reads RequestAPI.
         RequestAPI.PrepareRequest(PCategory.Mandant, QParam.Mandantnr, "0", Nothing, Nothing)
-        Dim nr = QuerryUtility.GetMirusList(Of Mandant)(RequestAPI)
+        Dim result = QuerryUtility.GetMirusList(Of Mandant)(RequestAPI)
         ' On failure _mandanten stays Nothing, so each Mandanten read retries the load.
-        If Not nr.ValidateResult(False, "Verbindungsfehler") Then
+        If Not result.ValidateResult(False, "Verbindungsfehler") Then
             _mandanten = Nothing
             Return
         End If
-        _mandanten = nr.Value
+        _mandanten = result.Value
     End Sub
 
     Private Sub ResetLoadedData()

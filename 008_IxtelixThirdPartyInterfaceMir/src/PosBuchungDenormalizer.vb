@@ -49,13 +49,13 @@ End Class
 Public Class PositionDenormalizer
     Inherits GenericConverter(Of NBookPosition, Positionen)
 
-    Protected Overrides Function ConvertOriginItemToTarget(nBook As NBookPosition) As Positionen
+    Protected Overrides Function ConvertOriginItemToTarget(originItem As NBookPosition) As Positionen
         Return New Positionen() With {
-                .btext1 = nBook.Beschreibung,
-                .betrag = nBook.Betrag,
-                .kontonr = nBook.KontoNr,
-                .sollhaben = nBook.Sollhaben,
-                .kostenstellenr = nBook.CostCenterNr
+                .btext1 = originItem.Beschreibung,
+                .betrag = originItem.Betrag,
+                .kontonr = originItem.KontoNr,
+                .sollhaben = originItem.Sollhaben,
+                .kostenstellenr = originItem.CostCenterNr
             }
     End Function
 End Class

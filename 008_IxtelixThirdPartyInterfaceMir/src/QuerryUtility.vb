@@ -335,9 +335,7 @@ Public NotInheritable Class QuerryUtility
         jsonSerSettings.NullValueHandling = NullValueHandling.Ignore
 
         ' Null properties are left out, so unset optional fields are not sent at all.
-        Dim jsonfile As String = JsonConvert.SerializeObject(item, Formatting.Indented, jsonSerSettings)
-
-        Return jsonfile
+        Return JsonConvert.SerializeObject(item, Formatting.Indented, jsonSerSettings)
     End Function
 
 #End Region

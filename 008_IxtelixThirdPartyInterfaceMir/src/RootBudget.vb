@@ -4,12 +4,12 @@ Public Class RootBudget
   ''' </summary>
   Public ReadOnly Property budget As Budget
     Get
-      Return _butget
+      Return _budget
     End Get
   End Property
-  Private _butget As Budget
+  Private _budget As Budget
 
   Sub New(budget As Budget)
-    _butget = budget
+    _budget = budget
   End Sub
 End Class
