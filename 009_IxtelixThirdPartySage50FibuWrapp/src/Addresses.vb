@@ -150,9 +150,9 @@ Public Class Addresses
 
       ' The first read uses mode 0 and every later one mode 3; status 0 means a record was read.
       If Me.position = 0 Then
-        state = Me.fibuAddresses.LesenRel(0)
+        state = Me.fibuAddresses.LesenRel(AccountNavigation.First)
       Else
-        state = Me.fibuAddresses.LesenRel(3)
+        state = Me.fibuAddresses.LesenRel(AccountNavigation.Next_)
       End If
 
       ' On a failed read _current keeps the previously read record.

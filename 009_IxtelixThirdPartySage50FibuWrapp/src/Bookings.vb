@@ -144,9 +144,9 @@ Public Class Bookings
       ' With a filter set, Reset has already positioned the object, so even the first call reads
       ' with mode 3.
       If Me.position = 0 AndAlso String.IsNullOrWhiteSpace(Me._searchObj) Then
-        state = Me.fibuBookings.LesenRel(0)
+        state = Me.fibuBookings.LesenRel(AccountNavigation.First)
       Else
-        state = Me.fibuBookings.LesenRel(3)
+        state = Me.fibuBookings.LesenRel(AccountNavigation.Next_)
       End If
 
       ' If the read fails, _current is left as it was and False ends the loop.
@@ -201,7 +201,7 @@ Public Class Bookings
 
       ' An empty or unreadable booking table throws here, so GetEnumerator and Item throw rather
       ' than yield nothing.
-      state = Me.fibuBookings.LesenRel(0)
+      state = Me.fibuBookings.LesenRel(AccountNavigation.First)
       If state <> 0 Then Throw New InvalidOperationException("Fehler beim lesen der Buchung. Status " & state.ToString)
 
       ' Runs even without a filter, so the order follows the last sort key set through
@@ -213,7 +213,7 @@ Public Class Bookings
           Case SortKey.DocumentNr
             Me.fibuBookings.BelegNr = CInt(Me._searchObj)
             ' A document number that cannot be read throws instead of giving an empty result.
-            state = Me.fibuBookings.LesenRel(2)
+            state = Me.fibuBookings.LesenRel(AccountNavigation.Previous)
             If state <> 0 Then Throw New InvalidOperationException("Fehler beim lesen der Buchung. Status " & state.ToString)
 
             Return
