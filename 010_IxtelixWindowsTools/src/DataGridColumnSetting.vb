@@ -217,9 +217,9 @@ Public MustInherit Class DataGridColumnSettings(Of T As DataGridColumnSetting)
 
   Public Sub ResetChecked()
     If Count = 0 Then Return
-    Dim parList As T
-    For Each parList In Me
-      parList.Checked = False
+    Dim column As T
+    For Each column In Me
+      column.Checked = False
     Next
   End Sub
 
@@ -228,9 +228,9 @@ Public MustInherit Class DataGridColumnSettings(Of T As DataGridColumnSetting)
   ''' </summary>
   Public Sub ResetDisplayIndex()
     If Count = 0 Then Return
-    Dim parList As T
-    For Each parList In Me
-      parList.DisplayIndex = -1
+    Dim column As T
+    For Each column In Me
+      column.DisplayIndex = -1
     Next
   End Sub
 
@@ -245,23 +245,21 @@ Public MustInherit Class DataGridColumnSettings(Of T As DataGridColumnSetting)
     ' the value. Example: indexes 0,1,2 and col at 2 set to 1 gives 0,2,1. Any gaps this leaves
     ' are closed by FixIndex on the next Find.
     If value = -1 OrElse Count = 0 OrElse col Is Nothing Then Return
-    Dim vOldIndex As Integer = value
 
-    For Each item As T In From itm As T In Me Where itm.Index >= vOldIndex
+    For Each item As T In From itm As T In Me Where itm.Index >= value
       item.Index += 1
     Next
-    col.Index = vOldIndex
+    col.Index = value
     col.EndEdit()
   End Sub
 
   Public Sub SetDisplayIndex(col As T, ByVal value As Integer)
     If value = -1 OrElse Count = 0 OrElse col Is Nothing Then Return
-    Dim vOldDisplayIndex As Integer = value
-    col.DisplayIndex = vOldDisplayIndex
+    col.DisplayIndex = value
 
     ' If another column already has this display position, col moves behind the highest one in
     ' use. Example: others at 0,1,2 and col set to 1 gives col 3.
-    If (From itm In Me Where itm.DisplayIndex = vOldDisplayIndex).Count > 1 Then
+    If (From itm In Me Where itm.DisplayIndex = value).Count > 1 Then
       Dim maxDispIdx = (From itm In Me Where itm.DisplayIndex > -1).Max(Function(itm) itm.DisplayIndex)
       col.DisplayIndex = maxDispIdx + 1
     End If

@@ -90,7 +90,7 @@ Public Class DataGridWithColStateSaver
     WinStateSaver.Current.GetDataGridSettings(Me, DgNameHasPriority, Nothing)
   End Sub
 
-  Private Sub EntityDataGrid_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
+  Private Sub DataGridWithColStateSaver_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
     SaveDgSettings()
   End Sub
 
@@ -122,8 +122,7 @@ Public Class DataGridWithColStateSaver
 #Region " RoutedEvents "
 
   Protected Sub OnDgNameHasPriorityChanged()
-    Dim args = New RoutedEventArgs(DgNameHasPriorityChangedEvent)
-    Me.RaiseEvent(args)
+    Me.RaiseEvent(New RoutedEventArgs(DgNameHasPriorityChangedEvent))
   End Sub
 
   Public Shared ReadOnly DgNameHasPriorityChangedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("DgNameHasPriorityChanged", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(DataGridWithColStateSaver))

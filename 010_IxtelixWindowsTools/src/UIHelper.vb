@@ -437,7 +437,7 @@ Public Module UIHelper
             Return False
         End If
         ' The busy cursor lasts until the dispatcher goes idle. Showing the confirmation box
-        ' lets it go idle, so it is set again before the delete at 400.
+        ' lets it go idle, so it is set again before the delete below.
         UIServices.SetBusyState()
         Dim depInfos As DependencyInfos = CanDeleteDependencyDataHelper.CanDeleteDependencyData(data)
 

@@ -31,11 +31,11 @@ Public Module UIServices
     End Sub
 
     Private Sub dispatcherTimer_Tick(sender As Object, e As EventArgs)
-        Dim dispatcher As System.Windows.Threading.DispatcherTimer = TryCast(sender, DispatcherTimer)
-        If dispatcher IsNot Nothing Then
+        Dim timer As System.Windows.Threading.DispatcherTimer = TryCast(sender, DispatcherTimer)
+        If timer IsNot Nothing Then
             SetBusyState(False)
             ' Stopping the timer makes the reset run only once per busy period.
-            dispatcher.[Stop]()
+            timer.[Stop]()
         End If
     End Sub
 

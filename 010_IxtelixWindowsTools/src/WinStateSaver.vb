@@ -20,11 +20,11 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
     ''' <summary>
     ''' The per-user file path. It is fixed for the lifetime of the process.
     ''' </summary>
-    Private ReadOnly fp As String
+    Private ReadOnly filePath As String
     Private _windowsSettings As WindowsSettings
 
     Private Sub New()  '/*declared as private to prevent additional instances*/
-        fp = Path.Combine(HelperFunctions.LocalUserAppDataPath, "WindowsSettings.xml")
+        filePath = Path.Combine(HelperFunctions.LocalUserAppDataPath, "WindowsSettings.xml")
     End Sub
 
     'Get Instance in thread-safe manner
@@ -276,14 +276,14 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
 
     Public Sub Load()
         'Falls Datei nicht vorhanden ist
-        If Not File.Exists(fp) Then
+        If Not File.Exists(filePath) Then
             _windowsSettings = New WindowsSettings
             Exit Sub
         End If
 
         'Datei lesen und deserialisieren
         Try
-            Using xmlTextReader As New XmlTextReader(fp)
+            Using xmlTextReader As New XmlTextReader(filePath)
                 ' Resources that the file references are not fetched.
                 xmlTextReader.XmlResolver = Nothing
                 Dim xmlSerializer As New XmlSerializer(GetType(WindowsSettings))
@@ -309,7 +309,7 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
     Public Sub Save()
         '/*We don´t check here if there are some unassigned col Index values (so -1)
         '/*the settings are only saved after the set has been configured*/
-        Using xmlWriter As XmlWriter = XmlWriter.Create(fp, GetXmlWriterSettings())
+        Using xmlWriter As XmlWriter = XmlWriter.Create(filePath, GetXmlWriterSettings())
             ' The version is stamped before serializing, so every written file carries CurVersion.
             _windowsSettings.Version = CurVersion
             Dim xmlSerializer As New XmlSerializer(GetType(WindowsSettings))
@@ -321,8 +321,8 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
 
     Public Sub Delete()
         ' The in-memory settings are cleared only when a file existed.
-        If File.Exists(fp) Then
-            File.Delete(fp)
+        If File.Exists(filePath) Then
+            File.Delete(filePath)
             _windowsSettings = Nothing
         End If
     End Sub
@@ -334,14 +334,13 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
 
     Private Shared Function GetXmlWriterSettings() As XmlWriterSettings
         ' UTF-8 with two-space indentation and an XML declaration.
-        Dim settings As New XmlWriterSettings With {
+        Return New XmlWriterSettings With {
             .Indent = True,
             .IndentChars = "  ",
             .OmitXmlDeclaration = False,
             .NewLineHandling = NewLineHandling.None,
             .Encoding = System.Text.Encoding.UTF8
         }
-        Return settings
     End Function
 
 #Region "IDisposable Support"
