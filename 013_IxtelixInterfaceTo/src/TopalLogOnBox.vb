@@ -257,7 +257,7 @@ Public Class TopalLogOnBox
     ''' <summary>
     ''' Übernimmt das im Control ausgewählte Geschäftsjahr bei Veränderung der Auswahl.</summary> 
     ''' <remarks></remarks>
-    Private Sub cmb_FiscalYears_SelectedIndexChanged(ByVal sender As Object, _
+    Private Sub cboFiscalYears_SelectedIndexChanged(ByVal sender As Object, _
                                                  ByVal e As System.EventArgs) _
     Handles cboFiscalYears.SelectedIndexChanged
 
@@ -319,14 +319,14 @@ Public Class TopalLogOnBox
         End If
     End Sub
 
-    Private Sub TopalLogin_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub TopalLogOnBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles MyBase.Load
         ' The lists stay disabled until a login succeeds.
         Me.cboClients.Enabled = False
         Me.cboFiscalYears.Enabled = False
     End Sub
 
-    Private Sub cmb_Clients_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboClients.SelectedIndexChanged
+    Private Sub cboClients_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboClients.SelectedIndexChanged
         ' Same -1 rule as for fiscal years.
         If (Me.cboClients.SelectedIndex <> -1) Then
             Dim client As Client = TryCast(Me.cboClients.SelectedItem, Client)
