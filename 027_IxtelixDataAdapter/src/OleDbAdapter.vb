@@ -725,8 +725,7 @@ Public NotInheritable Class OleDbAdapter
 
         ' The checks above run before the lookup. A tableName missing from ds still reaches
         ' StoreTable as Nothing and fails there.
-        Dim vRet As Boolean = StoreTable(ds.Tables(tableName), sql, conflictOption, conn, tx, sourceIdx)
-        Return vRet
+        Return StoreTable(ds.Tables(tableName), sql, conflictOption, conn, tx, sourceIdx)
     End Function
 
     ''' <summary>
@@ -938,8 +937,7 @@ Public NotInheritable Class OleDbAdapter
     Public Shared Function GetTableId(sql As String, conn As OleDbConnection) As Integer
         ' The connection must already be open. This method neither opens nor closes it and
         ' uses no transaction.
-        Dim cmd As New OleDbCommand(sql, conn)
-        Using command As OleDbCommand = cmd
+        Using command As New OleDbCommand(sql, conn)
             Dim id As Object = command.ExecuteScalar()
             ' A DBNull result gives 0.
             If IsDBNull(id) Then

@@ -979,7 +979,7 @@ Public NotInheritable Class SqlAdapter
 
             For i As Integer = 0 To ex.RowCount - 1
                 Using xRow As New DataGridViewRow
-                    '#8382: Index 3, da nur die Daten aus der "Prozessdatei" anzuzeigen sind.
+                    ' Index 3, da nur die Daten aus der "Prozessdatei" anzuzeigen sind.
                     For x As Integer = 3 To errorRows(0).Table.Columns.Count - 1
                         Using xCell As New DataGridViewTextBoxCell()
                             xCell.Value = errorRows(i)(x)
@@ -1050,7 +1050,7 @@ Public NotInheritable Class SqlAdapter
 
         Using cmd As New SqlCommand(sql, conn)
             Try
-                Dim x As Object = cmd.ExecuteScalar()
+                cmd.ExecuteScalar()
             Catch ex As Exception
                 Throw
             Finally
