@@ -16,7 +16,7 @@ Public Class ControlVersion
         VersionBindingSource.DataSource = New Version(0, 0, 0, 0)
         ' Edits typed into any box reach the bound instance through the OnPropertyChanged
         ' bindings. This handler turns each of those edits into VersionChanged.
-        AddHandler Version.PropertyChanged, AddressOf PropertyChanged
+        AddHandler Version.PropertyChanged, AddressOf Version_PropertyChanged
     End Sub
 
     ''' <summary>
@@ -48,7 +48,7 @@ Public Class ControlVersion
                 If value Is Nothing Then
                     ' The handler is detached while the outgoing instance is still the data
                     ' source, because Version reads it from there.
-                    RemoveHandler Version.PropertyChanged, AddressOf PropertyChanged 'NOTA: NON SO SE SERVA MA CE LO METTO CMQ
+                    RemoveHandler Version.PropertyChanged, AddressOf Version_PropertyChanged 'NOTA: NON SO SE SERVA MA CE LO METTO CMQ
                     ' Putting the type back keeps the text box bindings valid while no instance is
                     ' bound.
                     VersionBindingSource.DataSource = GetType(Version)
@@ -56,7 +56,7 @@ Public Class ControlVersion
                     ' The new instance must be the data source before the next line, because
                     ' AddHandler reaches it through the Version getter.
                     VersionBindingSource.DataSource = value
-                    AddHandler Version.PropertyChanged, AddressOf PropertyChanged
+                    AddHandler Version.PropertyChanged, AddressOf Version_PropertyChanged
                 End If
                 ' This runs after the rebinding, so handlers that read Version get the new value.
                 OnVersionChanged()
@@ -206,7 +206,7 @@ Public Class ControlVersion
     ''' This fires for a change to any part of the bound instance. Its sender is dropped, and
     ''' VersionChanged always reports the control as sender.
     ''' </summary>
-    Private Sub PropertyChanged(sender As Object, e As EventArgs)
+    Private Sub Version_PropertyChanged(sender As Object, e As EventArgs)
         OnVersionChanged()
     End Sub
 

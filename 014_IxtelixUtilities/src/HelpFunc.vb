@@ -430,7 +430,7 @@ Public NotInheritable Class HelpFunc
             Dim fi As NativeMethods.SHFILEINFO = New NativeMethods.SHFILEINFO()
 
             'SHGFI_TYPENAME Or SHGFI_USEFILEATTRIBUTES
-            NativeMethods.SHGetFileInfo(fileExt, 128UI, fi, CType(System.Runtime.InteropServices.Marshal.SizeOf(fi), UInteger), &H410UI)
+            NativeMethods.SHGetFileInfo(fileExt, FILE_ATTRIBUTE_NORMAL, fi, CType(System.Runtime.InteropServices.Marshal.SizeOf(fi), UInteger), &H410UI)
 
             Return fi.szTypeName
         Catch ex As Exception

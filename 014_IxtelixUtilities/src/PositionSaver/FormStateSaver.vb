@@ -422,7 +422,7 @@ Namespace PositionSaver
             ' reuses its parent's key. LoadCtls and SaveCtls build keys the same way, otherwise
             ' stored entries would not be found.
             For Each ctl As Control In ctrls
-                ' 2/4: vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
+                ' vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
                 ' nicht (unbeabsichtigt) ändern; wird also als Key verwendet
                 If parentCtlName Is Nothing OrElse String.IsNullOrEmpty(parentCtlName) Then
                     ctlName = ctl.Name
@@ -631,7 +631,7 @@ Namespace PositionSaver
         Private Sub LoadCtls(ctls As Control.ControlCollection, parentCtlName As String)
             Dim ctlName As String
             For Each ctl As Control In ctls
-                ' 1/5: vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
+                ' vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
                 ' nicht (unbeabsichtigt) ändern; wird also als Key verwendet
                 If parentCtlName Is Nothing OrElse String.IsNullOrEmpty(parentCtlName) Then
                     ctlName = ctl.Name
@@ -703,7 +703,7 @@ Namespace PositionSaver
             Dim kx As CtlState = Nothing
             For Each k As CtlState In ctls
                 If k.Name.ToUpperInvariant = name.ToUpperInvariant Then
-                    Return CType(k, CtlState)
+                    Return k
                 Else
                     kx = FindCtlState(k.Controls, name)
                     If Not (kx Is Nothing) Then
@@ -769,7 +769,7 @@ Namespace PositionSaver
             Try
                 For Each ctl As Control In ctls
 
-                    ' 2/4: vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
+                    ' vom Client vergebener Name gehört zu den Control-Eigenschaften, die sich zur Laufzeit 
                     ' nicht (unbeabsichtigt) ändern; wird also als Key verwendet
                     If parentCtlName Is Nothing OrElse String.IsNullOrEmpty(parentCtlName) Then
                         ctlName = ctl.Name
