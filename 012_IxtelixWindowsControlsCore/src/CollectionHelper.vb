@@ -25,15 +25,14 @@ Public Module CollectionHelper
             Dim t As Type = GetItemType(sourceCollection, False)
             If t Is Nothing Then
                 Dim representativeItem = GetRepresentativeItem(sourceCollection)
-                Dim ri = representativeItem
                 If representativeItem IsNot Nothing Then
-                    Dim ctp As ICustomTypeProvider = TryCast(ri, ICustomTypeProvider)
+                    Dim ctp As ICustomTypeProvider = TryCast(representativeItem, ICustomTypeProvider)
                     If ctp IsNot Nothing Then
                         ' A custom type yields PropertyInfo entries; TypeDescriptor yields
                         ' PropertyDescriptor entries. The loop below accepts both.
                         collection = ctp.GetCustomType().GetProperties()
                     Else
-                        collection = TypeDescriptor.GetProperties(ri)
+                        collection = TypeDescriptor.GetProperties(representativeItem)
                     End If
                 End If
             Else

@@ -532,8 +532,7 @@ Public Class DataNavigationControl
 		' Items that are not IDataRowObject have nothing to save, so navigation goes ahead.
 		If _row Is Nothing Then Return True
 
-		Dim _control As Control = Me
-		Dim title As String = UIHelper.GetWindowTitle(_control)
+		Dim title As String = UIHelper.GetWindowTitle(Me)
 
 		Return UIHelper.TrySave(_row, title, False, False, False)
 
@@ -609,9 +608,9 @@ Public Class DataNavigationControl
 
 	End Sub
 
-	Private Sub ManageNavigateButtons(ByVal islist As NavigationStatus)
+	Private Sub ManageNavigateButtons(ByVal status As NavigationStatus)
 
-		Select Case islist
+		Select Case status
 
 			Case NavigationStatus.EmptyOrSingle
 				If _imgBtnNavFirst IsNot Nothing Then _imgBtnNavFirst.IsEnabled = False

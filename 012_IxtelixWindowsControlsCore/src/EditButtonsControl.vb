@@ -54,7 +54,7 @@ Public Class EditButtonsControl
     ''' Holds the row to delete while the view is moved off it, so tmpDRO can be restored
     ''' afterwards.
     ''' </summary>
-    Private AuxtmpDRO As IDataRowObject
+    Private rowToDelete As IDataRowObject
 #End Region
 
     Shared Sub New()
@@ -1448,14 +1448,14 @@ Public Class EditButtonsControl
                 If tmpCV IsNot Nothing Then
 
                     'setting the current to NULL because entries should be deleted.
-                    AuxtmpDRO = tmpDRO
+                    rowToDelete = tmpDRO
                     Row = tmpCV.CurrentPosition
                     ' Moving the view to position -1 before deleting takes it off the row
                     ' being removed. CollectionView_CurrentChanged ignores a null CurrentItem,
-                    ' so Current and the row kept in AuxtmpDRO still point at the row to
+                    ' so Current and the row kept in rowToDelete still point at the row to
                     ' delete.
                     tmpCV.MoveCurrentToPosition(-1)
-                    tmpDRO = AuxtmpDRO
+                    tmpDRO = rowToDelete
                 End If
 
                 If tmpDRO IsNot Nothing Then
