@@ -77,8 +77,7 @@ Public Module HelperFunctions
         For Each propInfo As System.Reflection.PropertyInfo In type.GetProperties(bindingAttr)
             coll.Add(propInfo.Name)
         Next
-        Dim result As New ReadOnlyCollection(Of String)(coll)
-        Return result
+        Return New ReadOnlyCollection(Of String)(coll)
     End Function
 
     ''' <summary>
@@ -263,8 +262,7 @@ Public Module HelperFunctions
     ''' <returns></returns>
     Public Function GetMainModuleName() As String
         Try
-            Dim result = Process.GetCurrentProcess.MainModule.ModuleName
-            Return result
+            Return Process.GetCurrentProcess.MainModule.ModuleName
         Catch ex As Exception
             Return "Unknown"
         End Try

@@ -53,7 +53,7 @@ Public NotInheritable Class SRHelper
     End If
 
     ' Returns Nothing when no public static method of that name exists.
-    Return type.GetMethod(methodName, BindingFlags.Public Or BindingFlags.Static)
+    Return type.GetMethod(methodName, GetBindingFlags)
   End Function
 
   Public Shared Function [Get](type As Type, resourceName As String) As String
