@@ -66,19 +66,19 @@ namespace Ixtelix.TextTranslation.Component {
                     // ConvertTo's "A; B" output parses back with the trailing space left for the
                     // int converter to handle.
                     char c = culture.TextInfo.ListSeparator[0];
-                    string[] array = text.Split(new char[]{c});
-                    int[] array2 = new int[array.Length];
+                    string[] parts = text.Split(new char[]{c});
+                    int[] numbers = new int[parts.Length];
                     ComponentModel.TypeConverter converter = ComponentModel.TypeDescriptor.GetConverter(typeof(int));
-                    for (int i = 0; i < array2.Length; i++) {
+                    for (int i = 0; i < numbers.Length; i++) {
                         // Each part goes through the culture-aware int converter, so a non-numeric
                         // part throws from the converter before the count check is reached.
-                        array2[i] = System.Convert.ToInt32(converter.ConvertFromString(context, culture, array[i]));
+                        numbers[i] = System.Convert.ToInt32(converter.ConvertFromString(context, culture, parts[i]));
                     }
                     // Exactly two numbers are accepted, record number first and index second;
                     // "5;3" gives a key with RecordNumber 5 and Index 3, while "5" or "5;3;1"
                     // throws.
-                    if (array2.Length == 2) {
-                        result = new TxtLabelKey(array2[0], array2[1]);
+                    if (numbers.Length == 2) {
+                        result = new TxtLabelKey(numbers[0], numbers[1]);
                     } else {
                         throw new ArgumentException(string.Format(" Text \"{0}\" cannot be parsed. The expected text format is \"{1}\".", text, "RecordNumber;Index"));
                     }
@@ -110,10 +110,10 @@ namespace Ixtelix.TextTranslation.Component {
                     // shown as "5; 3".
                     string text = culture.TextInfo.ListSeparator + " ";
                     ComponentModel.TypeConverter converter = ComponentModel.TypeDescriptor.GetConverter(typeof(int));
-                    string[] array = new string[2];
-                    array[0] = converter.ConvertToString(context, culture, key.RecordNumber);
-                    array[1] = converter.ConvertToString(context, culture, key.Index);
-                    return string.Join(text, array);
+                    string[] parts = new string[2];
+                    parts[0] = converter.ConvertToString(context, culture, key.RecordNumber);
+                    parts[1] = converter.ConvertToString(context, culture, key.Index);
+                    return string.Join(text, parts);
                 }
                 // An InstanceDescriptor lets the designer write the key as a call to the (int,
                 // int) constructor in generated code.
@@ -141,15 +141,15 @@ namespace Ixtelix.TextTranslation.Component {
             if (propertyValues is null) {
                 throw new ArgumentNullException(nameof(propertyValues));
             }
-            object objectValue = RuntimeHelpers.GetObjectValue(propertyValues["RecordNumber"]);
-            object objectValue2 = RuntimeHelpers.GetObjectValue(propertyValues["Index"]);
+            object recordNumber = RuntimeHelpers.GetObjectValue(propertyValues["RecordNumber"]);
+            object index = RuntimeHelpers.GetObjectValue(propertyValues["Index"]);
             // Both entries must be boxed ints; null, missing or differently typed values are
             // rejected instead of being converted.
-            if (objectValue is null || objectValue2 is null || !(objectValue is int) || !(objectValue2 is int)) {
+            if (recordNumber is null || index is null || !(recordNumber is int) || !(index is int)) {
                 throw new ArgumentException("IDictionary parameter contains at least one entry that is not valid. " +
                     "Ensure all values are consistent with the object's properties.");
             }
-            return new TxtLabelKey(System.Convert.ToInt32(objectValue), System.Convert.ToInt32(objectValue2));
+            return new TxtLabelKey(System.Convert.ToInt32(recordNumber), System.Convert.ToInt32(index));
         }
 
         /// <summary>

@@ -89,8 +89,7 @@ namespace Ixtelix.TextTranslation.Component {
         public TxtLabelKey GetTxtLabel1(Control ctrl) {
             object value = this.txtLabels[ctrl];
             if (value is null) {
-                TxtLabelKey result = default(TxtLabelKey);
-                return result;
+                return default(TxtLabelKey);
             } else {
                 return (TxtLabelKey)value;
             }
@@ -127,8 +126,7 @@ namespace Ixtelix.TextTranslation.Component {
         public TxtLabelKey GetTxtLabel2(ToolStripItem ctrl) {
             object value = this.txtLabels[ctrl];
             if (value is null) {
-                TxtLabelKey result = default;
-                return result;
+                return default(TxtLabelKey);
             }
             return (TxtLabelKey)value;
         }
@@ -164,8 +162,7 @@ namespace Ixtelix.TextTranslation.Component {
         public TxtLabelKey GetTxtLabel3(DataGridViewColumn ctrl) {
             object value = this.txtLabels[ctrl];
             if (value is null) {
-                TxtLabelKey result = default;
-                return result;
+                return default(TxtLabelKey);
             }
             return (TxtLabelKey)value;
         }
