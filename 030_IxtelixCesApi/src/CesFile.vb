@@ -106,7 +106,7 @@ Public NotInheritable Class CesFile
     Default Public ReadOnly Property ProfilesByProduct(ByVal product As Products) As CesProfiles
         Get
             Dim result As CesProfiles
-            If product <> 0 Then
+            If product <> Products.None Then
                 result = New CesProfiles(Me, Profiles.Where(Function(p) p.ProductId = product).ToList)
             Else
                 result = Nothing
@@ -298,9 +298,9 @@ Public NotInheritable Class CesFile
     End Sub
 
     Private Sub ReadProfile(line As String)
-        Dim year As New CesProfile(Me)
+        Dim profile As New CesProfile(Me)
 
-        With year
+        With profile
             .DBType = GlobalListHelper.GetDbType(line.Substring(0, 3))
             .SetVersion = CInt(_version.Replace(".", ""))
             .ConnectionType = CType(CInt(line.Substring(3, 1)), ConnectionType)   '(0ODBC, 1OLEDODBC)
@@ -356,7 +356,7 @@ Public NotInheritable Class CesFile
                 End Select
             Next
         End With
-        Profiles.Add(year)
+        Profiles.Add(profile)
     End Sub
 
     Private Shared Function FindFiller(text As String) As Integer
@@ -445,7 +445,7 @@ Public NotInheritable Class CesFile
             'sort Profiles
             Profiles.SetDefaultSort()
             For Each profil As CesProfile In Profiles
-                If profil.ConnectionType = 0 Then
+                If profil.ConnectionType = ConnectionType.Unknown Then
                     profil.ConnectionType = ConnectionType.SqlOdbc
                     Profiles.AcceptChanges()
                 End If
