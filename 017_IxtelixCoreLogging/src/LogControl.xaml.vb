@@ -251,7 +251,7 @@ Public Class LogControl
     ''' DataContext must be Nothing, a String, or an IEnumerable(Of ILogEntry). A String is treated
     ''' as a log file path, and any other type fails the cast.
     ''' </summary>
-    Private Sub LogWindow_DataContextChanged(sender As System.Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+    Private Sub LogControl_DataContextChanged(sender As System.Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
         If Not Object.Equals(e.NewValue, e.OldValue) Then
 
