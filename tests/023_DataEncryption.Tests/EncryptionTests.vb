@@ -17,6 +17,12 @@ Public NotInheritable Class SecretDataSet
     Public Shared ReadOnly Schemas As New ResourceManager(GetType(SecretDataSet).Namespace & ".TableSchemas", GetType(SecretDataSet).Assembly)
     Private ReadOnly _sql As New ResourceManager(GetType(SecretDataSet).Namespace & ".SqlStrings", GetType(SecretDataSet).Assembly)
 
+    Public Shared Function ReadSchema(name As String) As DataTable
+        Dim schema As New DataTable(name)
+        schema.ReadXmlSchema(New StringReader(Schemas.GetString(name)))
+        Return schema
+    End Function
+
     Protected Overrides ReadOnly Property RMSqlStrings As ResourceManager
         Get
             Return _sql
@@ -50,9 +56,9 @@ Public NotInheritable Class SecretDataSet
     End Function
 End Class
 
-<EntityClassMetadata(TableName:="t023_secrets", DataTableName:="Secrets")>
-Public Class Secrets
-    Inherits DataTableObjectEncryption(Of Secret)
+' The lists over SecretDataSet; each names its table in its own metadata.
+Public MustInherit Class SecretDataSetList(Of T As {DataRowObjectEncryption, New})
+    Inherits DataTableObjectEncryption(Of T)
 
     Public Sub New()
         MyBase.New(Nothing, Nothing, Nothing, False, False)
@@ -71,17 +77,18 @@ Public Class Secrets
     End Property
 End Class
 
+<EntityClassMetadata(TableName:="t023_secrets", DataTableName:="Secrets")>
+Public Class Secrets
+    Inherits SecretDataSetList(Of Secret)
+End Class
+
 Public Class Secret
     Inherits DataRowObjectEncryption
 
-    Private Shared _schema As DataTable
+    Private Shared ReadOnly _schema As DataTable = SecretDataSet.ReadSchema("Secrets")
 
     Protected Overrides ReadOnly Property TableSchema As DataTable
         Get
-            If _schema Is Nothing Then
-                _schema = New DataTable("Secrets")
-                _schema.ReadXmlSchema(New StringReader(SecretDataSet.Schemas.GetString("Secrets")))
-            End If
             Return _schema
         End Get
     End Property
@@ -130,36 +137,16 @@ End Class
 ' A list whose Id column is itself encrypted, so DataTableObjectEncryption numbers its rows.
 <EntityClassMetadata(TableName:="t023_codes", DataTableName:="Codes")>
 Public Class Codes
-    Inherits DataTableObjectEncryption(Of Code)
-
-    Public Sub New()
-        MyBase.New(Nothing, Nothing, Nothing, False, False)
-    End Sub
-
-    Protected Overrides ReadOnly Property DataSet As BaseDataSet
-        Get
-            Return SecretDataSet.Instance
-        End Get
-    End Property
-
-    Protected Overrides ReadOnly Property Connection As Object
-        Get
-            Return DataSet.Connection
-        End Get
-    End Property
+    Inherits SecretDataSetList(Of Code)
 End Class
 
 Public Class Code
     Inherits DataRowObjectEncryption
 
-    Private Shared _schema As DataTable
+    Private Shared ReadOnly _schema As DataTable = SecretDataSet.ReadSchema("Codes")
 
     Protected Overrides ReadOnly Property TableSchema As DataTable
         Get
-            If _schema Is Nothing Then
-                _schema = New DataTable("Codes")
-                _schema.ReadXmlSchema(New StringReader(SecretDataSet.Schemas.GetString("Codes")))
-            End If
             Return _schema
         End Get
     End Property
@@ -182,13 +169,18 @@ Public Class EncryptionTests
 
     Private Shared ReadOnly ConnStr As String = Environment.GetEnvironmentVariable("IXTELIX_TEST_ODBC")
 
-    <Fact>
-    Public Sub EncryptedColumnsAreStoredEncodedAndReadBackEqual()
+    ''' <summary>Creates the table anew and points SecretDataSet at the database.</summary>
+    Private Shared Sub CreateTable(name As String, columns As String)
         Using conn As New OdbcConnection(ConnStr)
-            OdbcAdapter.ExecuteNonQuery("DROP TABLE IF EXISTS [t023_secrets]", conn, Nothing)
-            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_secrets] ([Id] INT AUTO_INCREMENT PRIMARY KEY, [Label] VARCHAR(50), [Pin] VARCHAR(100), [Note] VARCHAR(200), [Due] VARCHAR(200))", conn, Nothing)
+            OdbcAdapter.ExecuteNonQuery($"DROP TABLE IF EXISTS [{name}]", conn, Nothing)
+            OdbcAdapter.ExecuteNonQuery($"CREATE TABLE [{name}] ({columns})", conn, Nothing)
         End Using
         Assert.True(SecretDataSet.Instance.SetConnection(ProviderName.Odbc, ConnStr, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedColumnsAreStoredEncodedAndReadBackEqual()
+        CreateTable("t023_secrets", "[Id] INT AUTO_INCREMENT PRIMARY KEY, [Label] VARCHAR(50), [Pin] VARCHAR(100), [Note] VARCHAR(200), [Due] VARCHAR(200)")
 
         Dim list As New Secrets()
         Dim item = list.AddNew()
@@ -224,11 +216,7 @@ Public Class EncryptionTests
 
     <Fact>
     Public Sub TheFirstRowOfAnEmptyListGetsEncryptedIdOne()
-        Using conn As New OdbcConnection(ConnStr)
-            OdbcAdapter.ExecuteNonQuery("DROP TABLE IF EXISTS [t023_codes]", conn, Nothing)
-            OdbcAdapter.ExecuteNonQuery("CREATE TABLE [t023_codes] ([Id] VARCHAR(100) PRIMARY KEY)", conn, Nothing)
-        End Using
-        Assert.True(SecretDataSet.Instance.SetConnection(ProviderName.Odbc, ConnStr, Nothing))
+        CreateTable("t023_codes", "[Id] VARCHAR(100) PRIMARY KEY")
 
         Dim list As New Codes()
         For expected = 1 To 2
