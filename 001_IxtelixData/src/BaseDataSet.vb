@@ -144,7 +144,7 @@ Public MustInherit Class BaseDataSet
         If String.IsNullOrWhiteSpace(connString) Then Throw New ArgumentNullException("connString")
 
         'Wenn der Connectionstring immer noch der selbe ist, dann gibt es nichts zu tun!
-        If ProviderName = provider AndAlso String.Equals(ConnectionString, connString, StringComparison.InvariantCultureIgnoreCase) Then
+        If _sysDBInfo IsNot Nothing AndAlso ProviderName = provider AndAlso String.Equals(ConnectionString, connString, StringComparison.InvariantCultureIgnoreCase) Then
             Return True
         End If
 
@@ -175,6 +175,7 @@ Public MustInherit Class BaseDataSet
                 End If
 
                 _sysDBInfo?.Dispose()
+                _sysDBInfo = Nothing
 
                 If _conn IsNot Nothing Then
                     CloseConnection()
@@ -186,6 +187,8 @@ Public MustInherit Class BaseDataSet
 
                 _sysDBInfo = New SysDBInfo(provider, connString)
                 If Not _sysDBInfo.ConnectionIsValid Then
+                    _sysDBInfo.Dispose()
+                    _sysDBInfo = Nothing
                     Return False
                 End If
 
@@ -402,13 +405,13 @@ Public MustInherit Class BaseDataSet
         Dim res = False
 
         If DS IsNot Nothing AndAlso DS.Tables.CanRemove(dataTable) Then
+            'Table aufräumen und das Leeren Event absetzen
+            ClearDataTable(dataTable, instanceId, sqlName, False)
+
             Dim tableName = dataTable.TableName
             TableReloadStateStore.RemoveTableReloadState(tableName)
             TableNameStore.RemoveDataTableName(tableName)
             DS.Tables.Remove(dataTable)
-
-            'Table aufräumen und das Leeren Event absetzen
-            ClearDataTable(dataTable, instanceId, sqlName, False)
 
             res = True
         End If
@@ -567,7 +570,7 @@ Public MustInherit Class BaseDataSet
 
             res = StoreTableCore(tableName, dataTable, confilctOption)
 
-            dataTable.AcceptChanges()
+            If res Then dataTable.AcceptChanges()
 
         Catch ex As Exception
             Throw
@@ -599,6 +602,7 @@ Public MustInherit Class BaseDataSet
                 Else
                     res = StoreTable(table, sourceNot, confilctOption, _conn, _transaction, sourceIdx - 1)
                 End If
+                If Not res Then Return False
                 sourceIdx += 1
                 sourceNot = GetSqlStatment(tableName & sourceIdx.ToString(CultureInfo.InvariantCulture), SqlStringTypes.Store)
             Loop While sourceNot IsNot Nothing AndAlso Not sourceNot = ""
@@ -953,7 +957,7 @@ Public MustInherit Class BaseDataSet
         Dim cnt As Integer
         For Each obj In args
             ReDim Preserve tmparr(cnt)
-            If IsDate(obj) Then
+            If TypeOf obj Is Date Then
                 tmparr(cnt) = CDate(obj).ToString("s") '2007-04-17T12:34:56 in iso 8601 = s, t würde nur die Zeit ausgeben und die Kulturabhängig T kann das Datum nicht gewünscht formatiert werden.
             Else
                 tmparr(cnt) = obj.ToString
@@ -1118,6 +1122,8 @@ Public MustInherit Class BaseDataSet
                     _conn.Dispose()
                     _conn = Nothing
                 End If
+                _sysDBInfo?.Dispose()
+                _sysDBInfo = Nothing
             End If
         End If
         disposedValue = True

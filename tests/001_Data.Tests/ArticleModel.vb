@@ -35,7 +35,11 @@ Public NotInheritable Class TestDataSet
         Return OdbcAdapter.LoadFromTable(ds, tableName, sql, conn, tx, missingSchemaAction, acceptChanges)
     End Function
 
+    ''' <summary>While set, every store reports failure, as the adapters do after a concurrency conflict.</summary>
+    Public Shared FailStore As Boolean
+
     Protected Overrides Function StoreTable(dataTable As DataTable, sql As String, conflictOption As ConflictOption, conn As Object, tx As Object, sourceIdx As Integer) As Boolean
+        If FailStore Then Return False
         Return OdbcAdapter.StoreTable(dataTable, sql, conflictOption, conn, tx, sourceIdx)
     End Function
 

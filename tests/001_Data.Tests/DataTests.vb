@@ -124,6 +124,18 @@ Public Class DataTests
         Assert.True(list.Save())
         Assert.Equal({"before", "before", "after:True"}, events.ToArray())
         Assert.Equal({"Birne", "Kirsche"}, DbNames())
+
+        ' A store that fails keeps the changes for the next save.
+        list(0).Name = "Dattel"
+        TestDataSet.FailStore = True
+        Try
+            Assert.False(list.Save())
+        Finally
+            TestDataSet.FailStore = False
+        End Try
+        Assert.True(list.HasChanges)
+        Assert.True(list.Save())
+        Assert.Equal({"Dattel", "Kirsche"}, DbNames())
     End Sub
 
     <Fact>
