@@ -140,6 +140,8 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
                 ' replaces the old one, which is unhooked and disposed first.
                 If Not Object.Equals(manager, currentManager) Then
                     DisposeManager(currentManager)
+                Else
+                    Exit Sub
                 End If
                 internalManagers(propertyName) = manager
             Else
@@ -206,6 +208,7 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
             internalManagers(propertyName) = Nothing
             internalManagers.Remove(propertyName)
         End If
+        TrySetNoHasChanges()
         If raiseChangedEvent Then
             OnPropertyChanged(propertyName)
         End If
@@ -251,6 +254,8 @@ Public MustInherit Class BaseManager(Of T As BaseDataSet)
                 Dim currentCollection = internalCollections(propertyName)
                 If Not Object.Equals(collection, currentCollection) Then
                     DisposeCollection(currentCollection)
+                Else
+                    Exit Sub
                 End If
                 internalCollections(propertyName) = collection
             Else
