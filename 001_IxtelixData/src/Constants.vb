@@ -12,12 +12,12 @@ Public Module Constants
     ''' <summary>
     ''' Universelles format zum anzeigen eines Datumswertes mit Uhrzeit (ohne #!).
     ''' </summary>
-    Public Const DT_UNIVERSALLONGDATEFORMAT As String = "MM\/dd\/yyyy hh:mm:ss"
+    Public Const DT_UNIVERSALLONGDATEFORMAT As String = "MM\/dd\/yyyy HH:mm:ss"
 
     ''' <summary>
     ''' Universelles Format zum anzeigen eines Datumswertes (siehe auch <example>#12/31/2000#</example>).
     ''' </summary>
-    Public Const SQL_UNIVERSALDATEFORMAT As String = "yyyy-dd-MM hh:mm:ss"
+    Public Const SQL_UNIVERSALDATEFORMAT As String = "yyyy-dd-MM HH:mm:ss"
 
     ''' <summary>
     ''' Universelles Format zum anzeigen eines kurzresn Datumswertes (siehe auch <example>12/31/2000</example>).
