@@ -379,9 +379,9 @@ Public Module DataRowObjectExtensions
             sb.Append(dataRow.SourceColumnInfo(pKeyProp.Name))
             sb.Append("]")
             sb.Append(" = ")
-            ' Numeric values are written unquoted, as produced by ToString.
+            ' Numeric values are written unquoted, formatted with the invariant culture.
             If pKeyProp.PropertyType.IsNumericType Then
-                sb.Append(pKeyProp.GetValue(dataRow).ToString)
+                sb.Append(Convert.ToString(pKeyProp.GetValue(dataRow), CultureInfo.InvariantCulture))
             Else
                 Select Case pKeyProp.PropertyType
                     Case GetType(DateTime)
@@ -442,7 +442,7 @@ Public Module DataRowObjectExtensions
             sb.Append("]")
             sb.Append(" = ")
             If uixKeyProp.PropertyType.IsNumericType Then
-                sb.Append(uixKeyProp.GetValue(dataRow).ToString)
+                sb.Append(Convert.ToString(uixKeyProp.GetValue(dataRow), CultureInfo.InvariantCulture))
             Else
                 Select Case uixKeyProp.PropertyType
                     Case GetType(DateTime)
