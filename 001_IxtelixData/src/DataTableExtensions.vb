@@ -317,6 +317,7 @@ Friend Module DataTableExtensions
                 dataTable.Columns(maxIdInfo.MaxColName).Expression = "Max(" & maxIdInfo.ColName & ")" 'Deshalb muss nach dem lesen des Wertes die Expression wieder rausgenommen werden!
                 changeMaxColExpr = True
             End If
+            Try
             If dataTable.Rows.Count > 0 Then
                 ' The aggregate is the same in every row, so the first readable row is enough.
                 ' Deleted rows are skipped because their current values cannot be read.
@@ -336,9 +337,11 @@ Friend Module DataTableExtensions
                 End If
             End If
 
+            Finally
             If changeMaxColExpr Then
                 dataTable.Columns(maxIdInfo.MaxColName).Expression = Nothing
             End If
+            End Try
         End If
         Return returnValue
     End Function
