@@ -361,6 +361,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
     End If
 
     Dim retVal As Boolean
+    Dim hadDeletedItems As Boolean = HasDeletedItems
     If _bulkImport Then
       retVal = EndBulkImport(False)
     Else
@@ -375,7 +376,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
     End If
 
     ' Deletes can lower the highest id, so the id counter is read again from the database.
-    If _HasDeletedItems Then
+    If hadDeletedItems Then
       InitId(True)
     End If
 
@@ -581,7 +582,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       If dc.DataType Is GetType(String) Then
         If value Is Nothing = False _
           AndAlso value Is DBNull.Value = False Then
-          If value.ToString.Length > dc.MaxLength Then
+          If dc.MaxLength >= 0 AndAlso value.ToString.Length > dc.MaxLength Then
             _validateError = String.Format("Der übergebene Wert ist grösser als für die Spalte ""{0}""" _
                                            & " erlaubt ist.MaxLength: {1} / ValueLength: {2}", fieldName,
                                            dc.MaxLength, value.ToString.Length)
@@ -762,7 +763,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
         If DataSet.StoreTable(TableName, _bulkDataTable, ConflictOption, True) = True Then
           retVal = True
         Else
-          retVal = False
+          Return False
         End If
       End If
 
@@ -1046,7 +1047,10 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
       Dim cnt = Count
 
-      If cnt = 0 Then Return True
+      If cnt = 0 Then
+        If tr Is Nothing Then DataSet.CommitTransaction()
+        Return True
+      End If
 
       Dim sqlStmt = GetDeleteSqlStmt()
 
@@ -1314,12 +1318,12 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
     isLoadDataInProgress = True
 
+    Dim raCh As Boolean = Me.RaiseListChangedEvents
     Try
       If noLoadDataOnInit Then Exit Sub
       If dataLoaded = True Then Exit Sub
 
       ' List events are held back during the fill and replaced by one reset at the end.
-      Dim raCh As Boolean = Me.RaiseListChangedEvents
       Me.RaiseListChangedEvents = False
 
       If FilteringOnServer Then
@@ -1334,6 +1338,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
         RaiseListEvents()
       End If
     Finally
+      If raCh Then Me.RaiseListChangedEvents = True
       isLoadDataInProgress = False
     End Try
   End Sub
@@ -1354,6 +1359,9 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       isFillListInProgress = True
     End If
 
+    Dim raCh As Boolean = Me.RaiseListChangedEvents
+    Try
+
     If DataSet Is Nothing Then
       Throw New InvalidOperationException("Es wurde kein DataSet angegeben!")
     End If
@@ -1362,7 +1370,6 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       Throw New InvalidOperationException("Es wurde kein Tabellen-Namen Definiert!")
     End If
 
-    Dim raCh As Boolean = Me.RaiseListChangedEvents
     Me.RaiseListChangedEvents = False
 
     If HasDeletedItems Then [reload] = True
@@ -1413,7 +1420,10 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
       RaiseListEvents()
     End If
 
-    isFillListInProgress = False
+    Finally
+      If raCh Then Me.RaiseListChangedEvents = True
+      isFillListInProgress = False
+    End Try
   End Sub
 
   ''' <summary>
@@ -2197,7 +2207,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
 
         If newId < 0 Then InitId()
 
-        If newId >= 0 Then
+        If isInitId Then
 
           newId = TableIdStore.GetLastId(DataTable)
           If newId < 0 Then newId = 0
@@ -2314,7 +2324,7 @@ Public MustInherit Class DataTableObject(Of T As {New, DataRowObject})
         where.Append(CDate(value).ToString(System.Globalization.DateTimeFormatInfo.InvariantInfo))
         where.Append("'")
       ElseIf prp.PropertyType.IsNumericType Then
-        where.Append(value.ToString)
+        where.Append(Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture))
       Else
         where.Append("'")
         ' Single quotes are doubled so the value stays one SQL string literal.
