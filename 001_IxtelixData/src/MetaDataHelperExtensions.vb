@@ -1238,7 +1238,7 @@ Public Module MetaDataHelperExtensions
         ' example, orders 2, unset and 0 come out as unset, 0, 2. OrderBy is stable, so equal
         ' orders keep the sequence GetProperties returned.
         Return type.GetProperties().Where(Function(itm) GetCustomAttribute(Of DisplayAttribute)(itm) IsNot Nothing AndAlso
-                                      GetCustomAttribute(Of DisplayAttribute)(itm).AutoGenerateField).OrderBy(Function(itm) GetDisplayOrder(itm)).ToList().ToArray()
+                                      GetDisplayAutoGenerateField(itm)).OrderBy(Function(itm) GetDisplayOrder(itm)).ToList().ToArray()
 
     End Function
 

@@ -158,7 +158,7 @@ Public Class EntityDataGrid
         If Displ Is Nothing Then
             e.Cancel = True
             Exit Sub
-        ElseIf Not Displ.AutoGenerateField Then
+        ElseIf Not If(Displ.GetAutoGenerateField(), False) Then
             e.Cancel = True
             Exit Sub
         End If
