@@ -55,6 +55,8 @@ Friend NotInheritable Class RefObjHelper(Of TSource As IRefObjHelper, TRefObj)
                     ' Reassigning the same instance keeps it alive.
                     If Not Object.Equals(refObj, oldRefObj) Then
                         DisposeRefObj(oldRefObj)
+                    Else
+                        RemoveHandlerInternal(TryCast(CObj(oldRefObj), INotifyHasChanges))
                     End If
 
                     internalRefObjs(propertyName) = refObj
@@ -249,8 +251,8 @@ Friend NotInheritable Class RefObjHelper(Of TSource As IRefObjHelper, TRefObj)
 
     Friend Sub TrySetNoHasChanges()
         ' The source is cleared only when no reference object reports HasChanges. Every stored
-        ' value is cast to INotifyHasChanges here.
-        If RefObjList.Count > 0 AndAlso RefObjList.Values.Cast(Of INotifyHasChanges)().Where(Function(itm) itm.HasChanges).Count > 0 Then
+        ' value that implements INotifyHasChanges is checked here.
+        If RefObjList.Count > 0 AndAlso RefObjList.Values.OfType(Of INotifyHasChanges)().Where(Function(itm) itm.HasChanges).Count > 0 Then
             Exit Sub
         End If
 
