@@ -71,7 +71,11 @@ Friend NotInheritable Class TableFields
         If name Is Nothing OrElse String.IsNullOrWhiteSpace(name) Then _
             Throw New ArgumentException("Es wurde kein Name angegeben!")
 
-        Add(New TableField(name, value))
+        If Exists(name) Then
+            Me.Item(name).Value = value
+        Else
+            Add(New TableField(Count, name, value))
+        End If
 
     End Sub
 
