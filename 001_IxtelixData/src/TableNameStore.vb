@@ -179,9 +179,10 @@ Friend Module TableNameStore
 
         If args IsNot Nothing Then
             For Each obj As Object In args
-                ' Values are joined without a separator, so args (1, 23) and (12, 3) give the
-                ' same key. A Nothing element throws NullReferenceException.
-                argsStr &= obj.ToString
+                ' Each value is prefixed with its length, so args (1, 23) and (12, 3) give
+                ' different keys. A Nothing element throws NullReferenceException.
+                Dim objStr As String = obj.ToString
+                argsStr &= objStr.Length.ToString(CultureInfo.InvariantCulture) & ":" & objStr
             Next
         End If
 
