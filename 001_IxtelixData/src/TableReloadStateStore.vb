@@ -1,7 +1,7 @@
 Friend Module TableReloadStateStore
 
     ''' <summary>
-    ''' Key is the table name, plus "_" and the filter without spaces or line breaks. A key not yet
+    ''' Key is the table name, plus a line feed and the filter without spaces or line breaks. A key not yet
     ''' seen counts as needing a reload.
     ''' </summary>
     Private ReadOnly _tableReloadState As New Dictionary(Of String, Boolean)
@@ -72,17 +72,17 @@ Friend Module TableReloadStateStore
                               ByVal filterString As String) As String
         If String.IsNullOrWhiteSpace(dataTableName) Then Throw New ArgumentNullException("dataTableName")
         If String.IsNullOrWhiteSpace(filterString) Then Return dataTableName
-        ' Example: "Kunde" with "Ort = 1" gives "Kunde_Ort=1", so filters differing only in
+        ' Example: "Kunde" with "Ort = 1" gives "Kunde" & vbLf & "Ort=1", so filters differing only in
         ' whitespace share one state.
         Dim filterStrKey As String = filterString.Replace(vbCr, "").Replace(vbLf, "").Replace(" ", "")
-        Return $"{dataTableName}_{filterStrKey}"
+        Return $"{dataTableName}{vbLf}{filterStrKey}"
     End Function
 
     Private Function GetTblNameFromKey(ByVal key As String) As String
         If String.IsNullOrWhiteSpace(key) Then Return Nothing
-        If key.IndexOf("_"c) > -1 Then
-            ' Example: "Kunde_Ort=1" gives "Kunde".
-            Return key.Split("_"c)(0)
+        If key.IndexOf(ControlChars.Lf) > -1 Then
+            ' Example: "Kunde" & vbLf & "Ort=1" gives "Kunde".
+            Return key.Substring(0, key.LastIndexOf(ControlChars.Lf))
         Else
             Return key
         End If
