@@ -48,8 +48,8 @@ Public Class DBInfoBase
   End Property
 
   ''' <summary>
-  ''' Empty when no open attempt has failed since the last attempt. The text includes the full
-  ''' connection string.
+  ''' Empty when no open attempt has failed since the last attempt. The text includes the
+  ''' provider name.
   ''' </summary>
   Public ReadOnly Property ConnErrText As String
     Get
@@ -57,8 +57,8 @@ Public Class DBInfoBase
         Return ""
       End If
 
-      Return String.Format("Mit dem Provider ""{0}"" und dem Connectionstring ""{1}"" konnte keine Verbindung aufgebaut werden." & vbCrLf &
-                           "Fehler: " & ConnException.Message, Provider, ConnectionString)
+      Return String.Format("Mit dem Provider ""{0}"" konnte keine Verbindung aufgebaut werden." & vbCrLf &
+                           "Fehler: " & ConnException.Message, Provider)
     End Get
   End Property
 
@@ -135,8 +135,14 @@ Public Class DBInfoBase
     _Provider = providerName
     _ConnectionString = connectionString
     _Connection = providerName.CreateDbConnection(connectionString)
+    _OwnsConnection = True
 
-    Init()
+    Try
+      Init()
+    Catch
+      _Connection.Dispose()
+      Throw
+    End Try
   End Sub
 
   ''' <summary>
@@ -149,9 +155,15 @@ Public Class DBInfoBase
     _Provider = providerName
     _ConnectionString = connectionString
     _Connection = providerName.CreateDbConnection(connectionString)
+    _OwnsConnection = True
     Me.forceInit = forceInit
 
-    Init(keepOpenConnection)
+    Try
+      Init(keepOpenConnection)
+    Catch
+      _Connection.Dispose()
+      Throw
+    End Try
   End Sub
 
   Private _Provider As ProviderName
@@ -175,6 +187,7 @@ Public Class DBInfoBase
   ''' </summary>
   ''' <returns></returns>
   Private _Connection As DbConnection
+  Private _OwnsConnection As Boolean
   Public ReadOnly Property Connection As DbConnection
     Get
       Return _Connection
@@ -361,6 +374,7 @@ Public Class DBInfoBase
     If Not Me.disposedValue Then
       If disposing Then
         If Connection IsNot Nothing Then CloseConnection()
+        If _OwnsConnection AndAlso Connection IsNot Nothing Then Connection.Dispose()
         ' Assigning Nothing to a Boolean sets it to False.
         _ConnectionIsValid = Nothing
         _ConnException = Nothing
