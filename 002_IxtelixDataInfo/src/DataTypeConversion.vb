@@ -133,44 +133,44 @@ Public Module DataTypeConversion
     ' only for names that are not in the map. A name that matches none of these checks comes
     ' back unchanged, as that default.
     If dataType = AtDataType.None Then
-      ' Comparisons here and in FindDataType ignore case under the current culture. "IMAGE" and
+      ' Comparisons here and in FindDataType ignore case ordinally. "IMAGE" and
       ' "Image" are treated the same.
-      If String.Equals("image", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      If String.Equals("image", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Image
-      ElseIf String.Equals("long binary", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("long binary", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Image
 
-      ElseIf String.Equals("timestamp", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("timestamp", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.DateTime
 
-      ElseIf String.Equals("double", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("double", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Double
-      ElseIf String.Equals("float", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("float", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Double
 
-      ElseIf String.Equals("integer", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("integer", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Int
-      ElseIf String.Equals("bigint", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("bigint", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Int
 
-      ElseIf String.Equals("long varchar", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("long varchar", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.VarChar
-      ElseIf String.Equals("char", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("char", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.VarChar
-      ElseIf String.Equals("nvarchar", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("nvarchar", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.VarChar
 
-      ElseIf String.Equals("text", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("text", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.VarChar 'Hinweis: Wird ab MSSQL 2005 nicht mehr unterstützt (wird als Varchar(max) erstellt und zurückgegeben)
 
-      ElseIf String.Equals("numeric", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("numeric", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Decimal
-      ElseIf String.Equals("money", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("money", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Decimal
-      ElseIf String.Equals("smallmoney", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf String.Equals("smallmoney", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Decimal
 
-      ElseIf dbAppType = DBAppType.Anywhere AndAlso String.Equals("uniqueidentifier", sqlDataType, StringComparison.CurrentCultureIgnoreCase) Then
+      ElseIf dbAppType = DBAppType.Anywhere AndAlso String.Equals("uniqueidentifier", sqlDataType, StringComparison.OrdinalIgnoreCase) Then
         dataType = AtDataType.Guid
       End If
     End If
@@ -222,11 +222,11 @@ Public Module DataTypeConversion
     ' be told apart from Int by name.
     If dbAppType = DBAppType.Anywhere Then
       Return MappingDbdfDataTypeToAnySqlType.Where(
-        Function(itm) String.Equals(itm.Value, sqlDataType, StringComparison.CurrentCultureIgnoreCase)).Select(
+        Function(itm) String.Equals(itm.Value, sqlDataType, StringComparison.OrdinalIgnoreCase)).Select(
           Function(itm) itm.Key).FirstOrDefault()
     Else
       Return MappingDbdfDataTypeToMsSqlType.Where(
-        Function(itm) String.Equals(itm.Value, sqlDataType, StringComparison.CurrentCultureIgnoreCase)).Select(
+        Function(itm) String.Equals(itm.Value, sqlDataType, StringComparison.OrdinalIgnoreCase)).Select(
           Function(itm) itm.Key).FirstOrDefault()
     End If
 
