@@ -525,10 +525,11 @@ Public NotInheritable Class DatabaseInfo
             Else
                 Dim cpos As Integer
                 Dim ckName As String = ""
+                Dim gcnt As Integer
                 ' Rows arrive one per key column, in the order GetPrimaryKeys returns them,
                 ' and all rows of one key must be adjacent. cpos counts the rows of the
-                ' current key name whose column is in pkCols, and a key matches when that
-                ' count equals pkCols.Count. Column order is not compared: rows ID, Nr of key
+                ' current key name whose column is in pkCols, gcnt counts all its rows, and a
+                ' key matches when both counts equal pkCols.Count. Column order is not compared: rows ID, Nr of key
                 ' PK_A checked against pkCols {Nr, ID} give cpos 2 and return True with pkName
                 ' "PK_A".
                 For Each pk As PrimaryKey In pks
@@ -536,13 +537,14 @@ Public NotInheritable Class DatabaseInfo
                     ' is reset. On the first row ckName is "", so the test compares 0 with a
                     ' non-zero pkCols.Count and only starts the first group.
                     If ckName <> pk.Name Then
-                        If cpos = pkCols.Count Then
+                        If cpos = pkCols.Count AndAlso gcnt = pkCols.Count Then
                             ' pkName is written only when True is returned. On False it keeps
                             ' whatever the caller passed in.
                             pkName = ckName
                             Return True
                         Else
                             cpos = 0
+                            gcnt = 0
                             ckName = pk.Name
                         End If
                     End If
@@ -550,10 +552,11 @@ Public NotInheritable Class DatabaseInfo
                     ' in case here, unlike the case-insensitive table filter. A name listed
                     ' twice in pkCols raises the required count by one.
                     If pkCols.Contains(pk.ColumnName) Then cpos += 1
+                    gcnt += 1
                 Next
                 ' The last group is not followed by a name change, so it is tested here after
                 ' the loop.
-                If cpos = pkCols.Count Then
+                If cpos = pkCols.Count AndAlso gcnt = pkCols.Count Then
                     pkName = ckName
                     Return True
                 Else
@@ -690,24 +693,27 @@ Public NotInheritable Class DatabaseInfo
             Else
                 Dim cpos As Integer
                 Dim ckName As String = ""
+                Dim gcnt As Integer
                 ' This uses the same grouping and counting as the column overload of
                 ' ExistsPrimaryKey. Rows of one unique key must be adjacent, column order is
                 ' ignored, column names match case-sensitively, and ukName is set only on
                 ' True.
                 For Each uc As UniqueKey In uks
                     If ckName <> uc.Name Then
-                        If cpos = ukCols.Count Then
+                        If cpos = ukCols.Count AndAlso gcnt = ukCols.Count Then
                             ukName = ckName
                             Return True
                         Else
                             cpos = 0
+                            gcnt = 0
                             ckName = uc.Name
                         End If
                     End If
                     If ukCols.Contains(uc.ColumnName) Then cpos += 1
+                    gcnt += 1
                 Next
                 ' The last group has no following name change, so it is checked here.
-                If cpos = ukCols.Count Then
+                If cpos = ukCols.Count AndAlso gcnt = ukCols.Count Then
                     ukName = ckName
                     Return True
                 Else

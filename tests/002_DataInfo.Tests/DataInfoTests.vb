@@ -46,6 +46,7 @@ Public Class DataInfoTests
             Assert.True(info.HasIdentityColumn("t002_orders"))
             Assert.False(info.HasIdentityColumn("t002_items"))
             Assert.True(info.ExistsPrimaryKey("t002_items", New List(Of String) From {"Pos", "OrderId"}))
+            Assert.False(info.ExistsPrimaryKey("t002_items", New List(Of String) From {"Pos"}))
         End Using
     End Sub
 
