@@ -356,7 +356,7 @@ Public Module DatabaseInfoExtensions
                 Continue For
             End If
 
-            If IsNumeric(vals(idx)) Then
+            If IsNumeric(vals(idx)) AndAlso prp?.PropertyType IsNot GetType(String) Then
                 prp?.SetValue(result, CInt(vals(idx)))
                 Continue For
             End If
@@ -382,8 +382,7 @@ Public Module DatabaseInfoExtensions
         If dbName.IndexOfAny("&|<>^""%()".ToCharArray()) >= 0 Then Return False
 
         Try
-            RunCMD("dbstop " & dbName, True, True, False)
-            Return True
+            Return RunCMD("dbstop " & dbName, True, True, False) = 0
         Catch ex As Exception
             Return False
         End Try
@@ -536,7 +535,7 @@ Public Module DatabaseInfoExtensions
                            Optional ByVal WaitForProcessComplete As Boolean = False,
                            Optional ByVal permanent As Boolean = False) As Integer
 
-        Dim myProcess As New Process()
+        Using myProcess As New Process()
 
         'Tell Window to start "cmd.exe"
         Dim myProcessStartInfo As New ProcessStartInfo()
@@ -570,6 +569,7 @@ Public Module DatabaseInfoExtensions
             'Return 0 If Not Waiting.
             Return 0
         End If
+        End Using
 
         '<fertig>
     End Function
