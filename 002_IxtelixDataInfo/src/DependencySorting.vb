@@ -259,7 +259,7 @@ Public Module DependencySorting
             If item.HierarchyLevel > 0 Then
                 'oberste Table des Zweiges suchen
                 Dim refTbls As List(Of ShemaTable)
-                Dim maxLevel As Integer
+                Dim maxLevel As Integer = 0
                 refTbls = GetPKTables(dbInfo, item)
 
                 'den höchsten Level ermitteln
