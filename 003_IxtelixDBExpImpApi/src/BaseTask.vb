@@ -49,8 +49,8 @@ Public MustInherit Class BaseTask
             Return _SubCurrentCount
         End Get
         Set
-            ' Only a change reports, and it reports at once, also when the value is set from
-            ' inside Report.
+            ' Only a change reports, and it reports at once. Report itself stores the value
+            ' without this setter.
             If Not _SubCurrentCount = Value Then
                 _SubCurrentCount = Value
                 Report()
@@ -89,7 +89,7 @@ Public MustInherit Class BaseTask
 
         If value > -1 Then CurrentCount = CType(value, Integer)
         If maximum > -1 Then MaxCount = CType(maximum, Integer)
-        If subValue > -1 Then SubCurrentCount = CType(subValue, Integer)
+        If subValue > -1 Then _SubCurrentCount = CType(subValue, Integer)
         If subMaximum > -1 Then SubMaxCount = CType(subMaximum, Integer)
 
         ' A count past its maximum raises the maximum. For example, current 12 with maximum 10
