@@ -61,7 +61,12 @@ Public Class DataDumpFile
         ' only when the supplied infos listed tables. The public constructor leaves it False.
         _TableFilteringActive = TableInfos.Count > 0
 
-        Me._Tables = ReadHeaderAndTables()
+        Try
+            Me._Tables = ReadHeaderAndTables()
+        Catch
+            Me.dataDmpFile.Dispose()
+            Throw
+        End Try
     End Sub
 
     Public ReadOnly Property FilePath As String

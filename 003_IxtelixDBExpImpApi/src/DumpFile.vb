@@ -30,12 +30,19 @@ Public Class DumpFile
         _RootDir = Path.GetDirectoryName(dumpFilePath)
         ' The archive must exist before the two Open calls, because they fall back to plain
         ' files when it is Nothing.
-        If Me.IsArchive Then Me.zipArchive = New ZipHelper(dumpFilePath, IO.Compression.ZipArchiveMode.Read)
-        Me.dmpFileTableInfos = OpenTableInfos()
-        Me.dmpFile = OpenDataDump()
-        ' The renumbering below reads Header and Tables, so it has to run after DataDumpFile
-        ' is built. A CompanyNbr of 0 keeps the exported company number.
-        Me._DataDumpFile = New DataDumpFile(Me, Me.dmpFile, Me.dmpFileTableInfos)
+        Try
+            If Me.IsArchive Then Me.zipArchive = New ZipHelper(dumpFilePath, IO.Compression.ZipArchiveMode.Read)
+            Me.dmpFileTableInfos = OpenTableInfos()
+            Me.dmpFile = OpenDataDump()
+            ' The renumbering below reads Header and Tables, so it has to run after DataDumpFile
+            ' is built. A CompanyNbr of 0 keeps the exported company number.
+            Me._DataDumpFile = New DataDumpFile(Me, Me.dmpFile, Me.dmpFileTableInfos)
+        Catch
+            If Me.dmpFile IsNot Nothing Then Me.dmpFile.Dispose()
+            If Me.dmpFileTableInfos IsNot Nothing Then Me.dmpFileTableInfos.Dispose()
+            If Me.zipArchive IsNot Nothing Then Me.zipArchive.Dispose()
+            Throw
+        End Try
         If CompanyNbr <> 0 Then ClientOrCompanyNbrReplace(CompanyNbr)
     End Sub
 
