@@ -26,9 +26,10 @@ Public Class DumpInfoViewModel
             Throw New IO.FileNotFoundException(String.Format(GlobalStrings.ErrFileNotFound, importFile), importFile)
         End If
 
-        ' The wait cursor covers opening the archive and reading the header, and is removed at the
-        ' end of the constructor.
+        ' The wait cursor covers opening the archive and reading the header, and is removed when the
+        ' constructor ends, also when it throws.
         UIHelper.SetWaitCursor
+        Try
 
         _ImportFile = importFile
 
@@ -44,7 +45,9 @@ Public Class DumpInfoViewModel
         ' "Toolversion 1.2". A run of four spaces would still leave two.
         _ToolsVersionInfo = $"DB Export/Import Toolversion {ver.ProductVersion}".Replace("  ", " ")
 
-        UIHelper.RemoveWaitCursor
+        Finally
+            UIHelper.RemoveWaitCursor
+        End Try
     End Sub
 
     '---------------------------------------------------------------------------------------
