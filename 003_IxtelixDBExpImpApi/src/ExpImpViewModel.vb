@@ -154,6 +154,7 @@ Public Class ExpImpViewModel
             ' Exceptions are logged as fatal and not rethrown. The caller only sees the returned
             ' result.
             _log.Fatal(ex)
+            Me.result = False
         Finally
             ' The source belongs to this run only and is disposed once the import ends, whether it
             ' succeeded, failed or threw.
