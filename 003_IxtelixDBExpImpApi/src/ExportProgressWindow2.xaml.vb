@@ -239,7 +239,7 @@ Public Class ExportProgressWindow2
         ' BinaryData files. This relies on the three formatting calls above leaving that text
         ' unchanged.
         If value.Equals("System.Byte[]") Then
-          value = Math.Abs(String.Join(",", matrixData.GetValue(i)).GetHashCode)
+          value = Math.Abs(String.Join(",", CType(matrixData.GetValue(i), Byte())).GetHashCode)
         End If
         ' DBNull.ToString is empty, so database nulls and empty strings both export as NULL.
         If String.IsNullOrEmpty(value.ToString) Then
@@ -278,6 +278,9 @@ Public Class ExportProgressWindow2
     If closeWin Then
       Return IsSuccessfully
     End If
+    If bufferLines.Count > 0 Then
+      SaveFiles.AddTextToFileDMP(pathExport, bufferLines)
+    End If
     matrixData.Close()
 
     If closeWin Then
@@ -308,7 +311,7 @@ Public Class ExportProgressWindow2
             Dim value As Byte() = CType(valueObj, Byte())
             ' This is the same expression as the binary cell in the row line. So for tables
             ' without a primary key, the file name prefix matches the value written in the dump.
-            Dim valueHashcode As Int32 = Math.Abs(String.Join(",", valueObj).GetHashCode)
+            Dim valueHashcode As Int32 = Math.Abs(String.Join(",", value).GetHashCode)
             Dim fileName As String = $"{valueHashcode}.{colListFiles(i)}"
             UtilsFile.CreateFile($"{pathExport}\BinaryData\{table.TableName}\{fileName}", value)
           Catch ex As Exception
@@ -578,7 +581,6 @@ Public Class ExportProgressWindow2
   ''' </summary>
   Sub DispatcherTimer_Tick(sender As Object, e As EventArgs)
     seg += 1
-    Dim time As String = $"{hour} : {min} : {seg}"
     If seg.Equals(60) Then
       seg = 0
       min += 1
@@ -587,6 +589,7 @@ Public Class ExportProgressWindow2
       min = 0
       hour += 1
     End If
+    Dim time As String = $"{hour} : {min} : {seg}"
     Progress.Report(
     New ProgressDataflowInfo(
       Nothing,

@@ -285,7 +285,7 @@ Public Class NewExportProgressViewModel
                     ' hash, built with the same expression that names the files of tables without
                     ' a primary key. Math.Abs throws OverflowException if the hash is
                     ' Integer.MinValue.
-                    fieldText = Math.Abs(String.Join(",", matrixData.GetValue(i)).GetHashCode)
+                    fieldText = Math.Abs(String.Join(",", CType(matrixData.GetValue(i), Byte())).GetHashCode)
                 End If
                 ' This check comes after the text conversions, so NULL and the fixed day-first
                 ' date with milliseconds replace whatever those conversions produced.
@@ -307,10 +307,8 @@ Public Class NewExportProgressViewModel
             If countRows Mod velocityThread = 0 Then
                 SetStatusExport(count, countAll)
             End If
-            ' Rows are held in listData and written every velocityFile rows. After the loop ends,
-            ' no further write is made, so the last rows reach the file only because RegulateSpeed
-            ' shrinks the batch to one row once fewer than 10 remain. This relies on
-            ' maxDataForTable matching the rows the reader returns.
+            ' Rows are held in listData and written every velocityFile rows. Rows left over are
+            ' written after the loop ends.
             If countRows Mod velocityFile = 0 Then
                 SaveFiles.AddTextToFileDMP(pathExport, listData)
                 listData = New List(Of String)
@@ -322,6 +320,9 @@ Public Class NewExportProgressViewModel
 
         If closeWin Then
             Return IsSuccessfully
+        End If
+        If listData.Count > 0 Then
+            SaveFiles.AddTextToFileDMP(pathExport, listData)
         End If
         matrixData.Close()
         If closeWin Then
@@ -361,7 +362,7 @@ Public Class NewExportProgressViewModel
                         Dim binaryData As Object = matrixDataFiles.GetValue(cell + 1)
                         Dim bytes As Byte() = CType(binaryData, Byte())
                         If Not isPk Then
-                            newHash = Math.Abs(String.Join(",", binaryData).GetHashCode).ToString
+                            newHash = Math.Abs(String.Join(",", bytes).GetHashCode).ToString
                         End If
                         ' The file column name serves as the extension: key 42 in column Photo of
                         ' table Orders gives BinaryData\Orders\42.Photo. Only the first primary
@@ -565,9 +566,6 @@ Public Class NewExportProgressViewModel
     Public Sub DispatcherTimer_Tick(sender As Object, e As EventArgs)
         Dim time As String
         seg += 1
-        ' The text is built before the rollover, so the display reads 0 : 0 : 59, then 0 : 0 : 60,
-        ' then 0 : 1 : 1.
-        time = $"{hour} : {min} : {seg}"
         If seg.Equals(60) Then
             seg = 0
             min += 1
@@ -577,6 +575,7 @@ Public Class NewExportProgressViewModel
             min = 0
             hour += 1
         End If
+        time = $"{hour} : {min} : {seg}"
         Progress.Report(New ProgressDataflowInfo(Nothing, Nothing, Nothing, Nothing, time, Nothing, -1, -1, -1, Nothing, -1, -1, -1, False))
     End Sub
 
