@@ -210,6 +210,7 @@ Friend Class ImportData
                 If ret.Count = 1 AndAlso String.IsNullOrWhiteSpace(ret(0)) Then
                     ret.Clear()
                 End If
+                ret.RemoveAll(Function(itm) String.IsNullOrEmpty(itm))
             Else
                 dataBinDir = IO.Path.Combine(dFile.RootDir, "BinaryData", TableName)
                 If IO.Directory.Exists(dataBinDir) Then
