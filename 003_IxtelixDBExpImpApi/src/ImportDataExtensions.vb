@@ -102,6 +102,11 @@ Module ImportDataExtensions
                     sb.Append(DBInfoConstants.GetQuotedString(impDataDet.ColumnName))
                     sb.Append(" = ")
                     sb.Append(impDataDet.ParamName)
+                    sb.Append(" OR (")
+                    sb.Append(DBInfoConstants.GetQuotedString(impDataDet.ColumnName))
+                    sb.Append(" IS NULL AND ")
+                    sb.Append(impDataDet.ParamName)
+                    sb.Append(" IS NULL)")
                     sb.Append(")")
                 End If
             Next
@@ -188,13 +193,16 @@ Module ImportDataExtensions
                 If impDataDet.IsExistsInDB AndAlso
                    Not impDataDet.IsBinary Then
                     Dim val As String = GetSqlCompliantData(impDataDet)
-                    If Not String.IsNullOrWhiteSpace(val) AndAlso
-                       Not val.Equals("NULL", StringComparison.CurrentCultureIgnoreCase) Then
+                    If Not String.IsNullOrWhiteSpace(val) Then
                         If sb.Length > 0 Then sb.Append(" AND ")
                         sb.Append("(")
                         sb.Append(DBInfoConstants.GetQuotedString(impDataDet.ColumnName))
-                        sb.Append(" = ")
-                        sb.Append(val)
+                        If val.Equals("NULL", StringComparison.CurrentCultureIgnoreCase) Then
+                            sb.Append(" IS NULL")
+                        Else
+                            sb.Append(" = ")
+                            sb.Append(val)
+                        End If
                         sb.Append(")")
                     End If
                 End If
@@ -243,7 +251,8 @@ Module ImportDataExtensions
     End Function
 
     Private Function NumericLiteral(txt As String) As String
-        If String.IsNullOrWhiteSpace(txt) OrElse txt.Equals("NULL", StringComparison.OrdinalIgnoreCase) Then Return txt
+        If String.IsNullOrWhiteSpace(txt) Then Return "NULL"
+        If txt.Equals("NULL", StringComparison.OrdinalIgnoreCase) Then Return txt
 
         Dim number As Double
         If Double.TryParse(txt, NumberStyles.Float, CultureInfo.InvariantCulture, number) AndAlso
@@ -340,8 +349,7 @@ Module ImportDataExtensions
                 result = BinaryLiteral(txt)
 
             Case "varbinary"
-                If Not txt.Equals("NULL") Then txt = "'" & txt & "'"
-                result = txt
+                result = BinaryLiteral(txt)
 
             Case "image"
                 result = Utils.ValidateVarchar(txt)

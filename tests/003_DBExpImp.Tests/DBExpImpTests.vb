@@ -162,6 +162,10 @@ Public Class DBExpImpTests
         Assert.False(header.HasBabDir)
         Assert.Equal("[mndnbr] = 3", TableInfoExtensions.ReadTableInfoFileFromZip(zip).Single().Where)
 
+        ' An explicit folder entry for the table's binary folder is no binary file.
+        Using archive As ZipArchive = ZipFile.Open(zip, ZipArchiveMode.Update)
+            archive.CreateEntry("BinaryData/tblA/")
+        End Using
         Using dump As New DumpFile(zip)
             Assert.True(dump.IsArchive)
             Assert.False(dump.DataDumpFile.IsCrypted)
@@ -194,6 +198,23 @@ Public Class DBExpImpTests
         File.WriteAllLines(Path.Combine(dir, "data_dmp.txt"), {line, New EncryptData().Encrypt(
             New ReadDatabaseName().ConvertDatabaseNameToMigrationFormat(written, args), True)})
         Assert.True(New DumpHeader().ReadDumpHeader(Path.Combine(dir, "data_dmp.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub LiteralSql_EmptyAndNullNumbersOfAKeylessRow()
+        Dim impData As New ImportData(New TableInfo("tblB"), Ixtelix.Data.Info.DBAppType.MSSql)
+        impData.UpdateColumns(New List(Of String) From {"Amount", "Qty"})
+        impData.UpdateTypes(New List(Of String) From {"2", "2"})
+        impData.UpdateValues(New List(Of String) From {"NULL", ""})
+        Assert.Equal("INSERT INTO [tblB]([Amount],[Qty]) VALUES (NULL,NULL)", impData.CreateInsertStmt())
+        Assert.Equal("UPDATE [tblB] SET [Amount] = NULL,[Qty] = NULL WHERE ([Amount] IS NULL) AND ([Qty] IS NULL)", impData.CreateUpdateStmt())
+    End Sub
+
+    <Fact>
+    Public Sub OptimizeTableInfoCollection_OrsTheFiltersOfATable()
+        Dim infos As New TableInfoCollection From {
+            New TableInfo("tblA", "((a = 1) OR b = 2) AND (c = 3 OR (d = 4))"), New TableInfo("tblA", "e = 5")}
+        Assert.Equal("(((a = 1) OR b = 2) AND (c = 3 OR (d = 4))) OR (e = 5)", infos.OptimizeTableInfoCollection().Single().Where)
     End Sub
 
     ''' <summary>
