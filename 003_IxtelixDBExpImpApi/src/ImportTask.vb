@@ -206,6 +206,12 @@ Public Class ImportTask
             ' there is no transaction to roll back.
             dbInfo?.RollbackTransaction()
 
+        Finally
+            dumpFile?.Dispose()
+            dumpFile = Nothing
+            dbInfo?.CloseConnection()
+            dbInfo?.Dispose()
+            dbInfo = Nothing
         End Try
 
         Return tempValue
@@ -470,6 +476,8 @@ Module ImportTaskExtensions
         importTask.dbInfo?.RollbackTransaction()
         importTask.dbInfo?.CloseConnection()
         importTask.dbInfo?.Dispose()
+        importTask.dumpFile = Nothing
+        importTask.dbInfo = Nothing
         Return False
     End Function
 
