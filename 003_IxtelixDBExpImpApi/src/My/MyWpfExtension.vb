@@ -70,7 +70,11 @@ Namespace My
                     ' The type is registered before New T() runs, so the check above sees it
                     ' during the constructor.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If
