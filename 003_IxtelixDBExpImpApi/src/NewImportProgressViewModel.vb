@@ -168,11 +168,12 @@ Public Class NewImportProgressViewModel
         Dim filterLines As New List(Of String)
         Dim key As Boolean = False
         Dim count As Integer = 0
-        Dim dataStream = ReadFiles.ReadFileDataDmpToStreamReader(pathDirectoryImport, filter)
+        Using dataStream = ReadFiles.ReadFileDataDmpToStreamReader(pathDirectoryImport, filter)
 
         While dataStream.Peek <> -1
             Dim data = dataStream.ReadLine()
             data = DecryptedTextIsYes(data)
+            If String.IsNullOrEmpty(data) Then Continue While
 
             If data.First.Equals("T"c) Then
                 Dim list = Utils.ConvertStringToArray(data)
@@ -196,6 +197,7 @@ Public Class NewImportProgressViewModel
             If data.First.Equals("V"c) And key = True Then filterLines.Add(CryptedTextIsYes(data))
         End While
         dataStream.Close()
+        End Using
 
         'grabo el filtro en el archivo dmp
         Call SaveFiles.AddTextToFileDMPFilter(pathDirectoryImport, filterLines)
@@ -611,7 +613,7 @@ Public Class NewImportProgressViewModel
     Private Sub ExecuteBulkCopy(impTable As DataTable)
         Dim conn As SqlConnection = SingletonPattern.GetInstance.DBInfo.Connection
         Dim tran As SqlTransaction = SingletonPattern.GetInstance.Transaction
-        Using bulkCopy As New SqlBulkCopy(conn, SqlBulkCopyOptions.Default, tran)
+        Using bulkCopy As New SqlBulkCopy(conn, SqlBulkCopyOptions.KeepIdentity, tran)
             bulkCopy.DestinationTableName = impTable.TableName
             bulkCopy.BulkCopyTimeout = 180
             For Each col As DataColumn In impTable.Columns
@@ -1067,7 +1069,6 @@ Public Class NewImportProgressViewModel
     ''' </summary>
     Public Sub DispatcherTimer_Tick(ByVal sender As Object, ByVal e As EventArgs)
         seg = seg + 1
-        Dim tiempo As String = $"{hour} : {min} : {seg}"
         If seg.Equals(60) Then
             seg = 0
             min = min + 1
@@ -1077,6 +1078,7 @@ Public Class NewImportProgressViewModel
             min = 0
             hour = hour + 1
         End If
+        Dim tiempo As String = $"{hour} : {min} : {seg}"
 
         Call Progress.Report(New ProgressDataflowInfo(Nothing, Nothing, Nothing, Nothing, tiempo, Nothing, -1, -1, -1, Nothing, -1, -1, -1, False))
     End Sub
