@@ -28,14 +28,17 @@ Friend Class ReadFiles
 
   Public Shared Function VerifyIsCrypted(pathDirectoryImport As String, filter As Boolean, crypted As Boolean) As Boolean
     Dim reader As StreamReader = ReadFiles.ReadFileDataDmpToStreamReader(pathDirectoryImport, filter)
-    Dim line As String = reader.ReadLine()
+    Dim line As String = Nothing
+    Try
+      line = reader.ReadLine()
 
-    If crypted.Equals(True) Then
-      line = DecryptData.DecryptLine(line)
-    End If
-
-    ' The reader is closed before the directory may be deleted below.
-    reader.Close()
+      If crypted.Equals(True) Then
+        line = DecryptData.DecryptLine(line)
+      End If
+    Finally
+      ' The reader is closed before the directory may be deleted below.
+      reader.Close()
+    End Try
 
     ' Only the first line is checked. A mismatch deletes the whole import directory.
     If line = "# Uncompilierte Datei" Then
