@@ -262,7 +262,7 @@ Friend Class RowReader
     End If
 
     ' This opens a second stream, separate from the field reader used in streaming mode.
-    Dim reader As StreamReader = Me.dataDumpFile.OpenForRead()
+    Using reader As StreamReader = Me.dataDumpFile.OpenForRead()
     Dim lineCount As Integer
     Me.dumpRows.Clear()
 
@@ -273,6 +273,7 @@ Friend Class RowReader
         Exit While
       End If
     End While
+    End Using
 
     Return Me.dumpRows
   End Function
