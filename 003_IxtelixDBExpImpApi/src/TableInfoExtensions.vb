@@ -21,7 +21,7 @@ Public Module TableInfoExtensions
         Dim retVal As New List(Of TableInfo)
         Dim oldTable As String = ""
         For Each tblInfo As TableInfo In tableInfos
-            If oldTable <> tblInfo.TableName Then
+            If Not String.Equals(oldTable, tblInfo.TableName, StringComparison.CurrentCultureIgnoreCase) Then
                 oldTable = tblInfo.TableName
                 Dim tblInfos = tableInfos.Where(Function(item) String.Equals(item.TableName, tblInfo.TableName, StringComparison.CurrentCultureIgnoreCase)).ToList
                 If tblInfos.Count > 1 Then
@@ -97,10 +97,21 @@ Public Module TableInfoExtensions
         If String.IsNullOrWhiteSpace(text) Then Return text
 
         ' Strips enclosing parentheses repeatedly: "((Id > 5))" becomes "Id > 5".
-        Do While text.StartsWith("(") And text.EndsWith(")")
+        Do While IsEnclosedInBrackets(text)
             text = text.Substring(1, text.Length - 2)
         Loop
         Return text
+    End Function
+
+    Private Function IsEnclosedInBrackets(text As String) As Boolean
+        If Not (text.StartsWith("(") AndAlso text.EndsWith(")")) Then Return False
+        Dim depth As Integer = 0
+        For i As Integer = 0 To text.Length - 1
+            If text(i) = "("c Then depth += 1
+            If text(i) = ")"c Then depth -= 1
+            If depth = 0 AndAlso i < text.Length - 1 Then Return False
+        Next
+        Return depth = 0
     End Function
 
     Public Function ReadTableInfoFileFromZip(archiveFileName As String) As TableInfoCollection
