@@ -12,7 +12,7 @@ Public Class ZipHelper
     ''' <param name="archiveFileName"></param>
     Public Sub New(archiveFileName As String, mode As ZipArchiveMode)
         If String.IsNullOrWhiteSpace(archiveFileName) Then Throw New ArgumentNullException(NameOf(archiveFileName))
-        If Not File.Exists(archiveFileName) Then Throw New FileNotFoundException(String.Format(GlobalStrings.ErrFileNotFound, archiveFileName), archiveFileName)
+        If mode <> ZipArchiveMode.Create AndAlso Not File.Exists(archiveFileName) Then Throw New FileNotFoundException(String.Format(GlobalStrings.ErrFileNotFound, archiveFileName), archiveFileName)
         ' The archive and its file handle stay open until Dispose.
         Me._ZipArchive = ZipFile.Open(archiveFileName, mode)
     End Sub
