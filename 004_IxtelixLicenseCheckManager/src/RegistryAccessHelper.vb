@@ -8,15 +8,17 @@ Public Module RegistryAccessHelper
         ' The view follows the OS bitness, not the process bitness, so a 32-bit process on 64-bit
         ' Windows still reads the 64-bit view instead of being redirected.
         Dim curView = If(Environment.Is64BitOperatingSystem, RegistryView.Registry64, RegistryView.Registry32)
-        Dim regKey = RegistryKey.OpenBaseKey(baseRegistryKey, curView)
-        If regKey Is Nothing Then
-            Return curValue
-        End If
-        regKey = regKey.OpenSubKey(subRegistryPath)
-        If regKey Is Nothing Then
-            Return curValue
-        End If
-        curValue = regKey.GetValue(valueName, defaultValue)
+        Using baseKey = RegistryKey.OpenBaseKey(baseRegistryKey, curView)
+            If baseKey Is Nothing Then
+                Return curValue
+            End If
+            Using regKey = baseKey.OpenSubKey(subRegistryPath)
+                If regKey Is Nothing Then
+                    Return curValue
+                End If
+                curValue = regKey.GetValue(valueName, defaultValue)
+            End Using
+        End Using
         Return curValue
     End Function
 
@@ -36,15 +38,17 @@ Public Module RegistryAccessHelper
 
     Public Function GetRegistryKeyValue(registryView As RegistryView, baseRegistryKey As RegistryHive, subRegistryPath As String, valueName As String, Optional defaultValue As Object = Nothing) As Object
         Dim curValue = defaultValue
-        Dim regKey = RegistryKey.OpenBaseKey(baseRegistryKey, registryView)
-        If regKey Is Nothing Then
-            Return curValue
-        End If
-        regKey = regKey.OpenSubKey(subRegistryPath)
-        If regKey Is Nothing Then
-            Return curValue
-        End If
-        curValue = regKey.GetValue(valueName, defaultValue)
+        Using baseKey = RegistryKey.OpenBaseKey(baseRegistryKey, registryView)
+            If baseKey Is Nothing Then
+                Return curValue
+            End If
+            Using regKey = baseKey.OpenSubKey(subRegistryPath)
+                If regKey Is Nothing Then
+                    Return curValue
+                End If
+                curValue = regKey.GetValue(valueName, defaultValue)
+            End Using
+        End Using
         Return curValue
     End Function
 
