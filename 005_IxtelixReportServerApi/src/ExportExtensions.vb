@@ -624,7 +624,7 @@ Module ExportExtensions
         End If
 
         If Not rootGrp.IsRoot Then
-            Return True
+            Return False
         End If
 
         Try
