@@ -124,6 +124,7 @@ Friend Class SourceCodeGeneration
 		method = New CodeMemberMethod()
 		method.Attributes = MemberAttributes.FamilyAndAssembly
 		method.Name = "GetRptVariableName"
+		method.CustomAttributes.Add(New CodeAttributeDeclaration(New CodeTypeReference(GetType(System.Runtime.CompilerServices.ExtensionAttribute))))
 		method.ReturnType = New CodeTypeReference("System.String")
 
 		' add the method parameters:
