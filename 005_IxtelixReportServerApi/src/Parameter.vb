@@ -135,6 +135,7 @@ Public Class Parameter
     Protected Overrides Sub OnPropertyChanged(propertyName As String)
         Select Case propertyName
             Case "ParDescD", "ParDescF", "ParDescI", "ParDescE"
+                _displayName = Nothing
                 MyBase.OnPropertyChanged("DisplayName")
         End Select
         ' The base notification is raised first, and the detail entries are adjusted
@@ -305,7 +306,7 @@ Public Class Parameter
                     Next
             End Select
             If saveDetailsRequired Then
-                ParameterDetails.Save(False)
+                If Not ParameterDetails.Save(False) Then retVal = False
             End If
         End If
         Return retVal

@@ -532,6 +532,7 @@ Public Class ReportTree
             ' Any translation change re-raises DisplayName, since the shown name may come from any
             ' of the four columns.
             Case "NodeDescD", "NodeDescF", "NodeDescI", "NodeDescE"
+                _displayName = Nothing
                 MyBase.OnPropertyChanged("DisplayName")
             ' Copying the parent's security and root into this node sets NodeSecurity and
             ' NodeRoot, which in turn push the same values down to this node's reports and child
