@@ -40,6 +40,7 @@ Partial Public Class ParameterDetail
       ' DisplayName is derived from these four fields, so bindings on it must refresh whenever
       ' any of them changes.
       Case NameOf(DetSelectionDesc), NameOf(Dispfield1), NameOf(Dispfield2), NameOf(Dispfield3)
+        _displayName = Nothing
         MyBase.OnPropertyChanged("DisplayName")
 
       ' A new table makes the cached column list stale here and in the detail row of every
@@ -55,9 +56,13 @@ Partial Public Class ParameterDetail
 
 
   Private Sub ResetDBColumns()
-    ' The list is reloaded at once rather than cleared, so the notification below already
-    ' carries the new columns.
-    _dbTableColumns = Manager.GetDBColumns(DetTable)
+    ' With a manager the list is reloaded at once rather than cleared, so the notification below
+    ' already carries the new columns. Without one it is cleared and loaded on the next read.
+    If Manager Is Nothing Then
+      _dbTableColumns = Nothing
+    Else
+      _dbTableColumns = Manager.GetDBColumns(DetTable)
+    End If
     MyBase.OnPropertyChanged("DBTableColumns")
   End Sub
 
