@@ -140,88 +140,88 @@ Friend Module ParameterDetailExtensions
                 queryBuilder.Append(CreateIsNullStmnt(CreateCastStmnt(.Manager.RepDataDBInfo, .DetTable, .Dispfield1)))
             End If
             If Not String.IsNullOrEmpty(.Suffix1) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Suffix1)
                 queryBuilder.Append("'")
             End If
 
             If Not String.IsNullOrEmpty(.Prefix2) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Prefix2)
                 queryBuilder.Append("'")
             End If
             If Not String.IsNullOrWhiteSpace(.Dispfield2) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append(CreateIsNullStmnt(CreateCastStmnt(.Manager.RepDataDBInfo, .DetTable, .Dispfield2)))
             End If
             If Not String.IsNullOrEmpty(.Suffix2) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Suffix2)
                 queryBuilder.Append("'")
             End If
 
             If Not String.IsNullOrEmpty(.Prefix3) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Prefix3)
                 queryBuilder.Append("'")
             End If
             If Not String.IsNullOrWhiteSpace(.Dispfield3) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append(CreateIsNullStmnt(CreateCastStmnt(.Manager.RepDataDBInfo, .DetTable, .Dispfield3)))
             End If
             If Not String.IsNullOrEmpty(.Suffix3) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Suffix3)
                 queryBuilder.Append("'")
             End If
 
             If Not String.IsNullOrEmpty(.Prefix4) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Prefix4)
                 queryBuilder.Append("'")
             End If
             If Not String.IsNullOrWhiteSpace(.Dispfield4) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append(CreateIsNullStmnt(CreateCastStmnt(.Manager.RepDataDBInfo, .DetTable, .Dispfield4)))
             End If
             If Not String.IsNullOrEmpty(.Suffix4) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Suffix4)
                 queryBuilder.Append("'")
             End If
 
             If Not String.IsNullOrEmpty(.Prefix5) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Prefix5)
                 queryBuilder.Append("'")
             End If
             If Not String.IsNullOrWhiteSpace(.Dispfield5) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append(CreateIsNullStmnt(CreateCastStmnt(.Manager.RepDataDBInfo, .DetTable, .Dispfield5)))
             End If
             If Not String.IsNullOrEmpty(.Suffix5) Then
+                If firstField Then queryBuilder.Append(" + ")
                 If Not firstField Then firstField = True
-                queryBuilder.Append(" + ")
                 queryBuilder.Append("'")
                 queryBuilder.Append(.Suffix5)
                 queryBuilder.Append("'")
@@ -263,14 +263,14 @@ Friend Module ParameterDetailExtensions
             If Not schmaColumn.DataType = "varchar" Then
                 artCastQueryBuilder.Append("CAST(")
                 artCastQueryBuilder.Append("[" + dbColName + "]")
-                artCastQueryBuilder.Append(" AS varchar)")
+                artCastQueryBuilder.Append(" AS varchar(max))")
             Else
                 artCastQueryBuilder.Append("[" + dbColName + "]")
             End If
         Else
             artCastQueryBuilder.Append("CAST(")
             artCastQueryBuilder.Append("[" + dbColName + "]")
-            artCastQueryBuilder.Append(" AS varchar)")
+            artCastQueryBuilder.Append(" AS varchar(max))")
         End If
 
         Return artCastQueryBuilder.ToString
@@ -350,11 +350,11 @@ Friend Module ParameterDetailExtensions
                     queryBuilder.Append("?")
                 End If
             Else
-                If DatabaseInfo.GetDataTypeId(newDBColumn.DataType, newDBColumn.MaxLength, newDBColumn.DBAppType) = AtDataType.DBString Then
+                If newDBColumn Is Nothing OrElse DatabaseInfo.GetDataTypeId(newDBColumn.DataType, newDBColumn.MaxLength, newDBColumn.DBAppType) = AtDataType.DBString Then
                     'Anführungszeichen beim String entfernen
                     Dim val As String = Paramdetsel.SelReturnVal.RemoveBrackets("'"c, "'"c)
                     queryBuilder.Append("'")
-                    queryBuilder.Append(val)
+                    queryBuilder.Append(val.Replace("'", "''"))
                     queryBuilder.Append("'")
                 Else
                     queryBuilder.Append(Paramdetsel.SelReturnVal)
