@@ -42,8 +42,9 @@ Friend Module ParameterExtensions
 
                     Dim connectionString As String = parameter.Manager.RepDataConnectionString
 
-                    Using adapter As DbDataAdapter = DbProviderExtensions.CreateDbDataAdapter(provider)
-                        Dim command As DbCommand = DbProviderExtensions.CreateDbCommand(provider, DbProviderExtensions.CreateDbConnection(provider, connectionString))
+                    Using adapter As DbDataAdapter = DbProviderExtensions.CreateDbDataAdapter(provider),
+                          connection As DbConnection = DbProviderExtensions.CreateDbConnection(provider, connectionString),
+                          command As DbCommand = DbProviderExtensions.CreateDbCommand(provider, connection)
                         command.CommandType = CommandType.Text
                         command.CommandText = parameter.CreateSqlString(False)
                         adapter.SelectCommand = command
