@@ -373,6 +373,7 @@ Public Class ParameterType
             ' from DisplayName, so both are announced. They are raised before the property's
             ' own notification.
             Case NameOf(NameD), NameOf(NameF), NameOf(NameI), NameOf(NameE)
+                _displayName = Nothing
                 MyBase.OnPropertyChanged(NameOf(DisplayName))
                 MyBase.OnPropertyChanged(NameOf(CboDisplayName))
             ' AppVarName appears only in CboDisplayName, not in DisplayName.
