@@ -1417,6 +1417,7 @@ Public Class Report
             ' sits on a window and has no button text, because only then is the name shown as
             ' the caption (see CboDisplayMember).
             Case NameOf(ReportNameD), NameOf(ReportNameF), NameOf(ReportNameI), NameOf(ReportNameE)
+                _displayName = Nothing
                 MyBase.OnPropertyChanged(NameOf(DisplayName))
                 If Not String.IsNullOrWhiteSpace(WindowId) Then
                     ' Return leaves the whole handler. MyBase.OnPropertyChanged has already
