@@ -66,8 +66,9 @@ Public Class ReportServerManager
 		End Get
 		Set(value As Boolean)
 			If _IsStandAlone <> value Then
-				_IsStandAlone = value
 				OnPropertyChanging()
+				_IsStandAlone = value
+				OnPropertyChanged()
 			End If
 		End Set
 	End Property
@@ -78,8 +79,9 @@ Public Class ReportServerManager
 		End Get
 		Set(value As String)
 			If Not Object.Equals(_DefaultReportsZipFilePath, value) Then
-				_DefaultReportsZipFilePath = value
 				OnPropertyChanging()
+				_DefaultReportsZipFilePath = value
+				OnPropertyChanged()
 			End If
 		End Set
 	End Property
