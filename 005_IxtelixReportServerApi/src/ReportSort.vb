@@ -255,7 +255,9 @@ Public Class ReportSort
         Select Case propertyName
             ' A change to any of the four name columns also raises DisplayName, so bound views
             ' refresh the shown name. DisplayName is raised before the column's own event.
-            Case NameOf(SortDescD), NameOf(SortDescF), NameOf(SortDescI), NameOf(SortDescE) : MyBase.OnPropertyChanged(NameOf(DisplayName))
+            Case NameOf(SortDescD), NameOf(SortDescF), NameOf(SortDescI), NameOf(SortDescE)
+                _displayName = Nothing
+                MyBase.OnPropertyChanged(NameOf(DisplayName))
         End Select
         MyBase.OnPropertyChanged(propertyName)
     End Sub
