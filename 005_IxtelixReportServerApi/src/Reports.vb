@@ -259,9 +259,9 @@ Public Class Reports
         Dim uebRep As List(Of Report) = (From itm In Me Where itm.WindowId = rpt.WindowId Order By itm.BtnNr _
                     ).ToList()
 
-        ' A target at or past the end renumbers the whole window from 1 to n instead of
-        ' shifting.
-        If newBtnNr >= uebRep.Count Then
+        ' A target past the end, or at the end with no other report on that number, renumbers
+        ' the whole window from 1 to n instead of shifting.
+        If newBtnNr > uebRep.Count OrElse (newBtnNr = uebRep.Count AndAlso Not BtnNrExists(rpt)) Then
             NewCountForBtnNr(rpt.WindowId)
         Else
             ' rpt already holds newBtnNr. Old 2 to new 4: buttons 3 and 4 become 2 and 3.

@@ -88,6 +88,11 @@ Public Class CatalogueTests
         Assert.Equal("Verkauf", folder.DisplayName)
         Dim report = DirectCast(folder.Nodes.Single(), Report)
         Assert.Equal("Umsatz", report.DisplayName)
+        ' A name column set directly is shown at once.
+        report.ReportNameD = "Umsatz neu"
+        Assert.Equal("Umsatz neu", report.DisplayName)
+        folder.NodeDescD = "Verkauf neu"
+        Assert.Equal("Verkauf neu", folder.DisplayName)
         Assert.True(report.IsFavorite)
         Assert.True(report.HasParameterDefinition)
         Assert.Equal("fl_p_Company", report.Parameters.Single().ParName)
@@ -181,6 +186,40 @@ Public Class CatalogueTests
         report.RemoveFromFavorite()
         Assert.False(report.IsFavorite)
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM [tblASFavorites] WHERE [ReportKey] = ?", report.Key.ToString())))
+    End Sub
+
+    <Fact>
+    Public Sub ButtonMovedToTheLastPlaceEndsLast()
+        Dim mgr = NewManager()
+        Dim folder = mgr.UserGroup.ReportTrees.AddNew()
+        folder.DisplayName = "Ordner"
+        folder.Save(False)
+        For Each name In {"R1", "R2", "R3"}
+            Dim rpt = folder.Reports.AddNew()
+            rpt.DisplayName = name
+            rpt.Save(False)
+        Next
+        mgr.ReloadAllData()
+        Dim r = mgr.Reports.OrderBy(Function(x) x.SortNbr).ToArray()
+        For Each rpt In r
+            rpt.WindowId = "W1"
+        Next
+        ' Joining a window puts each report last without disturbing the others.
+        Assert.Equal({1, 2, 3}, r.Select(Function(x) x.BtnNr).ToArray())
+        r(0).BtnNr = 3
+        Assert.Equal({3, 1, 2}, r.Select(Function(x) x.BtnNr).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub DisplaySqlDoesNotStartWithAPlus()
+        Dim mgr = NewManager()
+        mgr.RepDataProviderName = ProviderName.Odbc
+        mgr.RepDataConnectionString = ConnStr
+        Dim det = mgr.ParameterDetails.AddNew()
+        det.DetTable = "tblASReports"
+        det.Dispfield2 = "RepCode"
+        det.DetSelectionVal = "Key"
+        Assert.StartsWith("SELECT ISNULL(", ParameterDetailExtensions.CreateSqlStmntForTableCbo(det, False))
     End Sub
 
     <Fact>
