@@ -49,17 +49,21 @@ Friend Module ViewsExtensions
 
         dbInfo = view.Manager.RepDataDBInfo
 
-        If dbInfo.ExistsView(view.Name, True) Then
-            Dim sqlString As String
+        Try
+            If dbInfo.ExistsView(view.Name, True) Then
+                Dim sqlString As String
 
-            sqlString = CreateViewStatement(view, True)
-            ExecuteSql(dbInfo, sqlString)
-        Else
-            Dim sqlString As String
+                sqlString = CreateViewStatement(view, True)
+                ExecuteSql(dbInfo, sqlString)
+            Else
+                Dim sqlString As String
 
-            sqlString = CreateViewStatement(view, False)
-            ExecuteSql(dbInfo, sqlString)
-        End If
+                sqlString = CreateViewStatement(view, False)
+                ExecuteSql(dbInfo, sqlString)
+            End If
+        Catch ex As Exception
+            Return False
+        End Try
 
         Return True
     End Function
@@ -77,6 +81,7 @@ Friend Module ViewsExtensions
             dbInfo.CommitTransaction()
         Catch ex As Exception
             dbInfo.RollbackTransaction()
+            Throw
         End Try
     End Sub
 
