@@ -346,9 +346,9 @@ Friend Structure ParamControls
 
     Private Function GetMsg() As String
         If Type Is GetType(Controls.TextBox) Then
-            Return String.Format(String.Format(RptSrvUIStrings.MsgTxtEnterValueForParam, LabelControl.Content))
+            Return String.Format(RptSrvUIStrings.MsgTxtEnterValueForParam, LabelControl.Content)
         ElseIf Type Is GetType(Controls.ComboBox) Then
-            Return String.Format(String.Format(RptSrvUIStrings.MsgTxtSelectEntryForParam, LabelControl.Content))
+            Return String.Format(RptSrvUIStrings.MsgTxtSelectEntryForParam, LabelControl.Content)
         ElseIf Type Is GetType(Controls.DatePicker) Then
             Return String.Format(RptSrvUIStrings.MsgTxtEnterDateForParam, LabelControl.Content)
         ElseIf Type Is GetType(ComboBoxWithCheckBoxControl) Then
