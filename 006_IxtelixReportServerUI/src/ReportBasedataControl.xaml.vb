@@ -138,8 +138,8 @@ Partial Friend Class ReportBasedataControl
         .RestoreDirectory = False,
         .Filter = "Crystal Reports (*.rpt)|*.rpt|" &
                   "PDF Documents (*.pdf)|*.pdf|" &
-                  "Word Documents (*.doc, *.docx)|*.doc, *.docx|" &
-                  "Excel Worksheets (*.xls, *.xlsx)|*.xls, *.xlsx|" &
+                  "Word Documents (*.doc, *.docx)|*.doc;*.docx|" &
+                  "Excel Worksheets (*.xls, *.xlsx)|*.xls;*.xlsx|" &
                   "All Files (*.*)|*.*"
     }
 
@@ -169,9 +169,9 @@ Partial Friend Class ReportBasedataControl
 
                 Dim newFilePath As String = DefineFolderForReport(fileName, userSelectedFolderPath)
 
-                ' This comparison is ordinal and case-sensitive. A file ending in ".RPT" only gets
-                ' its name stored, and no parameters are imported.
-                If String.Equals(Path.GetExtension(newFilePath), ".rpt") Then
+                ' This comparison is ordinal and ignores case, so a file ending in ".RPT" is
+                ' imported as a report.
+                If String.Equals(Path.GetExtension(newFilePath), ".rpt", StringComparison.OrdinalIgnoreCase) Then
                     Report.ImportReport(newFilePath)
                 Else
                     ' Non-report documents store only the file name, not the folder.
@@ -203,7 +203,7 @@ Partial Friend Class ReportBasedataControl
         ' Folders are compared as exact strings. A trailing separator or a different letter case
         ' counts as another folder and leads to a copy.
         If Not selectedFolderPath.Equals(reportRootPath) AndAlso Not selectedFolderPath.Equals(userFolderPath) AndAlso Not selectedFolderPath.Equals(docsFolderPath) Then
-            Select Case Path.GetExtension(fileName)
+            Select Case Path.GetExtension(fileName).ToLowerInvariant()
                 Case ".rpt"
                     Return If(Report.SystemReport, CopyRptToRightFolder(selectedFileFullPath, reportRootPath), CopyRptToRightFolder(selectedFileFullPath, userFolderPath))
                 Case Else
@@ -226,6 +226,7 @@ Partial Friend Class ReportBasedataControl
         End If
 
         Dim folderFilePath As String = Path.Combine(folderPath, Path.GetFileName(fileFullPath))
+        If String.Equals(Path.GetFullPath(fileFullPath), Path.GetFullPath(folderFilePath), StringComparison.OrdinalIgnoreCase) Then Return folderFilePath
 
         'Copy selected file only if not existing or if user answer positive
         If Not File.Exists(folderFilePath) Then
