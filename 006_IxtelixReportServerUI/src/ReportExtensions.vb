@@ -229,6 +229,8 @@ Module ReportExtensions
 
     Private Sub DisplayReport(report As Report, tmpRep As ReportDocument, exportTo As UI.ExportTo, directPrint As Boolean)
 
+        Dim keepOpen As Boolean = False
+
         Try
 
             SetTextVars(tmpRep, report.TextVars)
@@ -297,6 +299,7 @@ Module ReportExtensions
                         window.Show()
 
                         window.ReportDisplayControl.ReportSource = tmpRep
+                        keepOpen = True
 
                     End If
 
@@ -305,6 +308,13 @@ Module ReportExtensions
         Catch ex As Exception
 
             MessageBox.Show(ex.Message, "Error - DisplayReport", System.Windows.MessageBoxButton.OK, MessageBoxImage.Error)
+
+        Finally
+
+            If Not keepOpen AndAlso tmpRep IsNot Nothing Then
+                tmpRep.Close()
+                tmpRep.Dispose()
+            End If
 
         End Try
 
