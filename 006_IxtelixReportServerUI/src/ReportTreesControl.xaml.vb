@@ -741,6 +741,8 @@ Partial Public Class ReportTreesControl
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(String.Format("Drag and drop - Error: {0}", ex.Message))
+            RefreshViews()
         End Try
     End Sub
 
@@ -840,6 +842,16 @@ Partial Public Class ReportTreesControl
                 Return True
             End If
         End If
+        Return False
+    End Function
+
+    Private Shared Function IsSameOrDescendant(node As ReportTree, ancestor As ReportTree) As Boolean
+        Dim current = node
+        While current IsNot Nothing
+            If current.Key = ancestor.Key Then Return True
+            If current.IsRoot Then Exit While
+            current = current.ParentNode
+        End While
         Return False
     End Function
 
@@ -943,6 +955,7 @@ Partial Public Class ReportTreesControl
                 End If
                 selectedItem = srcReport
             ElseIf srcGroup IsNot Nothing AndAlso tgtGroup IsNot Nothing Then
+                If IsSameOrDescendant(tgtGroup, srcGroup) Then Exit Sub
                 ReportExtensions.CloseWindows(False)
                 Dim response As MessageBoxResult
                 ' Dropping onto the root makes the folder a child without asking. Otherwise Yes
