@@ -150,6 +150,7 @@ Public Class RptButtonsControl
         ' Skipped in the designer, where there is no manager or host window to query.
         If Not DesignerProperties.GetIsInDesignMode(Me) Then
 
+            btnPlaceHolder.Children.Clear()
             FillRptControl()
         End If
 
@@ -160,6 +161,10 @@ Public Class RptButtonsControl
         ' DataContext.
         If Not Object.Equals(e.OldValue, e.NewValue) Then
             _RptManager = Nothing
+            If IsLoaded AndAlso Not DesignerProperties.GetIsInDesignMode(Me) Then
+                btnPlaceHolder.Children.Clear()
+                FillRptControl()
+            End If
         End If
     End Sub
 
