@@ -21,10 +21,13 @@ Friend Class SqlStatementControl
         Catch ex As Exception
             tbErrorInfo.Visibility = Visibility.Visible
             If ex.InnerException IsNot Nothing Then
-                ' Text is appended, not replaced. Only the inner exception's message is shown;
-                ' without one the block becomes visible with no new text.
+                ' Text is appended, not replaced. The inner exception's message is shown;
+                ' without one the exception's own message is shown.
                 tbErrorInfo.Text += "Es ist folgender SQL Fehler aufgetreten:" & vbCrLf
                 tbErrorInfo.Text += ex.InnerException.Message
+            Else
+                tbErrorInfo.Text += "Es ist folgender SQL Fehler aufgetreten:" & vbCrLf
+                tbErrorInfo.Text += ex.Message
             End If
         End Try
     End Sub
