@@ -9,6 +9,7 @@ Partial Public Class RptTreeViewControl
     Private _isInEditMode As Boolean = False
     Private oldText As String
     Private _copyClicked As Boolean
+    Private _favTabBorderBrush As System.Windows.Media.Brush
     ''' <summary>
     ''' Defaults to Visible and binds two-way by default. The callback ignores sets that do not
     ''' change the value.
@@ -150,8 +151,12 @@ Partial Public Class RptTreeViewControl
         tbItmMainRptTree.Visibility = FavoriteTabVisibility
         If FavoriteTabVisibility = Visibility.Collapsed OrElse FavoriteTabVisibility = Visibility.Hidden Then
             SelectedTabIndex = 1
+            If tbCtrlRptTrees.BorderBrush IsNot Nothing Then _favTabBorderBrush = tbCtrlRptTrees.BorderBrush
             tbCtrlRptTrees.BorderBrush = Nothing
             FavReportTree.IsEnabled = False
+        Else
+            tbCtrlRptTrees.BorderBrush = _favTabBorderBrush
+            FavReportTree.IsEnabled = True
         End If
         ' Raised only after the tabs are updated, and bubbles to ancestors.
         Me.RaiseEvent(newEventArgs)
