@@ -129,6 +129,7 @@ Namespace UI
         If String.IsNullOrWhiteSpace(Me.ControlLoginGroup1.UserName) Then
 
           Me.ControlLoginGroup1.ErrorMessage = GlobalStrings.LoginControl_NameNotSetMsg
+          Me.ControlLoginGroup1.Enabled = True
           Me.ControlLoginGroup1.Focus()
           Me.ControlLoginGroup1.FocusUserName()
           OnLoggingUnsuccessfull()
@@ -137,6 +138,7 @@ Namespace UI
         If Me.ControlLoginGroup1.SelectedProfile Is Nothing Then
 
           Me.ControlLoginGroup1.ErrorMessage = GlobalStrings.LoginControl_ProfileNotSetMsg
+          Me.ControlLoginGroup1.Enabled = True
           Me.ControlLoginGroup1.Focus()
           Me.ControlLoginGroup1.FocusProfiles()
           OnLoggingUnsuccessfull()
@@ -146,6 +148,7 @@ Namespace UI
 
           ' A blank password gets the generic failure message, not a field-specific one.
           Me.ControlLoginGroup1.ErrorMessage = GlobalStrings.LoginControl_LoginFailedMsg
+          Me.ControlLoginGroup1.Enabled = True
           Me.ControlLoginGroup1.Focus()
           Me.ControlLoginGroup1.FocusPassword()
           OnLoggingUnsuccessfull()
