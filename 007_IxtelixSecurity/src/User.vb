@@ -227,7 +227,7 @@ Public Class User
 
     Public Overloads Shared Operator <>(ByVal objA As User, ByVal objB As User) As Boolean
         If objA Is Nothing Then
-            Return False
+            Return objB IsNot Nothing
         End If
 
         Return Not objA.Equals(objB)
