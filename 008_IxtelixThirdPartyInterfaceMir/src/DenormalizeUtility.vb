@@ -20,8 +20,8 @@ Public Class DenormalizeUtility
                 New Buchdet With {.kontonr = nBuchung.VatLines(1).VatCode.Replace(".", ""),
                                   .USTBetrag = ToBuchwaehr(nBuchung.VatLines(1).VatAmount)}}
 
-            For Each tax In definedTaxes
-                If Not vatLines.Any(Function(itm) $"M.{tax.USTBetrag}" = itm.USTBetrag) Then
+            For Each tax In If(definedTaxes, New List(Of Buchdet))
+                If Not vatLines.Any(Function(itm) tax.USTBetrag = itm.USTBetrag) Then
                     vatLines.Add(tax)
                 End If
             Next
