@@ -428,6 +428,10 @@ Public Class ConnectionHolder
             ' value must not be Nothing, because AddHandler needs an instance. Assigning clears
             ' Mandanten and the current selection, so the next Mandanten read loads from the new
             ' API.
+            If _requestAPI IsNot Nothing Then
+                RemoveHandler _requestAPI.ConnectionUrlChanged, AddressOf OnConnectionChanged
+                RemoveHandler _requestAPI.CredentialsChanged, AddressOf OnConnectionChanged
+            End If
             _requestAPI = value
             AddHandler _requestAPI.ConnectionUrlChanged, AddressOf OnConnectionChanged
             AddHandler _requestAPI.CredentialsChanged, AddressOf OnConnectionChanged
