@@ -198,7 +198,7 @@ Public Class MirusConnectionControl
     End Sub
 
     Private Sub MirusConnectionControl_KeyUp(sender As Object, e As Input.KeyEventArgs) Handles Me.KeyUp
-        If e.Key = Input.Key.Enter Then
+        If e.Key = Input.Key.Enter AndAlso btn_next.IsEnabled AndAlso Not btn_next.IsKeyboardFocused Then
             GoNext()
         End If
     End Sub
