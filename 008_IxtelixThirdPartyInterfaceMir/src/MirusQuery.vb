@@ -198,6 +198,8 @@ Public Class MirusQuery
     Public Function GetKontenplanTree() As NResult(Of NPlanNode) Implements IQuery.GetKontenplanTree
         If conn.CurrMandant Is Nothing Then
             Return New NResult(Of NPlanNode)(NResponseCode.Data_Empty, NO_FIBU_MANDANT, Nothing)
+        ElseIf conn.CurrGjahr Is Nothing Then
+            Return New NResult(Of NPlanNode)(NResponseCode.Data_Empty, NO_FIBU_YEAR, Nothing)
         End If
         ' Two requests: the charts of accounts for the client and year, then the definitions of
         ' the main chart.
