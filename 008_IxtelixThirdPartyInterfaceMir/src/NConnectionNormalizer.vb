@@ -51,12 +51,12 @@ Public Class MirusConnectionNormalizer
             .RequestAPI.Url = _NConnection.ConnectionUri
             .RequestAPI.SetCredentials(_NConnection.Username, _NConnection.Password)
             ' A FibuClientNr of 0 means no client is stored.
-            If Not _baseOnly AndAlso _NConnection.FibuClientNr <> 0 AndAlso .Mandanten IsNot Nothing Then
+            If Not _baseOnly AndAlso _NConnection.FibuClientNr <> 0 AndAlso .Mandanten IsNot Nothing AndAlso .Mandanten.Any() Then
                 .CurrMandant = connector.Mandanten.
                     FirstOrDefault(Function(mand) mand.mandantnr = _NConnection.FibuClientNr)
                 If .CurrMandant Is Nothing Then
-                    ' An unknown client number falls back to the first client. First() throws when
-                    ' Mandanten is empty.
+                    ' An unknown client number falls back to the first client. Mandanten is not
+                    ' empty here.
                     .CurrMandant = connector.Mandanten.First()
                 End If
                 Dim fibuGjahre = connector.CurrMandant.SetGjahrList(.RequestAPI)
