@@ -225,8 +225,8 @@ Public NotInheritable Class QuerryUtility
                 debugString = responseString
             End If
 
-            debugString = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nResponseString: \n{1} \n\nSource: {2} \n\nStackTrace: {3}", ex.Message, debugString, ex.Source, ex.StackTrace)
             Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nResponseString: \n{1}", ex.Message, debugString)
+            debugString = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nResponseString: \n{1} \n\nSource: {2} \n\nStackTrace: {3}", ex.Message, debugString, ex.Source, ex.StackTrace)
 
             If ShowErrorMessage Then
                 ShowMessage(errorMessage, "Fehler bei der Deserializierung", MessageBoxButton.OK, MessageBoxImage.Error)
@@ -277,6 +277,7 @@ Public NotInheritable Class QuerryUtility
             ' ContentLength was taken from the UTF-8 byte count, not the character count. "ä" is
             ' one character but two bytes.
             postStream.Write(requestDataBuffer, 0, requestDataBuffer.Length)
+            postStream.Close()
 
             resp = DirectCast(request.GetResponse(), HttpWebResponse)
             postStream = resp.GetResponseStream()
@@ -307,6 +308,10 @@ Public NotInheritable Class QuerryUtility
             postStream.Close()
 
         Catch ex As Exception
+            Dim webExcept As WebException = TryCast(ex, WebException)
+            If webExcept IsNot Nothing AndAlso webExcept.Response IsNot Nothing Then
+                webExcept.Response.Close()
+            End If
             Dim debugString As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \nSource: {1} \n\nStackTrace: {2}", ex.Message, ex.Source, ex.StackTrace)
             Dim errorMessage As String = BasicUtility.FormatString("Folgender Fehler is aufgetreten: \n\n{0} \n\nSource: {1}", ex.Message, ex.Source)
 
