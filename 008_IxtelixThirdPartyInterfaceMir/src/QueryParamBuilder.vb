@@ -16,7 +16,7 @@ Public Class QueryParamBuilder
 
 #Region "Create String from Dictionary"
     Public Overrides Function ToString() As String
-        ' The cached string is reused until an Add or Update sets the change flag.
+        ' The cached string is reused until an Add, Update or FromString sets the change flag.
         If Not _flagChanged Then
             Return builder.ToString
         End If
@@ -44,6 +44,7 @@ Public Class QueryParamBuilder
 
     Public Sub FromString(queryString As String)
         dictionary = New Dictionary(Of String, String)
+        _flagChanged = True
 
         ' In VB, Nothing compares equal to "", so a null string also leaves the dictionary empty.
         If queryString = "" Then Exit Sub
