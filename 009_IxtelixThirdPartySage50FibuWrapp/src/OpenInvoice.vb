@@ -58,7 +58,7 @@ Public Class OpenInvoice
 
   Public ReadOnly Property PersonAccount() As PersonAccount
     Get
-      If String.IsNullOrWhiteSpace(Me.PKNr) Then Return Nothing
+      If Me.PKNr = 0 Then Return Nothing
 
       ' Looked up through the manager on every call; nothing is cached here.
       Return Me._manager.PersonAccounts.ItemByPkNr(Me.PKNr)
