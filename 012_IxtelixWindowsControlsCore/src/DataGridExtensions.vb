@@ -66,7 +66,7 @@ Public Module DataGridExtensions
 
     If dgCell Is Nothing Then
       dataGrid.UpdateLayout()
-      dataGrid.ScrollIntoView(dgRow, dataGrid.Columns(columnIndex))
+      dataGrid.ScrollIntoView(dgRow.Item, dataGrid.Columns(columnIndex))
       dgCell = DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(columnIndex), DataGridCell)
     End If
 
@@ -151,8 +151,8 @@ Public Module DataGridExtensions
 
     Dim ddi As DgIdxDisplayIdx = GetIdxDisplayIdxList(dataGrid)
 
-    ' idx runs as a display index from 0 up to the count of visible columns minus one.
-    For idx As Integer = 0 To dataGrid.Columns.Where(Function(itm) itm.Visibility = Visibility.Visible).OrderBy(Function(itm) itm.DisplayIndex).Count - 1
+    ' idx runs as a display index from 0 up to the count of columns minus one.
+    For idx As Integer = 0 To dataGrid.Columns.Count - 1
 
       ' Display index is mapped back to position in Columns, which columnIndex and GetCell are
       ' compared with here.
@@ -228,7 +228,7 @@ Public Module DataGridExtensions
   Private Function GetLastTabstopableCell(dataGrid As DataGrid) As Integer
     Dim sColl As IEnumerable(Of System.Windows.Controls.DataGridColumn) = dataGrid.Columns.Where(Function(itm) itm.Visibility = Visibility.Visible)
     For Each column As System.Windows.Controls.DataGridColumn In sColl.Reverse()
-      Dim dgCell As DataGridCell = GetCell(dataGrid, dataGrid.SelectedIndex, column.DisplayIndex)
+      Dim dgCell As DataGridCell = GetCell(dataGrid, dataGrid.SelectedIndex, dataGrid.Columns.IndexOf(column))
       If dgCell Is Nothing Then
         Return -1
       ElseIf dgCell.IsTabStop Then
@@ -241,11 +241,11 @@ Public Module DataGridExtensions
   Private Function GetFirstTabstopableCell(dataGrid As DataGrid) As Integer
     Dim sColl As IEnumerable(Of System.Windows.Controls.DataGridColumn) = dataGrid.Columns.Where(Function(itm) itm.Visibility = Visibility.Visible)
     For Each column As System.Windows.Controls.DataGridColumn In sColl
-      Dim dgCell As DataGridCell = GetCell(dataGrid, dataGrid.SelectedIndex, column.DisplayIndex)
+      Dim dgCell As DataGridCell = GetCell(dataGrid, dataGrid.SelectedIndex, dataGrid.Columns.IndexOf(column))
       If dgCell Is Nothing Then
         Return -1
       ElseIf dgCell.IsTabStop Then
-        Return column.DisplayIndex
+        Return dataGrid.Columns.IndexOf(column)
       End If
     Next
     Return -1
