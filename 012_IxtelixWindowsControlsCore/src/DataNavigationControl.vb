@@ -413,23 +413,24 @@ Public Class DataNavigationControl
 		End If
 
 		_imgBtnRefresh = TryCast(Me.Template.FindName("PART_ImgBtnRefresh", Me), ImageButton)
-		WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnRefresh, "Click", AddressOf ImgBtnRefresh_Click)
+		If _imgBtnRefresh IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnRefresh, "Click", AddressOf ImgBtnRefresh_Click)
 
 		_imgBtnNavFirst = TryCast(Me.Template.FindName("PART_ImgBtnNavFirst", Me), ImageButton)
-		WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavFirst, "Click", AddressOf ImgBtnNavFirst_Click)
+		If _imgBtnNavFirst IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavFirst, "Click", AddressOf ImgBtnNavFirst_Click)
 
 		_imgBtnNavPrevious = TryCast(Me.Template.FindName("PART_ImgBtnNavBack", Me), ImageButton)
-		WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavPrevious, "Click", AddressOf ImgBtnNavPrevious_Click)
+		If _imgBtnNavPrevious IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavPrevious, "Click", AddressOf ImgBtnNavPrevious_Click)
 
 		_imgBtnNavNext = TryCast(Me.Template.FindName("PART_ImgBtnNavNext", Me), ImageButton)
-		WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavNext, "Click", AddressOf ImgBtnNavNext_Click)
+		If _imgBtnNavNext IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavNext, "Click", AddressOf ImgBtnNavNext_Click)
 
 		_imgBtnNavLast = TryCast(Me.Template.FindName("PART_ImgBtnNavLast", Me), ImageButton)
-		WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavLast, "Click", AddressOf ImgBtnNavLast_Click)
+		If _imgBtnNavLast IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNavLast, "Click", AddressOf ImgBtnNavLast_Click)
 
 		' Properties may be set before the template is applied, so button state and visibility
 		' are brought up to date once the parts exist.
 		EnableDisableButtons()
+		EnableDisableRefreshBtn()
 		ManageNavBtnsVisibility()
 		ManageRefreshBtnVisibility()
 
@@ -801,9 +802,9 @@ Public Class DataNavigationControl
 			ElseIf TypeOf newValue Is IBindingList Then
 				WeakEventManager(Of IBindingList, ListChangedEventArgs).AddHandler(TryCast(newValue, IBindingList), "ListChanged", AddressOf SourceCollection_ListChanged)
 			End If
-			' Setting CollectionViewProperty runs OnCollectionViewChanged. When that handler
-			' writes back the same SourceCollection, the equality check stops the cycle.
-			MyBase.SetValue(CollectionViewProperty, CollectionViewSource.GetDefaultView(newValue))
+			' Setting CollectionViewProperty runs OnCollectionViewChanged. A view that already
+			' wraps this source, such as one supplied directly, is kept as it is.
+			If Me.CollectionView Is Nothing OrElse Not Object.Equals(Me.CollectionView.SourceCollection, newValue) Then MyBase.SetValue(CollectionViewProperty, CollectionViewSource.GetDefaultView(newValue))
 			srcDataTableObject = TryCast(newValue, IDataTableObject)
 			EnableDisableRefreshBtn()
 		End If
