@@ -230,7 +230,7 @@ Public Class EditButtonsControl
     ''' the next time ManageButtonsActivity runs.
     ''' </summary>
     Public Shared ReadOnly UserCanAddProperty As DependencyProperty =
-        DependencyProperty.Register("IsDisableNewButtom",
+        DependencyProperty.Register("UserCanAdd",
         GetType(Boolean),
         GetType(EditButtonsControl),
         New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, New PropertyChangedCallback(AddressOf OnUserCanAddChanged)))
@@ -691,10 +691,10 @@ Public Class EditButtonsControl
 
         If newValue IsNot Nothing Then
             CurrentChangedEventManager.AddHandler(newValue, AddressOf CollectionView_CurrentChanged)
-            ' An existing Current wins and the new view is moved to it; if it is not in the
-            ' view, the view ends with no current item. Otherwise Current takes the view's
-            ' current item, which runs OnCurrentChanged.
-            If Current IsNot Nothing Then
+            ' An existing Current that the new view contains wins and the new view is moved
+            ' to it. Otherwise Current takes the view's current item, which runs
+            ' OnCurrentChanged.
+            If Current IsNot Nothing AndAlso newValue.Contains(Current) Then
                 UIServices.SetBusyState()
                 CollectionView.MoveCurrentTo(Current)
             Else
@@ -917,15 +917,15 @@ Public Class EditButtonsControl
         MyBase.OnApplyTemplate()
         If Template IsNot Nothing Then
             _imgBtnNew = TryCast(Template.FindName("PART_ImgBtnNew", Me), ImageButton)
-            WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNew, "Click", AddressOf ImgBtnNew_Click)
+            If _imgBtnNew IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnNew, "Click", AddressOf ImgBtnNew_Click)
             _imgBtnCancel = TryCast(Template.FindName("PART_ImgBtnCancel", Me), ImageButton)
-            WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnCancel, "Click", AddressOf ImgBtnCancel_Click)
+            If _imgBtnCancel IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnCancel, "Click", AddressOf ImgBtnCancel_Click)
             _imgBtnDelete = TryCast(Template.FindName("PART_ImgBtnDelete", Me), ImageButton)
-            WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnDelete, "Click", AddressOf ImgBtnDelete_Click)
+            If _imgBtnDelete IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnDelete, "Click", AddressOf ImgBtnDelete_Click)
             _imgBtnSave = TryCast(Template.FindName("PART_ImgBtnSave", Me), ImageButton)
-            WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnSave, "Click", AddressOf ImgBtnSave_Click)
+            If _imgBtnSave IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnSave, "Click", AddressOf ImgBtnSave_Click)
             _imgBtnClose = TryCast(Template.FindName("PART_ImgBtnClose", Me), ImageButton)
-            WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnClose, "Click", AddressOf ImgBtnClose_Click)
+            If _imgBtnClose IsNot Nothing Then WeakEventManager(Of ImageButton, RoutedEventArgs).AddHandler(_imgBtnClose, "Click", AddressOf ImgBtnClose_Click)
             _AllBtnsExceptClose = TryCast(Template.FindName("PART_AllBtnsExceptClose", Me), StackPanel)
 
             EnableDisableBtns(TryCast(Current, INotifyHasChanges))
@@ -1153,13 +1153,13 @@ Public Class EditButtonsControl
             CollectionView = System.Windows.Data.CollectionViewSource.GetDefaultView(e.NewValue)
         Else  'Something else
             ' CompareObj compares types, not instances. Moving DataContext from one row to
-            ' another of the same or a related type leaves Current and CollectionView
-            ' unchanged. Going from a row to Nothing, or between unrelated types, clears the
+            ' another of the same or a related type keeps CollectionView and makes the new
+            ' row Current. Going from a row to Nothing, or between unrelated types, clears the
             ' view and makes the new value Current.
-            If CompareObj(e.OldValue, e.NewValue) = False Then 'only if it is not the same data row
+            If CompareObj(e.OldValue, e.NewValue) = False Then 'only if it is not the same type of data row
                 CollectionView = Nothing
-                Current = e.NewValue    'danger (?): this sets a new current element
             End If
+            Current = e.NewValue    'danger (?): this sets a new current element
         End If
 
     End Sub
@@ -1201,6 +1201,8 @@ Public Class EditButtonsControl
     Private Sub EditButtonsControl_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
 
         If UIHelper.GetWindow(Me) IsNot Nothing Then
+            WeakEventManager(Of Window, System.ComponentModel.CancelEventArgs).RemoveHandler(UIHelper.GetWindow(Me), "Closing", AddressOf Window_Closing)
+            WeakEventManager(Of Window, KeyEventArgs).RemoveHandler(UIHelper.GetWindow(Me), "KeyDown", AddressOf Window_KeyDown)
             WeakEventManager(Of Window, System.ComponentModel.CancelEventArgs).AddHandler(UIHelper.GetWindow(Me), "Closing", AddressOf Window_Closing)
             WeakEventManager(Of Window, KeyEventArgs).AddHandler(UIHelper.GetWindow(Me), "KeyDown", AddressOf Window_KeyDown)
         End If
@@ -1445,7 +1447,7 @@ Public Class EditButtonsControl
                 If Current Is Nothing Then Exit Sub
 
                 Dim Row As Integer = -1
-                If tmpCV IsNot Nothing Then
+                If tmpCV IsNot Nothing AndAlso tmpDRO IsNot Nothing Then
 
                     'setting the current to NULL because entries should be deleted.
                     rowToDelete = tmpDRO
