@@ -38,7 +38,7 @@ Public Class EnumToBooleanConverter
       If parameter Is Nothing Then
         Return DependencyProperty.UnsetValue
       Else
-        Return parameter
+        Return DependencyProperty.UnsetValue
       End If
     End If
 
