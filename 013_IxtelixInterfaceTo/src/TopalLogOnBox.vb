@@ -137,6 +137,11 @@ Public Class TopalLogOnBox
             If (manager.IsLogined) Then
                 manager.Logout()
                 manager.Dispose()
+                manager = Nothing
+                connected = False
+                Me.cmdConnect.Text = "Connect"
+                Me.cboClients.Enabled = False
+                Me.cboFiscalYears.Enabled = False
             End If
         End If
     End Sub
@@ -236,6 +241,7 @@ Public Class TopalLogOnBox
         ' IDs below 1 are rejected, which covers the default 0 before any year was picked.
         If (id < 1) Then Throw New ArgumentException("Es wurde keine gültige Geschäftsjahresnummer übergeben!", "id")
         Dim client As Client = GetClient(Me._Clientid)
+        If (client Is Nothing) Then Throw New InvalidOperationException("Es wurde kein Geschäftsjahr mit der angegebenen Nummer gefunden!")
         fiscal = Nothing
         Dim f As FiscalYear
         For Each f In client.FiscalYears
@@ -386,7 +392,8 @@ Public Class TopalLogOnBox
         RegKey.DeleteSubKey("Control", False)
 
         Dim RegKeyInProc As RegistryKey = RegKey.OpenSubKey("InprocServer32", True)
-        RegKey.DeleteSubKey("CodeBase", False)
+        RegKeyInProc.DeleteValue("CodeBase", False)
+        RegKeyInProc.Close()
         RegKey.Close()
     End Sub
 #End Region

@@ -37,6 +37,14 @@ Public Class TopalLogOnBoxTests
             Assert.Equal(21, box.BusinessYear)
             Assert.Equal(1, years.Items.Count)
 
+            ' A host's log-off leaves the box disconnected, and the button logs on again.
+            box.LogOff()
+            Assert.Equal("Connect", connect.Text)
+            Assert.False(clients.Enabled)
+            Assert.Throws(Of InvalidOperationException)(Function() box.FullYear)
+            connect.PerformClick()
+            Assert.Equal("Disconnect", connect.Text)
+
             connect.PerformClick()
             Assert.Equal("Connect", connect.Text)
             Assert.False(clients.Enabled)
