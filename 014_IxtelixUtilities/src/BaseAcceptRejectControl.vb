@@ -475,10 +475,10 @@ Public Class BaseAcceptRejectControl
         End If
 
         If _cmdNew IsNot Nothing Then
-            _cmdNew.Enabled = Not _editMode
+            _cmdNew.Enabled = Not _editMode AndAlso Not _readOnly
         End If
         If _cmdDelete IsNot Nothing Then
-            _cmdDelete.Enabled = Not _editMode
+            _cmdDelete.Enabled = Not _editMode AndAlso Not _readOnly
         End If
         If _tsbEdit IsNot Nothing Then
             ' Toolbar Edit and Save are swapped by visibility rather than enabled state, so
@@ -492,10 +492,10 @@ Public Class BaseAcceptRejectControl
             _tsbCancel.Enabled = _editMode
         End If
         If _tsbNew IsNot Nothing Then
-            _tsbNew.Enabled = Not _editMode
+            _tsbNew.Enabled = Not _editMode AndAlso Not _readOnly
         End If
         If _tsbDelete IsNot Nothing Then
-            _tsbDelete.Enabled = Not _editMode
+            _tsbDelete.Enabled = Not _editMode AndAlso Not _readOnly
         End If
 
         HelpFunc.EnableDisableControl(Me.Controls, _editMode)
@@ -560,6 +560,9 @@ Public Class BaseAcceptRejectControl
             _origCancelButton = form.CancelButton
         End If
         SwitchEnable()
+        If Not Me.ContainsFocus Then
+            SetAcceptButton(_origAcceptButton)
+        End If
     End Sub
 #End Region
 

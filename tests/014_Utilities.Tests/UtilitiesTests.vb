@@ -69,6 +69,16 @@ Public Class UtilitiesTests
             Assert.False(cmdEdit.Enabled)
             Assert.False(cmdNew.Enabled)
         End Using
+        ' A panel made read-only before its form shows keeps its buttons off.
+        Using f As New Form
+            Dim panel As New BaseAcceptRejectControl()
+            Dim cmdNew As New Button()
+            f.Controls.AddRange({panel, cmdNew})
+            panel.NewButton = cmdNew
+            panel.ReadOnly = True
+            f.Show()
+            Assert.False(cmdNew.Enabled)
+        End Using
     End Sub
 
     <Fact>
