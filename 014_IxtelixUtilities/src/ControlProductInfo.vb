@@ -42,6 +42,7 @@ Public Class ControlProductInfo
                            MessageBoxButtons.YesNo,
                            MessageBoxIcon.Question) = DialogResult.Yes Then
             ' Both versions are raised together, even if they differed before.
+            If ProductInfo Is Nothing Then Return
             vbxProductVersion.Version.Build += 1
             vbxFileVersion.Version.Build += 1
 
@@ -55,6 +56,7 @@ Public Class ControlProductInfo
                            ResMngr.Get("QuestionRevisionNumberIncreaseTitle"),
                            MessageBoxButtons.YesNo,
                            MessageBoxIcon.Question) = DialogResult.Yes Then
+            If ProductInfo Is Nothing Then Return
             vbxProductVersion.Version.Revision += 1
             vbxFileVersion.Version.Revision += 1
 
