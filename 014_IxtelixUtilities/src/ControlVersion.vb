@@ -53,6 +53,9 @@ Public Class ControlVersion
                     ' bound.
                     VersionBindingSource.DataSource = GetType(Version)
                 Else
+                    If Version IsNot Nothing Then
+                        RemoveHandler Version.PropertyChanged, AddressOf Version_PropertyChanged
+                    End If
                     ' The new instance must be the data source before the next line, because
                     ' AddHandler reaches it through the Version getter.
                     VersionBindingSource.DataSource = value
