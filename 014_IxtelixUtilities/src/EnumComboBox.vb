@@ -82,6 +82,7 @@ Public Class EnumComboBox
             enumList.Add(New CboItem(field.GetValue(0), label))
         Next field
 
+        DataSource = Nothing
         DataSource = enumList
         DisplayMember = "Name"
         ValueMember = "Value"
