@@ -126,11 +126,11 @@ Public NotInheritable Class HelpFunc
             ' it; the other order would turn such a path into "%ProgramFiles% (x86)\...".
             Dim win = Environment.GetEnvironmentVariable("ProgramFiles(x86)", EnvironmentVariableTarget.Process)
             If Not win Is Nothing AndAlso srcPath.StartsWith(win, StringComparison.OrdinalIgnoreCase) Then
-                retVal = srcPath.Replace(win, "%ProgramFiles(x86)%")
+                retVal = "%ProgramFiles(x86)%" & srcPath.Substring(win.Length)
             Else
                 win = Environment.GetEnvironmentVariable("ProgramFiles", EnvironmentVariableTarget.Process)
                 If Not win Is Nothing AndAlso srcPath.StartsWith(win, StringComparison.OrdinalIgnoreCase) Then
-                    retVal = srcPath.Replace(win, "%ProgramFiles%")
+                    retVal = "%ProgramFiles%" & srcPath.Substring(win.Length)
                 Else
                     retVal = srcPath
                 End If
@@ -138,7 +138,7 @@ Public NotInheritable Class HelpFunc
         Else
             Dim win = Environment.GetEnvironmentVariable("ProgramFiles", EnvironmentVariableTarget.Process)
             If Not win Is Nothing AndAlso srcPath.StartsWith(win, StringComparison.OrdinalIgnoreCase) Then
-                retVal = srcPath.Replace(win, "%ProgramFiles%")
+                retVal = "%ProgramFiles%" & srcPath.Substring(win.Length)
             Else
                 retVal = srcPath
             End If
