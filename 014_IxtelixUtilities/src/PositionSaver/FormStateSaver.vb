@@ -125,7 +125,7 @@ Namespace PositionSaver
         ''' </summary>
         ''' <returns>A hash code for the current System.Object.</returns>
         Public Overrides Function GetHashCode() As Integer
-            Return Me.Name.GetHashCode
+            Return Me.Name.ToUpperInvariant.GetHashCode
         End Function
 
         ''' <summary>
@@ -141,7 +141,7 @@ Namespace PositionSaver
         Public Shared Operator =(objA As CtlState, objB As CtlState) As Boolean
             ' vgl. Microsoft-Beispiel für Equals(objA, objB) in "Object.Equals Method (Object, Object)"
             If Object.Equals(objA, Nothing) Then
-                Return False
+                Return Object.Equals(objB, Nothing)
             End If
             Return objA.Equals(objB)
         End Operator
@@ -149,7 +149,7 @@ Namespace PositionSaver
         Public Shared Operator <>(objA As CtlState, objB As CtlState) As Boolean
             ' vgl. Microsoft-Beispiel für Equals(objA, objB) in "Object.Equals Method (Object, Object)"
             If Object.Equals(objA, Nothing) Then
-                Return False
+                Return Not Object.Equals(objB, Nothing)
             End If
             Return Not (objA.Equals(objB))
         End Operator
@@ -219,17 +219,17 @@ Namespace PositionSaver
 
         Public Shared Operator <(objA As CtlState, objB As CtlState) As Boolean
             If (objA Is Nothing) Then
-                Return False
+                Return objB IsNot Nothing
             Else
-                Return If(objB Is Nothing, True, (objA.CompareTo(objB) < 0))
+                Return If(objB Is Nothing, False, (objA.CompareTo(objB) < 0))
             End If
         End Operator
 
         Public Shared Operator >(objA As CtlState, objB As CtlState) As Boolean
             If (objA Is Nothing) Then
-                Return True
+                Return False
             Else
-                Return If(objB Is Nothing, False, (objA.CompareTo(objB) > 0))
+                Return If(objB Is Nothing, True, (objA.CompareTo(objB) > 0))
             End If
         End Operator
 
@@ -393,18 +393,21 @@ Namespace PositionSaver
             End Set
         End Property
 
+        Private closingHandler As System.Windows.Forms.FormClosingEventHandler
+
         Private Sub AddEventsToForm()
             ' No hooks in design mode, so the designer never reads or writes state files.
             If Not DesignMode AndAlso form IsNot Nothing Then
                 AddHandler form.Load, New EventHandler(AddressOf Form_Load)
-                AddHandler form.FormClosing, New System.Windows.Forms.FormClosingEventHandler(AddressOf Form_FormClosing)
+                If closingHandler Is Nothing Then closingHandler = New System.Windows.Forms.FormClosingEventHandler(AddressOf Form_FormClosing)
+                AddHandler form.FormClosing, closingHandler
             End If
         End Sub
 
         Private Sub RemoveEventsFromForm()
             If Not DesignMode AndAlso form IsNot Nothing Then
                 RemoveHandler form.Load, New EventHandler(AddressOf Form_Load)
-                RemoveHandler form.FormClosing, New System.Windows.Forms.FormClosingEventHandler(AddressOf Form_FormClosing)
+                RemoveHandler form.FormClosing, closingHandler
             End If
         End Sub
 
@@ -607,7 +610,7 @@ Namespace PositionSaver
             With form
                 ' SuspendLayout batches the state, location and size changes into one layout pass.
                 .SuspendLayout()
-                If m_saveWindowState Then
+                If m_saveWindowState AndAlso _formState.WindowState <> FormWindowState.Minimized Then
                     .WindowState = _formState.WindowState
                 End If
                 If m_saveLocation Then
