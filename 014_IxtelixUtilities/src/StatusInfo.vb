@@ -38,7 +38,7 @@ Public Class StatusInfo
                 ' Here value is positive and Maximum is at least value, so there is no division by
                 ' zero. Value 30 of Maximum 120 gives 25, shown as "25% Abgeschlossen".
                 Dim percent As Integer = CInt(Me.Value / Me.Maximum * 100)
-                Me.Text = percent.ToString("#") & "% Abgeschlossen"
+                Me.Text = percent.ToString("0") & "% Abgeschlossen"
             End If
         End Set
     End Property
