@@ -54,9 +54,10 @@ Public Class CboItems(Of T)
    Private Sub _list_CollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs) Handles _list.CollectionChanged
       If Not noRaiseEvents Then
          Select Case e.Action
-            ' Replace and Move fall to Case Else and leave the list as built.
+            ' Move falls to Case Else and leaves the list as built.
             Case System.Collections.Specialized.NotifyCollectionChangedAction.Add,
                System.Collections.Specialized.NotifyCollectionChangedAction.Remove,
+               System.Collections.Specialized.NotifyCollectionChangedAction.Replace,
                  System.Collections.Specialized.NotifyCollectionChangedAction.Reset
                FillList()
             Case Else
