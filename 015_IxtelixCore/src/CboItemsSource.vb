@@ -80,7 +80,7 @@ Public Class CboItemsSource
 
    Public ReadOnly Property ContainsListCollection() As Boolean Implements IListSource.ContainsListCollection
       Get
-         Return True
+         Return False
       End Get
    End Property
 
