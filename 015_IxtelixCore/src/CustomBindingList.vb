@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
 Imports System.Xml.Serialization
+Imports System.Runtime.Serialization
 
 ''' <summary>
 ''' Sortierbare Liste basierend auf die BindingList(Of T).
@@ -21,20 +22,20 @@ Public Class CustomBindingList(Of T)
 #Region " Fields "
 
     <NonSerialized>
-    Private ReadOnly m_OriginalCollection As New List(Of T)
+    Private m_OriginalCollection As New List(Of T)
 
     ''' <summary>
     ''' This is a view over m_OriginalCollection, not a copy, so it shows later changes.
     ''' </summary>
     <NonSerialized>
-    Private ReadOnly m_readOnlyOrigList As New ReadOnlyCollection(Of T)(m_OriginalCollection)
+    Private m_readOnlyOrigList As New ReadOnlyCollection(Of T)(m_OriginalCollection)
 
     ''' <summary>
     ''' This is the same list as Items. Sorting it reorders what bound controls see, while
     ''' m_OriginalCollection keeps the add order.
     ''' </summary>
     <NonSerialized>
-    Private ReadOnly m_listRef As List(Of T)
+    Private m_listRef As List(Of T)
 
     <NonSerialized>
     Private m_Comparer As PropertyComparer(Of T)
@@ -49,6 +50,13 @@ Public Class CustomBindingList(Of T)
         ' The parameterless BindingList constructor backs Items with a List(Of T), which is
         ' what makes this assignment valid.
         m_listRef = Me.Items
+    End Sub
+
+    <OnDeserialized>
+    Private Sub OnDeserializedRestoreLists(context As StreamingContext)
+        m_listRef = DirectCast(Me.Items, List(Of T))
+        m_OriginalCollection = New List(Of T)(m_listRef)
+        m_readOnlyOrigList = New ReadOnlyCollection(Of T)(m_OriginalCollection)
     End Sub
 
 #End Region
@@ -257,10 +265,10 @@ Public Class CustomBindingList(Of T)
     Protected Overrides Sub RemoveItem(index As Integer)
         ' This is read before the base removal, so the Remove event can carry the item.
         Dim item = Me.Items.Item(index)
-        If item IsNot Nothing Then
-            ' IndexOf finds the first equal entry, so with duplicates the earliest one in add
-            ' order is removed.
-            Dim origIndex = m_OriginalCollection.IndexOf(item)
+        ' IndexOf finds the first equal entry, so with duplicates the earliest one in add
+        ' order is removed.
+        Dim origIndex = m_OriginalCollection.IndexOf(item)
+        If origIndex >= 0 Then
             m_OriginalCollection.RemoveAt(origIndex)
         End If
         MyBase.RemoveItem(index)
@@ -270,6 +278,10 @@ Public Class CustomBindingList(Of T)
     Protected Overrides Sub SetItem(index As Integer, item As T)
         ' This is captured before the base call replaces it, for the Replace event.
         Dim oldItem = Me.Items.Item(index)
+        Dim origIndex = m_OriginalCollection.IndexOf(oldItem)
+        If origIndex >= 0 Then
+            m_OriginalCollection(origIndex) = item
+        End If
         MyBase.SetItem(index, item)
         OnCollectionChanged(NotifyCollectionChangedAction.Replace, oldItem, item, index)
     End Sub

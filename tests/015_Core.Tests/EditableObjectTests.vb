@@ -137,6 +137,11 @@ Public Class EditableObjectTests
         Assert.Equal({1, 2, 3}, list.Select(Function(p) p.Age).ToArray())
         list.Sort = "Age DESC"
         Assert.Equal({3, 2, 1}, list.Select(Function(p) p.Age).ToArray())
+        ' A replaced item leaves the add order with its removal.
+        list(0) = New Person With {.Name = "C", .Age = 4}
+        list.RemoveAt(0)
+        list.Sort = ""
+        Assert.Equal({"B1", "A2"}, list.Select(Function(p) p.Name & p.Age).ToArray())
     End Sub
 
     <Fact>
