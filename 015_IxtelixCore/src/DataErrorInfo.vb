@@ -3,6 +3,7 @@
 Imports System.ComponentModel
 Imports System.Xml.Serialization
 Imports System.Runtime.InteropServices
+Imports System.Runtime.Serialization
 Imports System.Text
 
 #End Region
@@ -34,20 +35,20 @@ Public MustInherit Class DataErrorInfo
     ''' Holds the duplicate property name with error data (DataErrorInfo).
     ''' </summary>
     <NonSerialized>
-    Private ReadOnly errInfoByColumns As New Dictionary(Of String, String)
+    Private errInfoByColumns As New Dictionary(Of String, String)
 
     ''' <summary>
     ''' Holds the specified error messages from "SetColumnError" and "SetError".
     ''' </summary>
     <NonSerialized>
-    Private ReadOnly errMsgDictonary As New ErrorMsgDictionary
+    Private errMsgDictonary As New ErrorMsgDictionary
 
     ''' <summary>
     ''' TypeDescriptor is given the runtime type, so this describes the derived class's
     ''' properties. SetColumnError and ClearColumnError look names up here.
     ''' </summary>
     <NonSerialized>
-    Private ReadOnly prps As PropertyDescriptorCollection = TypeDescriptor.GetProperties(Me.GetType)
+    Private prps As PropertyDescriptorCollection = TypeDescriptor.GetProperties(Me.GetType)
 
 #End Region
 
@@ -59,6 +60,13 @@ Public MustInherit Class DataErrorInfo
     ''' </summary>
     Protected Sub New()
 
+    End Sub
+
+    <OnDeserialized>
+    Private Sub InitNonSerializedFields(context As StreamingContext)
+        errInfoByColumns = New Dictionary(Of String, String)
+        errMsgDictonary = New ErrorMsgDictionary
+        prps = TypeDescriptor.GetProperties(Me.GetType)
     End Sub
 
 #End Region
