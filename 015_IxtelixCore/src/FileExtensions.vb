@@ -107,6 +107,9 @@ Public Module FileExtensions
         Catch ex As Exception
             ' A missing key, a missing value or any other failure gives an empty string.
             Return ""
+        Finally
+            If reg IsNot Nothing AndAlso reg IsNot Microsoft.Win32.Registry.ClassesRoot Then reg.Close()
+            If regKey IsNot Nothing AndAlso regKey IsNot Microsoft.Win32.Registry.ClassesRoot Then regKey.Close()
         End Try
 
     End Function
