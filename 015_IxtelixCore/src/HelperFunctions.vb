@@ -220,7 +220,8 @@ Public Module HelperFunctions
         Dim asmName = currentAsm?.GetName
 
         Dim fvi = FileVersionInfo.GetVersionInfo(Process.GetCurrentProcess.MainModule.FileName)
-        Dim ver = Version.Parse(fvi.FileVersion)
+        Dim ver As Version = Nothing
+        If Not Version.TryParse(fvi.FileVersion, ver) Then ver = New Version(fvi.FileMajorPart, fvi.FileMinorPart, fvi.FileBuildPart, fvi.FilePrivatePart)
 
         ' Without an entry assembly the name line stays empty.
         result.AppendLine(asmName?.Name)
@@ -291,7 +292,7 @@ Public Module HelperFunctions
                 count += 1
                 If indent > 0 Then logtext.Append(StrDup(indent * 2, " "c))
                 logtext.Append("Type: ")
-                logtext.AppendLine(frame.GetMethod().DeclaringType.FullName)
+                logtext.AppendLine(frame.GetMethod()?.DeclaringType?.FullName)
                 If indent > 0 Then logtext.Append(StrDup(indent * 2, " "c))
                 logtext.Append(frame.GetMethod().MemberType.ToString())
                 logtext.Append(": ")
@@ -304,10 +305,10 @@ Public Module HelperFunctions
                     If indent > 0 Then logtext.Append(StrDup(indent * 2, " "c))
                     logtext.Append("Linenumber: ")
                     logtext.Append(frame.GetFileLineNumber().ToString())
-                    ' No line break after the last frame, so the text does not end with an empty
-                    ' line.
-                    If Not count = frames.Length Then logtext.AppendLine()
                 End If
+                ' No line break after the last frame, so the text does not end with an empty
+                ' line.
+                If Not count = frames.Length Then logtext.AppendLine()
             Next
         End If
 
