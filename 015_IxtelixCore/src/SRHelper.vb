@@ -25,22 +25,26 @@ Public NotInheritable Class SRHelper
 
     ' The cache is keyed by base name only. A later call with the same name but a different
     ' assembly gets the first manager back.
-    If rmList.ContainsKey(baseName) = False Then
-      rmList.Add(baseName, New ResourceManager(baseName, assembly))
-    End If
-    Return rmList(baseName)
+    SyncLock rmList
+      If rmList.ContainsKey(baseName) = False Then
+        rmList.Add(baseName, New ResourceManager(baseName, assembly))
+      End If
+      Return rmList(baseName)
+    End SyncLock
   End Function
 
   Public Shared Function GetRm(type As Type) As System.Resources.ResourceManager
     If type Is Nothing Then
       Throw New ArgumentNullException(NameOf(type))
     End If
-    If rmList.ContainsKey(type.FullName) = False Then
-      ' ResourceManager(type) uses the type's full name as its base name, so this key matches
-      ' entries added by the other overload.
-      rmList.Add(type.FullName, New ResourceManager(type))
-    End If
-    Return rmList(type.FullName)
+    SyncLock rmList
+      If rmList.ContainsKey(type.FullName) = False Then
+        ' ResourceManager(type) uses the type's full name as its base name, so this key matches
+        ' entries added by the other overload.
+        rmList.Add(type.FullName, New ResourceManager(type))
+      End If
+      Return rmList(type.FullName)
+    End SyncLock
   End Function
 
   Private Shared Function GetMethod(type As Type, methodName As String) As MethodInfo
