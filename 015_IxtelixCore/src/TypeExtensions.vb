@@ -322,7 +322,7 @@ Public Module TypeExtensions
         ' An omitted endChar arrives as Chr(0) and falls back to startChar, so a symmetric
         ' delimiter such as a quote needs only one argument.
         If endChar = Nothing Then endChar = startChar
-        Do While (text.StartsWith(CStr(startChar)) And text.EndsWith(CStr(endChar)))
+        Do While (text.Length > 1 AndAlso text.StartsWith(CStr(startChar)) And text.EndsWith(CStr(endChar)))
             text = text.Substring(1, text.Length - 2)
         Loop
         Return text
