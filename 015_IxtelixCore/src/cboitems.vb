@@ -350,15 +350,17 @@ Public Class CboItems : Inherits CustomBindingList(Of CboItem)
         Me.Add(New CboItem(emptyValue, emptyText, dependment))
       End If
       Dim obj As IComboBoxSource
+      Dim oldPosition As Integer = bindingList.Position
       For i As Integer = 0 To bindingList.Count - 1
-        ' Reading rows by moving Position changes the caller's current row. After the loop it
-        ' stays on the last row.
+        ' Reading rows by moving Position changes the caller's current row. It is set back
+        ' after the loop.
         bindingList.Position = i
         If bindingList.Current IsNot Nothing Then
+          dependment = Nothing
           If _dependList IsNot Nothing AndAlso _dependList.Count > 0 Then
-            ' Each row gets its own CboItems over _dependList as it stands at this position,
-            ' with the same empty-entry settings.
-            dependment = New CboItems(_dependList, emptyValue, emptyText)
+            ' Each row gets its own CboItems with a copy of _dependList as it stands at this
+            ' position, with the same empty-entry settings.
+            dependment = New CboItems(DependItems())
           End If
           ' Every row must implement IComboBoxSource, or DirectCast throws an
           ' InvalidCastException.
@@ -370,6 +372,7 @@ Public Class CboItems : Inherits CustomBindingList(Of CboItem)
           exclValue = False
         End If
       Next
+      If bindingList.Count > 0 Then bindingList.Position = oldPosition
     End If
 
     If _enumList IsNot Nothing Then
@@ -385,6 +388,17 @@ Public Class CboItems : Inherits CustomBindingList(Of CboItem)
       Next
     End If
   End Sub
+
+  Private Function DependItems() As CboItem()
+    Dim items As New System.Collections.Generic.List(Of CboItem)
+    If Not String.IsNullOrEmpty(emptyText) Then items.Add(New CboItem(emptyValue, emptyText))
+    For Each row As Object In _dependList
+      If row Is Nothing Then Continue For
+      Dim src As IComboBoxSource = DirectCast(row, IComboBoxSource)
+      items.Add(New CboItem(src.CboValueMember, src.CboDisplayMember))
+    Next
+    Return items.ToArray()
+  End Function
 
   Private Sub _bindingList_DataMemberChanged(sender As Object, e As EventArgs) Handles bindingList.DataMemberChanged
     If noRaiseEvents = False Then FillList()

@@ -45,6 +45,11 @@ Public Class CboItemsTests
         Dim items As New CboItems(rows, 0, "<keine>")
         Assert.Equal({"<keine>", "eins", "zwei"}, items.Select(Function(i) i.Name).ToArray())
         Assert.Equal(2, items(CObj(2)).Value)
+        ' Read through a binding source, the source keeps its position.
+        Dim bs As New System.Windows.Forms.BindingSource(rows, Nothing)
+        Dim fromSource As New CboItems(bs, 0, "<keine>")
+        Assert.Equal({"<keine>", "eins", "zwei"}, fromSource.Select(Function(i) i.Name).ToArray())
+        Assert.Equal(0, bs.Position)
     End Sub
 
     <Fact>
