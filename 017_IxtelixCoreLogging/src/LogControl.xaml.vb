@@ -249,7 +249,7 @@ Public Class LogControl
 
     ''' <summary>
     ''' DataContext must be Nothing, a String, or an IEnumerable(Of ILogEntry). A String is treated
-    ''' as a log file path, and any other type fails the cast.
+    ''' as a log file path, and any other type is ignored.
     ''' </summary>
     Private Sub LogControl_DataContextChanged(sender As System.Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
@@ -265,7 +265,10 @@ Public Class LogControl
                 LogFilePath = e.NewValue.ToString()
 
             Else
-                ItemsSource = CType(e.NewValue, IEnumerable(Of Ixtelix.Core.Logging.ILogEntry))
+                Dim entries As IEnumerable(Of Ixtelix.Core.Logging.ILogEntry) = TryCast(e.NewValue, IEnumerable(Of Ixtelix.Core.Logging.ILogEntry))
+                If entries IsNot Nothing Then
+                    ItemsSource = entries
+                End If
             End If
 
         End If
@@ -315,14 +318,15 @@ Public Class LogControl
                 Dim winPrintArgs As String = String.Format(winPrintArgsTemplate,
                                                            LogFilePath,
                                                            My.UiSettings.Default.LastPrinterName)
-                Dim proc As New Process()
-                proc.StartInfo = New ProcessStartInfo()
-                proc.StartInfo.UseShellExecute = True
-                proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                proc.StartInfo.FileName = "NOTEPAD"
-                proc.StartInfo.Arguments = winPrintArgs
-                ' The process is not awaited, so print errors are not reported here.
-                proc.Start()
+                Using proc As New Process()
+                    proc.StartInfo = New ProcessStartInfo()
+                    proc.StartInfo.UseShellExecute = True
+                    proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    proc.StartInfo.FileName = "NOTEPAD"
+                    proc.StartInfo.Arguments = winPrintArgs
+                    ' The process is not awaited, so print errors are not reported here.
+                    proc.Start()
+                End Using
                 Return
             End If
         End If
