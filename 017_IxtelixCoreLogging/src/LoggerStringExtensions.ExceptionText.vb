@@ -67,6 +67,8 @@ Partial Public Module LoggerStringExtensions
                     log.Append("Linenumber: ")
                     log.Append(frame.GetFileLineNumber.ToString)
                     If i <> frames.Length Then log.AppendLine()
+                ElseIf i <> frames.Length Then
+                    log.AppendLine()
                 End If
             Next
         End If
