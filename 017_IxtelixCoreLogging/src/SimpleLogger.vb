@@ -36,9 +36,9 @@ Public NotInheritable Class SimpleLogger
                 If instance Is Nothing Then
                     instance = New SimpleLogger
                 End If
-            End SyncLock
 
-            Return instance
+                Return instance
+            End SyncLock
         End Get
     End Property
 
@@ -51,12 +51,14 @@ Public NotInheritable Class SimpleLogger
     ''' </summary>
     Public Shared Sub DestroyInstance()
         ' Calling this twice, or before Log was first read, does nothing.
-        If (instance IsNot Nothing) Then
-            instance.Dispose()
-            ' Clearing the field makes the next Log access create a new logger instead of
-            ' returning the disposed one.
-            instance = Nothing
-        End If
+        SyncLock syncObject
+            If (instance IsNot Nothing) Then
+                instance.Dispose()
+                ' Clearing the field makes the next Log access create a new logger instead of
+                ' returning the disposed one.
+                instance = Nothing
+            End If
+        End SyncLock
     End Sub
 
 #End Region 'Public Methods
