@@ -71,7 +71,6 @@ Public Module BasicUtility
         ' Calls nest, so two activations need two deactivations before the cursor is restored.
         ' Extra deactivations are clamped at zero.
         waitCursorStack = waitCursorStack - 1
-        If originCursor Is Nothing Then originCursor = Cursors.Arrow
         If waitCursorStack < 0 Then waitCursorStack = 0
         If waitCursorStack = 0 Then
             Mouse.OverrideCursor = originCursor
