@@ -13,7 +13,7 @@ Public Class Logger
     End Sub
 
     Public Sub AppendToLog(ByVal info As String)
-        Dim logline As String = String.Format("{0:dd.MM.yy hh:mm:ss}   {1}", Date.Now, info) & vbNewLine
+        Dim logline As String = String.Format("{0:dd.MM.yy HH:mm:ss}   {1}", Date.Now, info) & vbNewLine
         Dim logfile As String = String.Format("{0:000}_{1}.txt", logFileCounter, logname)
 
         File.AppendAllText(Path.Combine(logDirectory, logfile), logline)
