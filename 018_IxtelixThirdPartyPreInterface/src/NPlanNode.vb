@@ -10,7 +10,9 @@ Public Class NPlanNode
                                                   item.Parent = Me
                                               End Sub
         AddHandler _DirectChildren.ItemRemoved, Sub(item)
-                                                    item.Parent = Nothing
+                                                    If item.Parent Is Me Then
+                                                        item.Parent = Nothing
+                                                    End If
                                                 End Sub
     End Sub
 
@@ -38,11 +40,18 @@ Public Class NPlanNode
         End Get
         Set(ByVal value As INode)
             ' Assigning a parent also puts this node into that parent's DirectChildren. Assigning
-            ' Nothing only clears the stored reference.
-            If value IsNot Nothing Then
+            ' a different parent or Nothing also removes this node from the previous parent's list.
+            If value Is _Parent Then
+                Return
+            End If
+            Dim oldParent As INode = _Parent
+            _Parent = value
+            If oldParent IsNot Nothing AndAlso oldParent.DirectChildren.Contains(Me) Then
+                oldParent.DirectChildren.Remove(Me)
+            End If
+            If value IsNot Nothing AndAlso Not value.DirectChildren.Contains(Me) Then
                 value.DirectChildren.Add(Me)
             End If
-            _Parent = value
         End Set
     End Property
 

@@ -19,5 +19,10 @@ Public Class NPlanNodeTests
         Assert.Equal({"D", "B", "C"}, root.AllChildren.Select(Function(n) n.Id))
         root.DirectChildren.NotifyRemove(b)
         Assert.Equal({"D"}, root.AllChildren.Select(Function(n) n.Id))
+        ' A node given a new parent leaves the old one and stands once under the new.
+        d.Parent = b
+        d.Parent = b
+        Assert.Empty(root.DirectChildren)
+        Assert.Equal({"C", "D"}, b.DirectChildren.Select(Function(n) n.Id))
     End Sub
 End Class
