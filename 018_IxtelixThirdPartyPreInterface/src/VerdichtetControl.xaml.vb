@@ -51,6 +51,9 @@ Partial Public Class VerdichtetControl
         _surpressEvents = True
 
         _selectedOption = op
+        If (op <> VerdichtOption.Non) Then
+            _oldOption = op
+        End If
         Select Case op
             Case VerdichtOption.Non
                 check_verdichtet.IsChecked = False
