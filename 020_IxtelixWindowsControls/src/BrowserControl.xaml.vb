@@ -147,15 +147,15 @@ Partial Public Class BrowserControl
             New FrameworkPropertyMetadata(BrowserVisualState.Default, FrameworkPropertyMetadataOptions.None, AddressOf OnVisualStateChanged))
 
     Public Shared ReadOnly SelectionModeProperty As DependencyProperty =
-        DependencyProperty.Register("SelectionModeProperty", GetType(DataGridSelectionMode), GetType(BrowserControl),
+        DependencyProperty.Register("SelectionMode", GetType(DataGridSelectionMode), GetType(BrowserControl),
             New FrameworkPropertyMetadata(DataGridSelectionMode.Single, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnSelectionModeChanged))
 
     Public Shared ReadOnly SelectionUnitProperty As DependencyProperty =
-        DependencyProperty.Register("SelectionUnitProperty", GetType(DataGridSelectionUnit), GetType(BrowserControl),
+        DependencyProperty.Register("SelectionUnit", GetType(DataGridSelectionUnit), GetType(BrowserControl),
             New FrameworkPropertyMetadata(DataGridSelectionUnit.FullRow, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnSelectionUnitChanged))
 
     Public Shared ReadOnly SelectedItemsProperty As DependencyProperty =
-        DependencyProperty.Register("SelectedItemsProperty", GetType(IList), GetType(BrowserControl),
+        DependencyProperty.Register("SelectedItems", GetType(IList), GetType(BrowserControl),
             New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnSelectedItemsChanged))
 
     Public Shared ReadOnly FilterPropertyProperty As DependencyProperty =
@@ -504,7 +504,7 @@ Partial Public Class BrowserControl
         If Not Equals(e.OldValue, e.NewValue) Then
             Dim b As BrowserControl = source
 
-            If e.OldValue IsNot Nothing Then
+            If TypeOf e.OldValue Is INotifyCollectionChanged Then
                 CollectionChangedEventManager.RemoveHandler(CType(e.OldValue, INotifyCollectionChanged), AddressOf b.ItemsSource_CollectionChanged)
             End If
 
@@ -1741,12 +1741,15 @@ Partial Public Class BrowserControl
             Case NotifyCollectionChangedAction.Add, NotifyCollectionChangedAction.Remove, NotifyCollectionChangedAction.Replace, NotifyCollectionChangedAction.Reset
                 Dim selIndex As Integer = dgvResult.SelectedIndex
                 Dim selItm As Object = dgvResult.SelectedItem
+                ' The current filter is carried over to the rebuilt view.
+                Dim currentFilter As Predicate(Of Object) = If(listView IsNot Nothing, listView.Filter, Nothing)
 
                 ' The snapshot and view are rebuilt for any add, remove, replace or reset. A
                 ' Move action changes nothing here.
                 Me._itemsCollection = Me.ItemsSource.Cast(Of Object)().ToList()
                 Me.sourceList.Source = Me._itemsCollection
                 listView = sourceList.View
+                listView.Filter = currentFilter
                 dgvResult.ItemsSource = listView
 
                 If e.Action = NotifyCollectionChangedAction.Add Then
@@ -2100,9 +2103,7 @@ Partial Public Class BrowserControl
 
             ' textChanged records that the user typed into the focused box. SearchApply then
             ' keeps a search that matches nothing instead of clearing it.
-            If tbxSearch.IsFocused Then
-                textChanged = True
-            End If
+            textChanged = tbxSearch.IsFocused
 
             SetValue(SearchTextProperty, tbxSearch.Text)
             setSearchTextInProgress = False
@@ -2121,6 +2122,7 @@ Partial Public Class BrowserControl
         ' With the placeholder selected, the first saved filter at index 1 becomes the
         ' default.
         If cbFilters.Items.Count > 0 AndAlso (Equals(Me.cbFilters.SelectedItem, cbFilters.Items(0)) Or cbFilters.SelectedItem Is Nothing) Then
+            If cbFilters.Items.Count <= 1 Then chkDefault.IsChecked = False : Exit Sub
             cbFilters.SelectedItem = cbFilters.Items(1)
         End If
         chkDefault.IsChecked = True
