@@ -260,7 +260,7 @@ Public NotInheritable Class DBFilterMigHelper
 				' in the same transaction, so both changes commit or roll back together.
 				If (isDefault) Then
 					command.CommandText = String.Format(SqlStrings.UpdateNonDefaultFilters, If(browserObject, "").Replace("'", "''"), key, If(userLogin, "").Replace("'", "''"))
-					result = command.ExecuteNonQuery()
+					command.ExecuteNonQuery()
 				End If
 				transaction.Commit()
 				connection.Close()

@@ -62,7 +62,7 @@ Public Class BrowserFilterTests
         helper.Add(first) : helper.Add(second) : helper.Add(common)
 
         helper.Update(Obj, first.Key, True, "anna")
-        helper.Update(Obj, common.Key, True, "")
+        Assert.True(helper.Update(Obj, common.Key, True, ""))
         helper.Update(Obj, second.Key, True, "anna")
 
         Dim defaults = helper.GetBrowserFilters(Obj, Nothing).Where(Function(f) f.IsDefault).Select(Function(f) f.FilterName).OrderBy(Function(n) n)
