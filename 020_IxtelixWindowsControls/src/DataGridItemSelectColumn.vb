@@ -614,13 +614,14 @@ Public Class DataGridItemSelectColumn
     End Function
 
     ''' <summary>
-    ''' Item and value are both written when both bindings are set. Search text is written only
+    ''' The value is written to the item when an item binding is set, otherwise to the value
+    ''' when a value binding is set. Search text is written only
     ''' when it is null, empty or whitespace, so text already in the box is kept.
     ''' </summary>
     Private Sub SetItemSelectSelectionValue(itemSelect As ItemSelectControl, value As Object)
         If SelectedItemBinding IsNot Nothing Then itemSelect.SelectedItem = value
 
-        If SelectedValueBinding IsNot Nothing Then itemSelect.SelectedValue = value
+        If SelectedValueBinding IsNot Nothing AndAlso SelectedItemBinding Is Nothing Then itemSelect.SelectedValue = value
 
         If String.IsNullOrWhiteSpace(itemSelect.SearchText) Then itemSelect.SetSearchText(value)
     End Sub
@@ -732,7 +733,7 @@ Public Class DataGridItemSelectColumn
         ' while displaying, EditingElementStyle while editing. In that case a new element is
         ' generated instead of the present one being updated.
         If (String.Compare(propertyName, "ElementStyle", StringComparison.Ordinal) = 0 AndAlso Not isEditing) OrElse (String.Compare(propertyName, "EditingElementStyle", StringComparison.Ordinal) = 0 And isEditing) Then
-            BuildVisualTree(isEditing, Nothing, cell)
+            cell.Content = BuildVisualTree(isEditing, Nothing, cell)
             Return
         End If
 
