@@ -146,8 +146,12 @@ Public NotInheritable Class DgManager
         Else
             _CurrentUser = GetGlobalDgUser()
         End If
-        _CurrentDgSetting = CurrentUser.DgSettings.Find(CurrentDgSetting.NameSpace, CurrentDgSetting.WindowName, CurrentDgSetting.Name)
-        If CurrentDgSetting Is Nothing Then SetDataGridSettings(CurrentDG, CurrentDG.DgNameHasPriority, Nothing)
+        Dim prevDgSetting As DgSetting = CurrentDgSetting
+        _CurrentDgSetting = CurrentUser.DgSettings.Find(prevDgSetting.NameSpace, prevDgSetting.WindowName, prevDgSetting.Name)
+        If CurrentDgSetting Is Nothing Then
+            SetDataGridSettings(CurrentDG, CurrentDG.DgNameHasPriority, Nothing)
+            _CurrentDgSetting = CurrentUser.DgSettings.Find(prevDgSetting.NameSpace, prevDgSetting.WindowName, prevDgSetting.Name)
+        End If
     End Sub
 
     ''' <summary>
@@ -375,7 +379,7 @@ Public NotInheritable Class DgManager
                 columnsIn.Add(setting)
             End If
             ColSetting.CopyPropertyValues(setting, New String() {"Checked"})
-            ColSetting.EndEdit()
+            setting.EndEdit()
         Next
         columnsIn.RemoveToManyCols(columnsOut.Count)
     End Sub
