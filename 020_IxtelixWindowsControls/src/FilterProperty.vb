@@ -55,7 +55,7 @@ Public Class FilterProperty
 
 #Region " FilterMsg Member "
     Public Shared ReadOnly FilterMsgProperty As DependencyProperty = _
-        DependencyProperty.Register("FilterMsgProperty", _
+        DependencyProperty.Register("FilterMsg", _
                                     GetType(String), _
                                     GetType(FilterProperty), _
                                     New FrameworkPropertyMetadata(Nothing, _
