@@ -117,9 +117,11 @@ Public NotInheritable Class CrReportHelper
         File.Delete(_reportPath)
         RenameFile(tmpPath, _reportPath)
         ' The report is reloaded and reconnected so it stays usable after saving;
-        ' ConfigureReport's result is ignored here.
+        ' if ConfigureReport fails, the report is closed.
         _report = LoadReport(_reportPath)
-        ConfigureReport(_report)
+        If ConfigureReport(_report) = False Then
+            Close()
+        End If
     End Sub
 
     Private Shared Function CreateTempPath(ByVal reportPath As String) As String
