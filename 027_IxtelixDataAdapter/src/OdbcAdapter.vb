@@ -66,7 +66,9 @@ Public NotInheritable Class OdbcAdapter
             ' The command must carry the transaction, because ODBC commands on a connection with a
             ' pending local transaction fail without it. The result is the driver's row count, and
             ' -1 for statements other than insert, update and delete.
-            rslt = CreateCommand(sqlStr, conn, localTransaction, commandTimeout, parameters).ExecuteNonQuery()
+            Using cmd As OdbcCommand = CreateCommand(sqlStr, conn, localTransaction, commandTimeout, parameters)
+                rslt = cmd.ExecuteNonQuery()
+            End Using
 
             ' The test is on tx, not localTransaction, so only a transaction started in this
             ' method is committed.
@@ -138,7 +140,9 @@ Public NotInheritable Class OdbcAdapter
         Try
             ' Returns the first column of the first row. The result is Nothing for an empty result
             ' set and DBNull for a null value.
-            rslt = CreateCommand(sqlStr, conn, localTransaction, commandTimeout, parameters).ExecuteScalar()
+            Using cmd As OdbcCommand = CreateCommand(sqlStr, conn, localTransaction, commandTimeout, parameters)
+                rslt = cmd.ExecuteScalar()
+            End Using
             If tx Is Nothing Then
                 '--> Transaktion verwenden: Commit ausführen
                 localTransaction.Commit()
@@ -199,6 +203,7 @@ Public NotInheritable Class OdbcAdapter
             ' and the connection is up to the caller.
             rslt = CreateCommand(sqlStr, conn, tx, commandTimeout, parameters).ExecuteReader()
         Catch ex
+            If Not connState.HasFlag(ConnectionState.Open) Then conn.Close()
             'throw...
             Throw
         End Try
@@ -560,7 +565,10 @@ Public NotInheritable Class OdbcAdapter
                     ' StoreTable reports a concurrency conflict, which it has already shown, as
                     ' False. The loop stops at the first such table, and the Finally block below
                     ' still restores the connection state.
-                    If Not rtn Then Return False
+                    If Not rtn Then
+                        If tx Is Nothing Then localTransaction.Rollback()
+                        Return False
+                    End If
                 Next
                 If tx Is Nothing Then
                     '--> Transaktion erfordert Commit
@@ -707,6 +715,10 @@ Public NotInheritable Class OdbcAdapter
                 ' inside the transaction.
                 rtn = True
             Catch concEx As DBConcurrencyException
+                If tx Is Nothing Then
+                    '--> Transaktion verwenden: Nur Daten nach 'SavePoint' verwerfen
+                    localTransaction.Rollback()
+                End If
                 ShowDBConcurrencyException(concEx)
             Catch ex
                 If tx Is Nothing Then
@@ -887,11 +899,15 @@ Public NotInheritable Class OdbcAdapter
                 Using row As DataGridViewRow = New DataGridViewRow()
                     For j = 3 To rowsWithErrors(0).Table.Columns.Count - 1
                         Using dgvc = New DataGridViewTextBoxCell()
-                            dgvc.Value = rowsWithErrors(i)(j)
+                            If rowsWithErrors(i).RowState = DataRowState.Deleted Then
+                                dgvc.Value = rowsWithErrors(i)(j, DataRowVersion.Original)
+                            Else
+                                dgvc.Value = rowsWithErrors(i)(j)
 
-                            ' Set the Style.BackColor. This triggers the CellFormatting event.
-                            If rowsWithErrors(i)(j, DataRowVersion.Original).ToString <> rowsWithErrors(i)(j, DataRowVersion.Current).ToString Then
-                                dgvc.Style.BackColor = Color.Red
+                                ' Set the Style.BackColor. This triggers the CellFormatting event.
+                                If rowsWithErrors(i)(j, DataRowVersion.Original).ToString <> rowsWithErrors(i)(j, DataRowVersion.Current).ToString Then
+                                    dgvc.Style.BackColor = Color.Red
+                                End If
                             End If
                             row.Cells.Add(dgvc)
                         End Using
@@ -930,15 +946,16 @@ Public NotInheritable Class OdbcAdapter
 
         ' The statement is actually executed without a transaction, so statements that change data
         ' take effect.
-        If Not conn.State.HasFlag(ConnectionState.Open) Then conn.Open()
+        Dim connState As ConnectionState = conn.State
+        If Not connState.HasFlag(ConnectionState.Open) Then conn.Open()
         Using cmd As OdbcCommand = New OdbcCommand(sql, conn)
             Try
                 Dim result = cmd.ExecuteScalar()
             Catch ex As Exception
                 Throw
             Finally
-                ' The connection is closed afterwards, even when the caller had it open.
-                conn.Close()
+                ' The connection is closed afterwards only if this method opened it.
+                If Not connState.HasFlag(ConnectionState.Open) Then conn.Close()
             End Try
             ' Success returns True. A failing statement throws instead of returning False.
             Return True

@@ -29,6 +29,10 @@ Public Class OdbcAdapterTests
             Assert.Equal("Alpha", dt.Rows(0)("Name"))
             ' The connection was passed closed and is closed again.
             Assert.Equal(ConnectionState.Closed, conn.State)
+            ' A connection the caller opened stays open after a statement test.
+            conn.Open()
+            Assert.True(OdbcAdapter.TestSQLStatement(SelectSql, conn))
+            Assert.Equal(ConnectionState.Open, conn.State)
         End Using
     End Sub
 
