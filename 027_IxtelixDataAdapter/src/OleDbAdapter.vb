@@ -65,7 +65,9 @@ Public NotInheritable Class OleDbAdapter
 
         Try
             ' Insert-Sendung
-            vRet = CreateCommand(sqlStr, conn, transaction, commandTimeout, parameters).ExecuteNonQuery()
+            Using cmd As OleDbCommand = CreateCommand(sqlStr, conn, transaction, commandTimeout, parameters)
+                vRet = cmd.ExecuteNonQuery()
+            End Using
 
             ' Insert-Transaktion bestätigen, wenn kein Sendestempel angegeben wurde
             If tx Is Nothing Then transaction.Commit()
@@ -118,7 +120,9 @@ Public NotInheritable Class OleDbAdapter
         ' is no row.
         Try
             ' Insert-Sendung
-            ExecuteScalar = CreateCommand(sqlStr, conn, transaction, commandTimeout, parameters).ExecuteScalar
+            Using cmd As OleDbCommand = CreateCommand(sqlStr, conn, transaction, commandTimeout, parameters)
+                ExecuteScalar = cmd.ExecuteScalar
+            End Using
 
             ' Insert-Transaktion bestätigen, wenn kein Sendestempel angegeben wurde
             If tx Is Nothing Then transaction.Commit()
@@ -164,6 +168,7 @@ Public NotInheritable Class OleDbAdapter
             ' caller.
             Return CreateCommand(sqlStr, conn, tx, commandTimeout, parameters).ExecuteReader()
         Catch ex As Exception
+            If Not vStatus.HasFlag(ConnectionState.Open) Then conn.Close()
             Throw
         End Try
     End Function
@@ -516,7 +521,10 @@ Public NotInheritable Class OleDbAdapter
                 vRet = StoreTable(ds.Tables(tableNames(i)), sqls(i), conflictOption, conn, transaction, 0)
                 ' 09.02.2009
                 ' wenn "vRet" = FALSE -> es ist kein Fehler aufgestzreten, sondern es ist keine Synchronisation mehr notwendig
-                If Not vRet Then Return False
+                If Not vRet Then
+                    If tx Is Nothing Then transaction.Rollback()
+                    Return False
+                End If
             Next
             ' Transaktion wurde nicht übergeben, also bestätigen
             If tx Is Nothing Then transaction.Commit()
@@ -683,6 +691,8 @@ Public NotInheritable Class OleDbAdapter
                 ' Anzeige des DBConcurrencyException Formular zum Überprüfen 
                 ' und aktualisieren der Datensätze, welche in der Datenank verändert wurden.
             Catch ex As DBConcurrencyException
+                ' wurde keine Transaktion angegeben, Rollback
+                If tx Is Nothing Then transaction.Rollback()
                 ' Dialog anzeigen
                 ShowDBConcurrencyException(ex)
             Catch ex As Exception
@@ -905,9 +915,10 @@ Public NotInheritable Class OleDbAdapter
                         ' Felder anzeigen OHNE ID
                         Using vNewCell As New DataGridViewTextBoxCell
                             ' Zell-Text
-                            vNewCell.Value = vRows(vRowIdx).Item(vCellCnt)
+                            Dim vVersion As DataRowVersion = If(vRows(vRowIdx).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Current)
+                            vNewCell.Value = vRows(vRowIdx).Item(vCellCnt, vVersion)
                             ' Überprüfung von Original zu Aktuell
-                            If vRows(vRowIdx).Item(vCellCnt, DataRowVersion.Original).ToString <> vRows(vRowIdx).Item(vCellCnt, DataRowVersion.Current).ToString Then
+                            If vRows(vRowIdx).Item(vCellCnt, DataRowVersion.Original).ToString <> vRows(vRowIdx).Item(vCellCnt, vVersion).ToString Then
                                 ' Hintergrundfarbe ändern
                                 vNewCell.Style.BackColor = Color.Red
                             End If
@@ -965,7 +976,8 @@ Public NotInheritable Class OleDbAdapter
 
         ' 1 - Verbindung öffnen
         ' Verbindungsstatus überprüfen
-        If Not conn.State.HasFlag(ConnectionState.Open) Then conn.Open()
+        Dim vStatus As ConnectionState = conn.State
+        If Not vStatus.HasFlag(ConnectionState.Open) Then conn.Open()
 
         ' SQL-Statement vorbereiten
         Using command As New OleDbCommand(sql, conn)
@@ -976,8 +988,8 @@ Public NotInheritable Class OleDbAdapter
             Catch ex As Exception
                 Throw
             Finally
-                ' The connection is closed afterwards even when it was open before the call.
-                conn.Close()
+                ' The connection is closed afterwards only if this method opened it.
+                If Not vStatus.HasFlag(ConnectionState.Open) Then conn.Close()
             End Try
         End Using
         ' The method returns True or throws. It never returns False.
