@@ -214,11 +214,18 @@ Public NotInheritable Class SqlAdapter
         Try
             cmd = CreateCommand(sqlStr, conn, tx, commandTimeout, parameters)
             ' The connection stays open because the returned reader needs it. Closing the reader
-            ' does not close the connection. No own transaction is started. With tx = Nothing on a
+            ' closes the connection only if this call opened it. No own transaction is started. With tx = Nothing on a
             ' connection that already has a local transaction, SqlClient refuses to run the
             ' command.
-            ExecuteReader = cmd.ExecuteReader()
+            If Not connState.HasFlag(ConnectionState.Open) Then
+                ExecuteReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            Else
+                ExecuteReader = cmd.ExecuteReader()
+            End If
         Catch ex As Exception
+            If Not connState.HasFlag(ConnectionState.Open) Then
+                conn.Close()
+            End If
             Throw
         End Try
     End Function
@@ -621,6 +628,9 @@ Public NotInheritable Class SqlAdapter
                 If Not ret Then
                     ' Returning here still runs the Finally block, so a connection opened by this
                     ' call is closed.
+                    If tx Is Nothing Then
+                        transaction.Rollback()
+                    End If
                     Return False
                 End If
             Next
@@ -792,6 +802,9 @@ Public NotInheritable Class SqlAdapter
 
                 ret = True
             Catch ex As System.Data.DBConcurrencyException
+                If tx Is Nothing Then
+                    transaction.Rollback()
+                End If
                 ShowDBConcurrencyException(ex)
             Catch ex As Exception
                 ' Es kam zum Fehler, Rollback der Transaktion '
@@ -982,12 +995,13 @@ Public NotInheritable Class SqlAdapter
                     ' Index 3, da nur die Daten aus der "Prozessdatei" anzuzeigen sind.
                     For x As Integer = 3 To errorRows(0).Table.Columns.Count - 1
                         Using xCell As New DataGridViewTextBoxCell()
-                            xCell.Value = errorRows(i)(x)
+                            Dim rowVersion As DataRowVersion = If(errorRows(i).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Current)
+                            xCell.Value = errorRows(i)(x, rowVersion)
 
                             ' A cell turns red when the string form of its Original and Current
                             ' values differs, for example 5 versus "7" for a value the user
                             ' changed.
-                            If errorRows(i)(x, DataRowVersion.Original).ToString <> errorRows(i)(x, DataRowVersion.Current).ToString Then
+                            If errorRows(i)(x, DataRowVersion.Original).ToString <> errorRows(i)(x, rowVersion).ToString Then
                                 xCell.Style.BackColor = Drawing.Color.Red
                             End If
 
@@ -1043,7 +1057,8 @@ Public NotInheritable Class SqlAdapter
 
         ' The statement is really executed, not only parsed. Data-changing statements take effect
         ' without any transaction.
-        If Not conn.State.HasFlag(ConnectionState.Open) Then
+        Dim connState As ConnectionState = conn.State
+        If Not connState.HasFlag(ConnectionState.Open) Then
             ' Verbindung zur Datenbank aufnehmen.
             conn.Open()
         End If
@@ -1054,9 +1069,11 @@ Public NotInheritable Class SqlAdapter
             Catch ex As Exception
                 Throw
             Finally
-                ' The connection is always closed here, even one the caller had opened. The method
+                ' The connection is closed here only if this method opened it. The method
                 ' either returns True or throws. It never returns False.
-                conn.Close()
+                If Not connState.HasFlag(ConnectionState.Open) Then
+                    conn.Close()
+                End If
             End Try
         End Using
 
