@@ -67,10 +67,10 @@ Partial Public Class WindowCreateEditClient
    End Sub
 
    Private Sub btnSave_Click() Handles btnSave.Click
-      buttonClicked = True
       If Not UIHelper.CheckData(Client, Title, True, True) Then
          txtClientName.Focus()
       Else
+         buttonClicked = True
          Me.DialogResult = True
          Me.Close()
       End If
