@@ -8,7 +8,7 @@ Imports Ixtelix.Data
 ''' </summary>
 Partial Public Class WindowCreateEditYear
    ''' <summary>
-   ''' Same role as in the client dialog: any button press suppresses the save prompt in Closing.
+   ''' Same role as in the client dialog: Cancel or a valid Save suppresses the save prompt in Closing.
    ''' </summary>
    Private buttonClicked As Boolean = False
 
@@ -59,11 +59,11 @@ Partial Public Class WindowCreateEditYear
    End Sub
 
    Private Sub btnSave_Click() Handles btnSave.Click
-      buttonClicked = True
       If Not UIHelper.CheckData(BusinessYear, Title, True, True) Then
          ' The window stays open with focus on the year number for correction.
          txtYearNr.Focus()
       Else
+         buttonClicked = True
          Me.DialogResult = True
          Close()
       End If
@@ -76,7 +76,7 @@ Partial Public Class WindowCreateEditYear
          Case Input.Key.Escape
             btnCancel_Click()
       End Select
-      ' Every key is marked handled here, not only Enter and Escape as in the client dialog.
-      e.Handled = True
+      ' Only Enter and Escape are marked handled here, as in the client dialog.
+      e.Handled = (e.Key = Input.Key.Enter OrElse e.Key = Input.Key.Escape)
    End Sub
 End Class
