@@ -167,7 +167,7 @@ Public NotInheritable Class CesFile
         If String.IsNullOrWhiteSpace(registrySubKey) = False Then
             Using mKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(registrySubKey)
                 If mKey IsNot Nothing Then
-                    Dim tResult As String = mKey.GetValue("Defaultprofil").ToString
+                    Dim tResult As String = mKey.GetValue("Defaultprofil", "").ToString
                     If String.IsNullOrWhiteSpace(tResult) = False Then
                         Return tResult
                     End If
@@ -215,11 +215,11 @@ Public NotInheritable Class CesFile
         Dim result As String = ""
         If Environment.Is64BitProcess Then
             Using mKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\IXTELIX\Driver Settings\SQL Server")
-                If mKey IsNot Nothing Then result = mKey.GetValue("OLEDBProvider").ToString
+                If mKey IsNot Nothing Then result = mKey.GetValue("OLEDBProvider", "").ToString
             End Using
         Else
             Using mKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\IXTELIX\Driver Settings\SQL Server")
-                If mKey IsNot Nothing Then result = mKey.GetValue("OLEDBProvider").ToString
+                If mKey IsNot Nothing Then result = mKey.GetValue("OLEDBProvider", "").ToString
             End Using
         End If
         Return result
@@ -576,7 +576,7 @@ Public NotInheritable Class CesFile
     Private Sub CreateNewCesFile(filePath As String)
         If String.IsNullOrWhiteSpace(filePath) Then Throw New ArgumentException("Es wurde kein Dateipfad übergeben!", NameOf(filePath))
 
-        Password = "PWCES"
+        If String.IsNullOrEmpty(Password) Then Password = "PWCES"
 
         SaveData(filePath)
     End Sub

@@ -59,6 +59,11 @@ Public Class CesApiTests
         Assert.Equal("/data/db", b.DBPath)
         Assert.Equal(ConnectionType.SqlNative, file.Profiles("AnbuA").ConnectionType)
         Assert.Throws(Of ArgumentException)(Sub() file.Profiles.Add(New CesProfile(file) With {.Name = "KOREA"}))
+        ' A password set by the user is kept when the file is saved to a new path.
+        file.Password = "geheim"
+        Dim copyPath = Path.Combine(_dir, "kopie.txt")
+        file.Save(copyPath)
+        Assert.Equal("geheim", New CesFile(copyPath).Password)
     End Sub
 
     <Fact>
@@ -82,6 +87,12 @@ Public Class CesApiTests
         Assert.Equal("srv\inst", sql.DataSource)
         Assert.Equal("AnbuA_db", sql.InitialCatalog)
         Assert.Equal("secret_AnbuA", sql.Password)
+        ' A trusted connection needs no user or password.
+        Dim anbu = New CesFile(filePath).Profiles("AnbuA")
+        anbu.TrustedConnection = True
+        anbu.DBUser = ""
+        anbu.DBPassword = ""
+        Assert.True(New SqlClient.SqlConnectionStringBuilder(anbu.ConnectionString).IntegratedSecurity)
 
         Assert.Throws(Of InvalidOperationException)(Sub() info.ProfileName = "missing")
     End Sub
