@@ -340,8 +340,8 @@ Public Module CesHelper
 		If Not IO.File.Exists(logPath) Then
 			' Runs through the Empty.db connection and names the target by its file path.
 			' There is no Try, so SQL errors propagate to the caller.
-			Using cmd = Ixtelix.Data.Core.DbProviderExtensions.CreateDbCommand(Ixtelix.Data.Core.ProviderName.SqlAnywhere,
-				Ixtelix.Data.Core.DbProviderExtensions.CreateDbConnection(Ixtelix.Data.Core.ProviderName.SqlAnywhere, GetAnyTempDBConnectionStr(cesProfile)))
+			Using conn = Ixtelix.Data.Core.DbProviderExtensions.CreateDbConnection(Ixtelix.Data.Core.ProviderName.SqlAnywhere, GetAnyTempDBConnectionStr(cesProfile)),
+				cmd = Ixtelix.Data.Core.DbProviderExtensions.CreateDbCommand(Ixtelix.Data.Core.ProviderName.SqlAnywhere, conn)
 				cmd.Connection.Open()
 				Dim sqlStr As New Text.StringBuilder
 				With sqlStr
