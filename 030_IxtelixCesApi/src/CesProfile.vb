@@ -265,8 +265,8 @@ Public Class CesProfile
 
     Public ReadOnly Property ConnectionString As String
         Get
-            ' Throws ArgumentException when user, password or database name is blank, even if
-            ' TrustedConnection is set.
+            ' Throws ArgumentException when the database name is blank, or when user or password
+            ' is blank and TrustedConnection is not set.
             Return GetConnectionString(DBUser, DBPassword, DBName)
         End Get
     End Property
@@ -333,8 +333,8 @@ Public Class CesProfile
         Return System.IO.Path.Combine(DBPath, System.IO.Path.GetFileNameWithoutExtension(dbf) & ".log")
     End Function
     Friend Function GetConnectionString(dbUser As String, dbPassword As String, dbName As String) As String
-        If String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
-        If String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
         If String.IsNullOrWhiteSpace(dbName) Then Throw New ArgumentException("Kein DBName angegeben!", NameOf(dbName))
         ' Any type other than SqlNative, including an unset one, goes through ODBC.
         Select Case ConnectionType
@@ -345,8 +345,8 @@ Public Class CesProfile
         End Select
     End Function
     Private Function GetSqlClientConnectionString(dbUser As String, dbPassword As String, dbName As String) As String
-        If String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
-        If String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
         If String.IsNullOrWhiteSpace(dbName) Then Throw New ArgumentException("Kein DBName angegeben!", NameOf(dbName))
         Dim builder As New SqlClient.SqlConnectionStringBuilder
         builder.DataSource = DBServerName
@@ -358,12 +358,12 @@ Public Class CesProfile
             builder.UserID = dbUser
             builder.Password = dbPassword
         End If
-        builder.InitialCatalog = Me.DBName
+        builder.InitialCatalog = dbName
         Return builder.ConnectionString
     End Function
     Private Function GetODBCConnectionString(dbUser As String, dbPassword As String, dbName As String) As String
-        If String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
-        If String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbUser) Then Throw New ArgumentException("Kein DB-User angegeben!", NameOf(dbUser))
+        If Not TrustedConnection AndAlso String.IsNullOrWhiteSpace(dbPassword) Then Throw New ArgumentException("Kein DB-Passwort angegeben!", NameOf(dbPassword))
         If String.IsNullOrWhiteSpace(dbName) Then Throw New ArgumentException("Kein DBName angegeben!", NameOf(dbName))
         ' Building an ODBC string creates or updates the DSN as a side effect. Its result is
         ' ignored, so the returned string names the DSN even when creation returned False.
@@ -390,7 +390,7 @@ Public Class CesProfile
         ' Only SqlAnywhere passes a database file path; other types pass an empty file name.
         If DBType = DatabaseType.SqlAnywhere Then
             dbFileName = GetAnyDBFullPath()
-            result = Data.OdbcDataSources.CreateSqlAnywhereOdbcDsn(Name, driverName, DBServerName, Me.DBName, dbFileName, TrustedConnection, GetOdbcDescription(), True, True)
+            result = Data.OdbcDataSources.CreateSqlAnywhereOdbcDsn(Name, driverName, DBServerName, dbName, dbFileName, TrustedConnection, GetOdbcDescription(), True, True)
         Else
             result = Data.OdbcDataSources.CreateMsSqlOdbcDsn(Name, driverName, DBServerName, dbName, dbFileName, TrustedConnection, GetOdbcDescription())
         End If
@@ -495,14 +495,14 @@ Public Class CesProfile
     End Function
     Public Shared Overloads Operator =(obj1 As CesProfile, obj2 As CesProfile) As Boolean
 
-        ' Nothing on the left yields False for both = and <>, so test for Nothing with Is.
-        If obj1 Is Nothing Then Return False
+        ' Nothing on the left is equal only to Nothing on the right.
+        If obj1 Is Nothing Then Return obj2 Is Nothing
 
         Return obj1.Equals(obj2)
     End Operator
     Public Shared Overloads Operator <>(obj1 As CesProfile, obj2 As CesProfile) As Boolean
 
-        If obj1 Is Nothing Then Return False
+        If obj1 Is Nothing Then Return obj2 IsNot Nothing
 
         Return Not obj1.Equals(obj2)
     End Operator
