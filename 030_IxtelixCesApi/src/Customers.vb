@@ -54,7 +54,8 @@ Public Class Customers
 				End Using
 			Catch ex As Exception
 				' Deserialize runs before any Add, so after a read error the collection stays
-				' empty.
+				' empty. The path is dropped so the parameterless save cannot overwrite the file.
+				_filePath = Nothing
 				MessageBox.Show($"Fehler beim Laden der Kunden: {ex.Message}")
 			End Try
 		End If
