@@ -22,16 +22,19 @@ Public NotInheritable Class TestFunctions
         End If
 
         Dim sql As String
-        sql = "CREATE TABLE Test"
+        sql = "CREATE TABLE Test (TestID INTEGER, TestName VARCHAR(50))"
 
         cmd = New OdbcCommand(sql, conn)
 
-        ' Only OdbcException is caught here; any other exception from the statement reaches
-        ' the caller.
+        ' Any exception from the statement reaches the caller; the command and connection
+        ' are disposed either way.
         Try
             cmd.ExecuteNonQuery()
         Catch ex As OdbcException
-
+            Throw
+        Finally
+            cmd.Dispose()
+            conn.Dispose()
         End Try
     End Sub
 
@@ -43,14 +46,17 @@ Public NotInheritable Class TestFunctions
         End If
 
         Dim sql As String
-        sql = "INSERT INTO Test (TestID, TestName) VALUES (1, IXTELIX)"
+        sql = "INSERT INTO Test (TestID, TestName) VALUES (1, 'IXTELIX')"
 
         cmd = New OdbcCommand(sql, conn)
 
         Try
             cmd.ExecuteNonQuery()
         Catch ex As OdbcException
-
+            Throw
+        Finally
+            cmd.Dispose()
+            conn.Dispose()
         End Try
     End Sub
 
@@ -69,7 +75,10 @@ Public NotInheritable Class TestFunctions
         Try
             cmd.ExecuteNonQuery()
         Catch ex As OdbcException
-
+            Throw
+        Finally
+            cmd.Dispose()
+            conn.Dispose()
         End Try
     End Sub
 
@@ -88,7 +97,10 @@ Public NotInheritable Class TestFunctions
         Try
             cmd.ExecuteNonQuery()
         Catch ex As OdbcException
-
+            Throw
+        Finally
+            cmd.Dispose()
+            conn.Dispose()
         End Try
     End Sub
 
