@@ -150,8 +150,6 @@ Public NotInheritable Class GetLabelsMessages
 
             'Find Label in the translation file
             io_str = ""
-            ' GetString sizes its read buffer from the string length and always reads 1024 bytes,
-            ' so the string must be at least 1024 characters.
             gf_str_pad(io_str)
             ' The return code is ignored. A missing file or short record leaves io_str as blanks,
             ' so the next check throws, and that exception reaches the caller in every mode.

@@ -37,9 +37,9 @@ Public NotInheritable Class GetPutStrings
             End Try
 
             If ioString Is Nothing Then Throw New ArgumentNullException(NameOf(ioString))
-            ' The buffer takes its size from ioString. It must hold at least 1024 bytes or
-            ' Read throws. Bytes past 1024 stay zero and decode as NUL characters.
-            ReDim byBuf(ioString.Length - 1)
+            ' The buffer holds exactly one record of 1024 bytes, whatever the length of
+            ' ioString.
+            ReDim byBuf(1023)
 
             Try
                 If fs.Read(byBuf, 0, 1024) < 1024 Then
@@ -124,12 +124,11 @@ Public NotInheritable Class GetPutStrings
                 Return -1
             ElseIf sLength = 0 Then
                 'seek-error auf dem LaufAb-File des Datensatzes
-                Return 0
+                Return -1
             Else
-                ' 3072 bytes give 2, the index of the last record. An empty file gives 0, the
-                ' same as a one-record file. A trailing partial record is rounded by CInt:
-                ' 1600 bytes gives 0.5625, which rounds to 1.
-                Return CInt((sLength / 1024) - 1)
+                ' 3072 bytes give 2, the index of the last record. An empty file gives -1. A
+                ' trailing partial record is not counted: 1600 bytes gives 0.
+                Return (sLength \ 1024) - 1
             End If
 
         End Using

@@ -26,6 +26,15 @@ Public Class TextTranslationTests
         Assert.Throws(Of InvalidOperationException)(Function() GetLabelsMessages.GetLabel(3, 1, "default"))
     End Sub
 
+    <Fact>
+    Public Sub LastPosCountsOnlyFullRecords()
+        Dim file As String = IO.Path.Combine(TranslationData.DataDir, "lastpos.dat")
+        IO.File.WriteAllBytes(file, New Byte(1599) {})
+        Assert.Equal(0, GetPutStrings.GetLastPos(file))
+        IO.File.WriteAllBytes(file, New Byte() {})
+        Assert.Equal(-1, GetPutStrings.GetLastPos(file))
+    End Sub
+
     ''' <summary>
     ''' Runs action on the Message dialog once GetMsg shows it.
     ''' </summary>
