@@ -62,7 +62,7 @@ Public Class Customers
 	End Sub
 
 	''' <summary>
-	''' Throws ArgumentNullException if no path was ever loaded or saved.
+	''' Throws ArgumentNullException if no path was ever loaded or saved, or the load failed.
 	''' </summary>
 	Friend Sub SaveCustomersToXml()
 		SaveCustomersToXml(_filePath)
