@@ -38,7 +38,8 @@ Public Module Resolver
             ' Only the simple names are compared, so a request for any version or culture matches
             ' the reference.
             If GetAssemblyFileName(_assembly.FullName) = GetAssemblyFileName(args.Name) Then
-                If File.Exists(Path.Combine(currentPath, GetAssemblyFileName(args.Name))) Then resolvedAssembly = [Assembly].LoadFrom(Path.Combine(currentPath, GetAssemblyFileName(args.Name)))
+                Dim assemblyPath = Path.Combine(currentPath, GetAssemblyFileName(args.Name))
+                If File.Exists(assemblyPath) Then resolvedAssembly = [Assembly].LoadFrom(assemblyPath)
                 Exit For
             End If
         Next

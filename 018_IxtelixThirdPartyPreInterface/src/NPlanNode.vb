@@ -46,7 +46,7 @@ Public Class NPlanNode
             End If
             Dim oldParent As INode = _Parent
             _Parent = value
-            If oldParent IsNot Nothing AndAlso oldParent.DirectChildren.Contains(Me) Then
+            If oldParent IsNot Nothing Then
                 oldParent.DirectChildren.Remove(Me)
             End If
             If value IsNot Nothing AndAlso Not value.DirectChildren.Contains(Me) Then
