@@ -549,13 +549,13 @@ Public Module GlobalValidations
                     Try
                         Dim manager = SingletonPattern.GetInstance(strConn, args)
                         If Not manager.TryOpenConnection() Then
-                            Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)
+                            Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {If(String.IsNullOrEmpty(args.Pw), "", "****")}{vbCrLf}", args.Silent)
                             Return False
                         Else
                             SingletonPattern.GetInstance.Rollback()
                         End If
                     Catch ex As Exception
-                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)
+                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {If(String.IsNullOrEmpty(args.Pw), "", "****")}{vbCrLf}", args.Silent)
                         Return False
                     End Try
 
@@ -578,9 +578,9 @@ Public Module GlobalValidations
             If Not manager.TryOpenConnection() Then
                 Select Case args.Conn
                     Case ConnType.ODBC
-                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-odbc : {args.Odbc}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)
+                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-odbc : {args.Odbc}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {If(String.IsNullOrEmpty(args.Pw), "", "****")}{vbCrLf}", args.Silent)
                     Case ConnType.Manual
-                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {args.Pw}{vbCrLf}", args.Silent)
+                        Utils.ShowError($"{GlobalStrings.NotConnectedTheDatabaseCheckTheFollowingSettings}{vbCrLf}{vbCrLf}-server : {args.Server}{vbCrLf}-dbname : {args.DbName}{vbCrLf}-login : {args.Login}{vbCrLf}-pw : {If(String.IsNullOrEmpty(args.Pw), "", "****")}{vbCrLf}", args.Silent)
                 End Select
                 Return False
             End If

@@ -57,13 +57,13 @@ Friend Class ShowArgs
   End Sub
 
   ''' <summary>
-  ''' Writes every argument to the console and logs them all as one entry.
+  ''' Writes every argument to the console and logs them all as one entry, the -pw value as ****.
   ''' </summary>
   Public Shared Sub ShowArguments(clArgs As List(Of String))
     Dim content As String = String.Empty
 
     For Each arg As String In clArgs
-      Dim result As String = $"GetCommandLineArgs: {arg}"
+      Dim result As String = $"GetCommandLineArgs: {If(arg.IndexOf("pw:", StringComparison.OrdinalIgnoreCase) = 1, arg.Substring(0, 4) & "****", arg)}"
       content &= $"{result}{vbCrLf}"
       Console.WriteLine(result)
     Next

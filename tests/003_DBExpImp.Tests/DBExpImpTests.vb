@@ -103,6 +103,13 @@ Public Class DBExpImpTests
         Assert.Contains(GlobalStrings.TheFollowingParametersAreMissing & vbCrLf & "-pw", out)
         Assert.Equal(1, RunTool(out, "-i", "-i", "-silent:yes"))
         Assert.Contains(GlobalStrings.IncorrectArgument & vbCrLf & "-i", out)
+        ' A connection that fails shows the settings to check, the password masked.
+        Dim zip As String = Path.Combine(NewDir(), "db1.zip")
+        File.WriteAllText(zip, "")
+        Assert.Equal(1, RunTool(out, "-i", "-flavour:1", "-dbtype:1", "-conn:2", "-server:127.0.0.1", "-dbname:x", "-login:x", "-pw:s3cret",
+                                "-impexname:" & zip, "-mndname:3", "-loadtype:o", "-silent:yes"))
+        Assert.Contains("-login : x" & vbCrLf & "-pw : ****", out)
+        Assert.DoesNotContain("s3cret", out)
     End Sub
 
     <Fact>
