@@ -30,7 +30,8 @@ Public Class DataDumpFile
 
     ''' <summary>
     ''' Table infos are loaded before the header scan, because the scan adds every table it
-    ''' finds to TableInfos.
+    ''' finds to TableInfos. DumpFile stays Nothing here, and the file's folder serves as the
+    ''' root of BinaryData and the other folders.
     ''' </summary>
     Public Sub New(filePath As String, filePathTableInfos As String)
         If String.IsNullOrWhiteSpace(filePath) Then Throw New ArgumentNullException(NameOf(filePath))
@@ -206,10 +207,10 @@ Public Class DataDumpFile
     Friend Function ReadBinData(impTable As ImportData, pkValue As String, colName As String) As Byte()
         Dim fileName As String = String.Format("{0}.{1}", pkValue, colName)
         Dim relativeArchiveFileName As String = Path.Combine("BinaryData", impTable.TableName, fileName).Replace("\"c, "/"c)
-        Dim fullFileName As String = Path.Combine(DumpFile.RootDir, "BinaryData", impTable.TableName, fileName)
+        Dim fullFileName As String = Path.Combine(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)), "BinaryData", impTable.TableName, fileName)
 
         Dim fsRead As Stream = Nothing
-        If Me.DumpFile.IsArchive Then
+        If Me.DumpFile?.IsArchive Then
             Dim fsArc As Stream = DumpFile.Archive.OpenFileStreamFromArchive(relativeArchiveFileName)
             If Not fsArc Is Nothing Then
                 ' The archive entry is copied into memory so that BinaryReader can take its
@@ -219,7 +220,7 @@ Public Class DataDumpFile
                 If Not fsRead Is Nothing Then fsRead.Seek(0, SeekOrigin.Begin)
             End If
 
-        ElseIf IsInsideFolder(fullFileName, Path.Combine(DumpFile.RootDir, "BinaryData")) AndAlso File.Exists(fullFileName) Then
+        ElseIf IsInsideFolder(fullFileName, Path.Combine(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)), "BinaryData")) AndAlso File.Exists(fullFileName) Then
             ' Folder reads happen only when the path resolves inside BinaryData. A key such as
             ' ..\..\x therefore finds no file.
             fsRead = New FileStream(fullFileName, FileMode.Open, FileAccess.Read)
@@ -271,10 +272,10 @@ Public Class DataDumpFile
                         ' on DumpFile.
                         _Header = New DumpHeader(lineData)
                         If Not _Header Is Nothing Then
-                            If DumpFile.IsArchive Then
+                            If DumpFile?.IsArchive Then
                                 _Header.CheckHasDirs(DumpFile.Archive)
                             Else
-                                _Header.CheckHasDirs(DumpFile.RootDir)
+                                _Header.CheckHasDirs(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)))
                             End If
                         End If
 
@@ -305,9 +306,9 @@ Public Class DataDumpFile
             End If
         End While
         'Assign last EndValue after end trade
-        If Not mytable Is Nothing Then mytable.ValueEndLine = rowNbr
-        ' The last table's range has just been stretched to the file's final line, so trailing
-        ' lines belong to it.
+        If Not mytable Is Nothing AndAlso mytable.ValueStartLine > 0 Then mytable.ValueEndLine = rowNbr
+        ' A last table with value lines has just had its range stretched to the file's final line, so
+        ' trailing lines belong to it; an empty one keeps no range.
         Return New ReadOnlyCollection(Of ImportData)(occurrences)
     End Function
 
@@ -351,9 +352,9 @@ Public Class DataDumpFile
     End Function
 
     Friend Function OpenForRead() As StreamReader
-        ' Only a seekable stream past the start is rewound. Any other stream is disposed and
-        ' replaced by DumpFile.OpenDataDump.
-        If dataDmpFile.CanSeek AndAlso dataDmpFile.Position > 0 Then
+        ' A seekable stream is rewound. Any other stream is disposed and replaced by
+        ' DumpFile.OpenDataDump.
+        If dataDmpFile.CanSeek Then
             dataDmpFile.Seek(0, SeekOrigin.Begin)
         Else
             dataDmpFile.Dispose()

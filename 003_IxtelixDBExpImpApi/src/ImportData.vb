@@ -128,7 +128,7 @@ Friend Class ImportData
         _DataDumpFile = dataDumpFile
         _TableInfo = tableInfo
         _TableName = TableInfo.TableName
-        _DbAppType = DataDumpFile.DumpFile.DbAppType
+        _DbAppType = If(DataDumpFile.DumpFile?.DbAppType, DBAppType.InfoMasterApp)
     End Sub
 
     Public Sub Add(impData As ImportData, colName As String, index As Integer)
@@ -200,7 +200,7 @@ Friend Class ImportData
             Dim dFile As DumpFile = Me.DataDumpFile.DumpFile
             Dim dataBinDir As String = Nothing
             Dim ret As List(Of String) = Nothing
-            If dFile.IsArchive Then
+            If dFile?.IsArchive Then
                 dataBinDir = IO.Path.Combine("BinaryData", TableName)
 
                 ' Compares only the directory part and ignores case. Files in subfolders below the
@@ -212,7 +212,7 @@ Friend Class ImportData
                 End If
                 ret.RemoveAll(Function(itm) String.IsNullOrEmpty(itm))
             Else
-                dataBinDir = IO.Path.Combine(dFile.RootDir, "BinaryData", TableName)
+                dataBinDir = IO.Path.Combine(If(dFile?.RootDir, IO.Path.GetDirectoryName(DataDumpFile.FilePath)), "BinaryData", TableName)
                 If IO.Directory.Exists(dataBinDir) Then
                     ' Only the files directly in the table folder are listed.
                     ret = IO.Directory.GetFiles(dataBinDir).Select(Function(itm) IO.Path.GetFileName(itm)).ToList()

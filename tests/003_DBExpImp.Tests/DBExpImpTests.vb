@@ -191,6 +191,29 @@ Public Class DBExpImpTests
     End Sub
 
     <Fact>
+    Public Sub DataDumpFile_OpenedByPath_ReadsItsTablesUpToAnEmptyLastOne()
+        Dim dir As String = NewDir()
+        Dim args As Export = NewExportArgs()
+        Dim header As DumpHeader = args.CreateDumpHeader()
+        header.DBAppVersion = "10.11"
+        Dim dmp As String = Path.Combine(dir, "data_dmp.txt")
+        File.WriteAllLines(dmp, {"# Uncompilierte Datei", New ReadDatabaseName().ConvertDatabaseNameToMigrationFormat(header, args),
+                                 "T|tblA|", "F|TheKey|Name|Photo|", "X|1,36|1,50|6,-1|", "V|k1|a|123|", "T|tblB|", "F|TheKey|", "X|1,36|"})
+        UtilsFile.CreateDirectory(Path.Combine(dir, "BinaryData", "tblA"))
+        UtilsFile.CreateFile(Path.Combine(dir, "BinaryData", "tblA", "k1.Photo"), {1, 2})
+        Using dump As New DataDumpFile(dmp, Nothing)
+            Assert.Equal(3, dump.Header.CompanyNr)
+            Assert.Equal({"tblA", "tblB"}, dump.Tables.Select(Function(t) t.TableName).ToArray())
+            Assert.Equal(1, dump.Tables(0).RowCount)
+            Assert.Equal(0, dump.Tables(1).RowCount)
+            Assert.Empty(dump.ReadDataFromDump(dump.Tables(1)).Rows)
+            Dim row As DataRow = dump.ReadDataFromDump(dump.Tables(0)).Rows.Cast(Of DataRow).Single()
+            Assert.Equal("a", row("Name"))
+            Assert.Equal(New Byte() {1, 2}, row("Photo"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CryptedDump_LinesEncodedAndRecognised()
         Dim dir As String = NewDir()
         Dim line As String = New EncryptData().Encrypt("# Uncompilierte Datei", True)
