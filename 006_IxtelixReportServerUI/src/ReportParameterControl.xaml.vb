@@ -234,6 +234,11 @@ Friend Class ReportParameterControl
                 r += 1
             Next
             If Not Report.IsExternalCall Then
+                ' Shown again after an external-call report collapsed them in this control.
+                grpOutputFormat.Visibility = Visibility.Visible
+                txbPrinter.Visibility = Visibility.Visible
+                txbCurrentPrinter.Visibility = Visibility.Visible
+                cmdPrint.Visibility = Visibility.Visible
                 If Report.ExportAllowed Then
                     optCustom.IsEnabled = True
                     optCustom.Visibility = Visibility.Visible
