@@ -54,11 +54,10 @@ Module RptHelpers
         End Try
 
         Dim retWinList As New List(Of WindowInfo)
-        Try
-            For Each asm In allAsm
-                ' If GetTypes throws ReflectionTypeLoadException, the catch below is outside
-                ' this loop. The scan stops there and only the windows found so far are
-                ' returned.
+        For Each asm In allAsm
+            Try
+                ' If GetTypes throws ReflectionTypeLoadException, the catch below traces it
+                ' and the scan goes on with the next assembly.
                 Dim types = asm.GetTypes().Where(Function(type) CheckBaseType(type))
                 For Each type In types
                     Try
@@ -71,20 +70,20 @@ Module RptHelpers
                         Trace.WriteLine("Error in GetWindowsList: " & ex.Message)
                     End Try
                 Next
-            Next
-        Catch ex As ReflectionTypeLoadException
-            Trace.WriteLine("Error in GetWindowsList: " & ex.Message)
-            ' Each loader exception names a type or dependency that could not be resolved, so
-            ' each one is traced.
-            If ex.LoaderExceptions IsNot Nothing Then
-                Trace.WriteLine("LoaderExceptions:")
-                For Each loaderException In ex.LoaderExceptions
-                    Trace.WriteLine("  - " & loaderException.Message)
-                Next
-            End If
-        Catch ex As Exception
-            Trace.WriteLine("Error in GetWindowsList: " & ex.Message & vbNewLine & ex.GetType.Name)
-        End Try
+            Catch ex As ReflectionTypeLoadException
+                Trace.WriteLine("Error in GetWindowsList: " & ex.Message)
+                ' Each loader exception names a type or dependency that could not be resolved, so
+                ' each one is traced.
+                If ex.LoaderExceptions IsNot Nothing Then
+                    Trace.WriteLine("LoaderExceptions:")
+                    For Each loaderException In ex.LoaderExceptions
+                        Trace.WriteLine("  - " & loaderException.Message)
+                    Next
+                End If
+            Catch ex As Exception
+                Trace.WriteLine("Error in GetWindowsList: " & ex.Message & vbNewLine & ex.GetType.Name)
+            End Try
+        Next
 
         Return SortWindows(retWinList)
 
