@@ -24,8 +24,11 @@ Public Module CrRepHelpers
         If rep Is Nothing Then Exit Sub
 
         ' SetRepParValues runs only when a name is given. A False result has already shown its own
-        ' message, so this just stops.
-        If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then Exit Sub
+        ' message, so this just closes the report and stops.
+        If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then
+            CrReportHelper.Close()
+            Exit Sub
+        End If
 
         Dim wnd As New ReportDisplayWindow With {
             .DataContext = rep
@@ -45,6 +48,9 @@ Public Module CrRepHelpers
             rep.ExportToDisk(ExportFormatType.PortableDocFormat, fileName)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error exporting the document", MessageBoxButton.OK, MessageBoxImage.Error)
+        Finally
+            ' Closes and disposes the document that AutoSetParams opened through CrReportHelper.
+            CrReportHelper.Close()
         End Try
     End Sub
 
@@ -62,6 +68,8 @@ Public Module CrRepHelpers
             crDoc.ExportTo(report, ExportTo.PDF, RptSrvUIStrings.MsgTxtSaveAsPdf, ".pdf", "PDF Datei (*.pdf)|*.pdf", filename)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error exporting the document", MessageBoxButton.OK, MessageBoxImage.Error)
+        Finally
+            CrReportHelper.Close()
         End Try
     End Sub
 
@@ -77,6 +85,8 @@ Public Module CrRepHelpers
             Return rep.ExportToStream(ExportFormatType.PortableDocFormat)
         Catch ex As Exception
             Return Nothing
+        Finally
+            CrReportHelper.Close()
         End Try
     End Function
 
@@ -88,7 +98,10 @@ Public Module CrRepHelpers
 
         ' Set params value, it means (if any)
 
-        If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then Exit Sub
+        If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then
+            CrReportHelper.Close()
+            Exit Sub
+        End If
 
         ' Read before CopyFrom so the report's own margins can be applied again after the
         ' printer's page settings are copied in.
@@ -111,6 +124,8 @@ Public Module CrRepHelpers
             rep.PrintToPrinter(printSettings.Copies, printSettings.Collate, startPageN, endPageN)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error Print Report", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+        Finally
+            CrReportHelper.Close()
         End Try
     End Sub
 
@@ -118,12 +133,16 @@ Public Module CrRepHelpers
         If report Is Nothing Then Throw New ArgumentNullException("report")
 
         Dim rep As ReportDocument = AutoSetParams(report)
-        If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then
-            ' -1 means the named parameter was not found, not an empty report.
-            Return -1
-        End If
-        Dim reportContext As New ReportPageRequestContext
-        Return rep.FormatEngine.GetLastPageNumber(reportContext)
+        Try
+            If Not String.IsNullOrWhiteSpace(crParamName) AndAlso Not SetRepParValues(rep, crParamName, crParamValue) Then
+                ' -1 means the named parameter was not found, not an empty report.
+                Return -1
+            End If
+            Dim reportContext As New ReportPageRequestContext
+            Return rep.FormatEngine.GetLastPageNumber(reportContext)
+        Finally
+            CrReportHelper.Close()
+        End Try
     End Function
 
     Private Function AutoSetParams(report As Report) As ReportDocument
