@@ -80,9 +80,10 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
     Private Sub Win_ContentRendered(ByVal sender As Object, ByVal e As EventArgs)
         Dim win As Window = TryCast(sender, Window)
         If Not win Is Nothing Then
-            ' The check is skipped only when both width and height are NaN (auto-sized).
+            ' The check is skipped only when both width and height are NaN (auto-sized). A side
+            ' that is auto-sized alone is checked with its rendered size.
             If Not (Double.IsNaN(win.Width) AndAlso Double.IsNaN(win.Height)) Then
-                win.IsWindowOnAnyScreen(CShort(win.Width), CShort(win.Height), True)
+                win.IsWindowOnAnyScreen(CShort(If(Double.IsNaN(win.Width), win.ActualWidth, win.Width)), CShort(If(Double.IsNaN(win.Height), win.ActualHeight, win.Height)), True)
             End If
             ' The handler is removed so the check runs once per opening.
             RemoveHandler win.ContentRendered, AddressOf Win_ContentRendered
@@ -309,6 +310,8 @@ Public NotInheritable Class WinStateSaver : Implements IDisposable
     Public Sub Save()
         '/*We don´t check here if there are some unassigned col Index values (so -1)
         '/*the settings are only saved after the set has been configured*/
+        ' Settings not loaded yet, or cleared by Delete, are loaded before the file is truncated.
+        If _windowsSettings Is Nothing Then Load()
         Using xmlWriter As XmlWriter = XmlWriter.Create(filePath, GetXmlWriterSettings())
             ' The version is stamped before serializing, so every written file carries CurVersion.
             _windowsSettings.Version = CurVersion
