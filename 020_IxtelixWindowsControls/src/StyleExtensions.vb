@@ -37,15 +37,17 @@ Friend Module StyleExtensions
             style.Triggers.Add(trigger)
         Next
         If localStyle.Setters.Count > 0 Then
-            For Each existingSetter As Setter In localStyle.Setters
+            For Each existingSetter As SetterBase In localStyle.Setters
                 ' An existing IsTabStop setter is replaced by the new value, and all other
-                ' setters are carried over unchanged.
-                If existingSetter.Property.Name.Equals("IsTabStop") Then
+                ' setters, event setters too, are carried over unchanged. Without one, the new
+                ' value is added after them.
+                If TypeOf existingSetter Is Setter AndAlso DirectCast(existingSetter, Setter).Property.Name.Equals("IsTabStop") Then
                     style.Setters.Add(tabStopSetter)
                 Else
                     style.Setters.Add(existingSetter)
                 End If
             Next
+            If Not style.Setters.Contains(tabStopSetter) Then style.Setters.Add(tabStopSetter)
         Else
             style.Setters.Add(tabStopSetter)
         End If
