@@ -755,9 +755,10 @@ Public Class DashBoardControl
             Dim eventList = TryCast(ungroupedTimeline.Events, ObjectModel.Collection(Of ISchedulableEvent))
             eventList.Clear()
             If ItemsSource IsNot Nothing Then
-                ' Every item goes to the ungrouped line, whatever group it might belong to.
-                ' Cast throws if an item is not an ISchedulableEvent.
-                Dim events As ICollection(Of ISchedulableEvent) = CType(ItemsSource, IEnumerable).Cast(Of ISchedulableEvent).ToList
+                ' The items that no group line holds go to the ungrouped line; a group's
+                ' events are shown on its own line. Cast throws if an item is not an
+                ' ISchedulableEvent.
+                Dim events As ICollection(Of ISchedulableEvent) = CType(ItemsSource, IEnumerable).Cast(Of ISchedulableEvent).Where(Function(ev) Not timelines.Any(Function(t) t.Group IsNot Nothing AndAlso t.Events.Contains(ev))).ToList
                 If events.Count <> 0 AndAlso ShowUngroupedEvents Then
                     For Each anEvent As ISchedulableEvent In events
                         eventList.Add(anEvent)
