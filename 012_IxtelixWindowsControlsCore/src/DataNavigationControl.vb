@@ -439,8 +439,8 @@ Public Class DataNavigationControl
 	Private Sub DataNavigationControl_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
 		' Because of CompareObj, a new data context of the same or a related type leaves
-		' CollectionView as it is.
-		If CompareObj(e.OldValue, e.NewValue) Then Return
+		' CollectionView as it is, unless it is another collection to navigate.
+		If CompareObj(e.OldValue, e.NewValue) AndAlso Not TypeOf e.NewValue Is IEnumerable Then Return
 
 		' An ICollectionView is used as it stands. Any other IEnumerable gets its shared
 		' default view, so other controls bound to the same collection follow the same current
