@@ -71,6 +71,7 @@ Public Class SecurityTests
             Assert.Equal("ALICE", cached.LoggedName)
 
             Assert.Equal(3, sec.Login("alice", "wrong", _dsn))
+            Assert.Equal(3, sec.Login("alice", "PW1", _dsn))
             Assert.Equal(2, sec.Login("bob", "pw1", _dsn))
             Assert.False(sec.IsLogged)
             ' The profile "nodsn" names no ODBC data source.
