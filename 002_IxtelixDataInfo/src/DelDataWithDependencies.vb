@@ -218,15 +218,17 @@ Public Module DelDataWithDependencies
             Try
                 If Not state.HasFlag(ConnectionState.Open) Then dbInfo.Connection.Open()
                 Using dbDataReader As DbDataReader = dbCommand.ExecuteReader
-                    ' One where-expression is produced per parent row and child table.
-                    ' Example: 3 matching parent rows and 2 child tables give 6 entries, each
+                    ' One where-expression is produced per parent row and foreign key.
+                    ' Example: 3 matching parent rows and 2 foreign keys give 6 entries, each
                     ' resolved recursively.
                     While dbDataReader.Read
-                        For Each fkTbl In fkTbls
-                            ' All relations from this child table are combined into one
-                            ' expression joined with AND, so a composite foreign key becomes a
-                            ' single condition over all its columns.
-                            Dim relListFkTbl = (From itm In relList Where String.Equals(itm.FKTableName, fkTbl, StringComparison.CurrentCultureIgnoreCase)).ToList
+                        For Each fk In (From itm In relList Select itm.FKTableName, itm.Name Distinct).ToList
+                            Dim fkTbl = fk.FKTableName
+                            ' The columns of one foreign key are combined into one expression
+                            ' joined with AND, so a composite foreign key becomes a single
+                            ' condition over all its columns; a second key from the same child
+                            ' table gets its own expression.
+                            Dim relListFkTbl = (From itm In relList Where String.Equals(itm.FKTableName, fkTbl, StringComparison.CurrentCultureIgnoreCase) AndAlso itm.Name = fk.Name).ToList
                             Dim dic As New Dictionary(Of ShemaColumn, Object)
                             For Each fkListFkTbl In relListFkTbl
                                 ' pkCols fixes the column order of the SELECT built by
@@ -238,7 +240,7 @@ Public Module DelDataWithDependencies
                                 If index < 0 Then Throw New InvalidOperationException("PK Column index nicht gefunden.")
                                 Dim val = dbDataReader.GetValue(index)
                                 ' Dictionary.Add throws if the same child column appears twice
-                                ' for one child table.
+                                ' in one foreign key.
                                 dic.Add(dbInfo.GetColumn(fkTbl, fkListFkTbl.FKColumnName), val)
                             Next
                             Dim delStmnt As String = CreateDelWhereExpression(dbInfo, dic)

@@ -14,12 +14,18 @@ Public Class DataInfoTests
     Private Shared Function OpenInfo() As DatabaseInfo
         Using conn As New OdbcConnection(ConnStr)
             conn.Open()
-            For Each stmt In {"DROP TABLE IF EXISTS [t002_items], [t002_orders], [t002_customers]",
+            For Each stmt In {"DROP TABLE IF EXISTS [t002_items], [t002_orders], [t002_customers], [t002_notes], [t002_users]",
                              "CREATE TABLE [t002_customers] ([Id] INT NOT NULL PRIMARY KEY, [Name] VARCHAR(30) NOT NULL, [Since] DATE NULL)",
                              "CREATE TABLE [t002_orders] ([Id] INT NOT NULL AUTO_INCREMENT PRIMARY KEY, [CustomerId] INT NOT NULL, [Total] DECIMAL(10,2) NULL, [Ordered] DATETIME NULL, " &
                              "CONSTRAINT [FK_t002_orders_customers] FOREIGN KEY ([CustomerId]) REFERENCES [t002_customers] ([Id]))",
                              "CREATE TABLE [t002_items] ([OrderId] INT NOT NULL, [Pos] INT NOT NULL, [Weight] DOUBLE NULL, PRIMARY KEY ([OrderId], [Pos]), " &
-                             "CONSTRAINT [FK_t002_items_orders] FOREIGN KEY ([OrderId]) REFERENCES [t002_orders] ([Id]))"}
+                             "CONSTRAINT [FK_t002_items_orders] FOREIGN KEY ([OrderId]) REFERENCES [t002_orders] ([Id]))",
+                             "CREATE TABLE [t002_users] ([Id] INT NOT NULL PRIMARY KEY)",
+                             "CREATE TABLE [t002_notes] ([Id] INT NOT NULL PRIMARY KEY, [CreatedBy] INT NOT NULL, [ChangedBy] INT NOT NULL, " &
+                             "CONSTRAINT [FK_t002_notes_created] FOREIGN KEY ([CreatedBy]) REFERENCES [t002_users] ([Id]), " &
+                             "CONSTRAINT [FK_t002_notes_changed] FOREIGN KEY ([ChangedBy]) REFERENCES [t002_users] ([Id]))",
+                             "INSERT INTO [t002_users] VALUES (1), (2)",
+                             "INSERT INTO [t002_notes] VALUES (1, 1, 2)"}
                 Using cmd As New OdbcCommand(stmt, conn)
                     cmd.ExecuteNonQuery()
                 End Using
@@ -62,6 +68,17 @@ Public Class DataInfoTests
 
             ' A table that no other table references stands alone.
             Assert.Equal({"t002_items"}, DependencySorting.FindDependentTables(info, "t002_items").Select(Function(t) t.Name).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachForeignKeyOfAChildTableSelectsTheRowsToDelete()
+        Using info = OpenInfo()
+            ' The note references user 1 through CreatedBy only, and user 2 through ChangedBy only.
+            Assert.Equal({"DELETE [t002_notes] WHERE ([CreatedBy] = 1)", "DELETE [t002_users] WHERE [Id] = 1"},
+                         DelDataWithDependencies.GetDelSqlStmnts(info, "t002_users", "[Id] = 1"))
+            Assert.Equal({"DELETE [t002_notes] WHERE ([ChangedBy] = 2)", "DELETE [t002_users] WHERE [Id] = 2"},
+                         DelDataWithDependencies.GetDelSqlStmnts(info, "t002_users", "[Id] = 2"))
         End Using
     End Sub
 
