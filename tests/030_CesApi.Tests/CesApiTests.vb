@@ -95,6 +95,7 @@ Public Class CesApiTests
         Assert.True(New SqlClient.SqlConnectionStringBuilder(anbu.ConnectionString).IntegratedSecurity)
 
         Assert.Throws(Of InvalidOperationException)(Sub() info.ProfileName = "missing")
+        Assert.Null(info.CesProfile)
     End Sub
 
     <Fact>
