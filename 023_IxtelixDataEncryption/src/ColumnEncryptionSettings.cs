@@ -8,6 +8,7 @@ namespace Ixtelix.Data.Encryption
     /// absent leave their field at its default: not encrypted, null key and format, type and size
     /// zero.
     /// </summary>
+    [Serializable]
     public struct ColumnEncryptionSettings
     {
         private bool _isEncrypted;

@@ -82,6 +82,7 @@ Public Class Secrets
     Inherits SecretDataSetList(Of Secret)
 End Class
 
+<Serializable>
 Public Class Secret
     Inherits DataRowObjectEncryption
 
@@ -203,6 +204,13 @@ Public Class EncryptionTests
         Assert.Equal(4711, reloaded(0).Pin)
         Assert.Equal("geheim", reloaded(0).Note)
         Assert.Equal("Tresor", reloaded(0).Label)
+        ' An entity serializes with its settings cache filled by a field access.
+        Using stream As New MemoryStream()
+            Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+            formatter.Serialize(stream, New Secret With {.Note = "geheim"})
+            stream.Position = 0
+            Assert.Equal("geheim", DirectCast(formatter.Deserialize(stream), Secret).Note)
+        End Using
 
         ' Written with the invariant culture, the date reads back the same in a day-first culture.
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture
