@@ -202,7 +202,7 @@ Public Class Security
             Return 2
         End If
 
-        If user.Password.Equals(password, StringComparison.Ordinal) Then
+        If String.Equals(user.Password, password, StringComparison.Ordinal) Then
             SaveLoginInRegistry()
             user.LastLogOn = DateTime.Now
             Users.Save()

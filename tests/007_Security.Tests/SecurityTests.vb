@@ -57,6 +57,8 @@ Public Class SecurityTests
 
     <Fact>
     Public Sub LoginChecksUserAndPasswordAndCachesTheLogin()
+        ' dave has no password.
+        Exec("INSERT INTO [Users] ([UserName], [Name], [LogOnType], [LogOnCount]) VALUES ('dave', 'Dave', 0, 0)")
         Using sec As New Ixtelix.Security.Security(Products.ObolusAdmin)
             Assert.Equal(0, sec.Login("ALICE", "pw1", _dsn))
             Assert.True(sec.IsLogged)
@@ -72,6 +74,7 @@ Public Class SecurityTests
 
             Assert.Equal(3, sec.Login("alice", "wrong", _dsn))
             Assert.Equal(3, sec.Login("alice", "PW1", _dsn))
+            Assert.Equal(3, sec.Login("dave", "pw1", _dsn))
             Assert.Equal(2, sec.Login("bob", "pw1", _dsn))
             Assert.False(sec.IsLogged)
             ' The profile "nodsn" names no ODBC data source.
