@@ -30,8 +30,7 @@ Public Class DataDumpFile
 
     ''' <summary>
     ''' Table infos are loaded before the header scan, because the scan adds every table it
-    ''' finds to TableInfos. DumpFile stays Nothing here, and the file's folder serves as the
-    ''' root of BinaryData and the other folders.
+    ''' finds to TableInfos. DumpFile stays Nothing here (see RootDir).
     ''' </summary>
     Public Sub New(filePath As String, filePathTableInfos As String)
         If String.IsNullOrWhiteSpace(filePath) Then Throw New ArgumentNullException(NameOf(filePath))
@@ -73,6 +72,16 @@ Public Class DataDumpFile
     Public ReadOnly Property FilePath As String
         Get
             Return _FilePath
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The folder that holds BinaryData and the other folders: the dump's root, or the file's own
+    ''' folder when the file was opened by path.
+    ''' </summary>
+    Friend ReadOnly Property RootDir As String
+        Get
+            Return If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath))
         End Get
     End Property
 
@@ -207,7 +216,7 @@ Public Class DataDumpFile
     Friend Function ReadBinData(impTable As ImportData, pkValue As String, colName As String) As Byte()
         Dim fileName As String = String.Format("{0}.{1}", pkValue, colName)
         Dim relativeArchiveFileName As String = Path.Combine("BinaryData", impTable.TableName, fileName).Replace("\"c, "/"c)
-        Dim fullFileName As String = Path.Combine(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)), "BinaryData", impTable.TableName, fileName)
+        Dim fullFileName As String = Path.Combine(RootDir, "BinaryData", impTable.TableName, fileName)
 
         Dim fsRead As Stream = Nothing
         If Me.DumpFile?.IsArchive Then
@@ -220,7 +229,7 @@ Public Class DataDumpFile
                 If Not fsRead Is Nothing Then fsRead.Seek(0, SeekOrigin.Begin)
             End If
 
-        ElseIf IsInsideFolder(fullFileName, Path.Combine(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)), "BinaryData")) AndAlso File.Exists(fullFileName) Then
+        ElseIf IsInsideFolder(fullFileName, Path.Combine(RootDir, "BinaryData")) AndAlso File.Exists(fullFileName) Then
             ' Folder reads happen only when the path resolves inside BinaryData. A key such as
             ' ..\..\x therefore finds no file.
             fsRead = New FileStream(fullFileName, FileMode.Open, FileAccess.Read)
@@ -275,7 +284,7 @@ Public Class DataDumpFile
                             If DumpFile?.IsArchive Then
                                 _Header.CheckHasDirs(DumpFile.Archive)
                             Else
-                                _Header.CheckHasDirs(If(DumpFile?.RootDir, Path.GetDirectoryName(FilePath)))
+                                _Header.CheckHasDirs(RootDir)
                             End If
                         End If
 

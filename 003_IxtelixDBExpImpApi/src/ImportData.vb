@@ -212,7 +212,7 @@ Friend Class ImportData
                 End If
                 ret.RemoveAll(Function(itm) String.IsNullOrEmpty(itm))
             Else
-                dataBinDir = IO.Path.Combine(If(dFile?.RootDir, IO.Path.GetDirectoryName(DataDumpFile.FilePath)), "BinaryData", TableName)
+                dataBinDir = IO.Path.Combine(DataDumpFile.RootDir, "BinaryData", TableName)
                 If IO.Directory.Exists(dataBinDir) Then
                     ' Only the files directly in the table folder are listed.
                     ret = IO.Directory.GetFiles(dataBinDir).Select(Function(itm) IO.Path.GetFileName(itm)).ToList()
