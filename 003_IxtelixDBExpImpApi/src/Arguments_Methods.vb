@@ -95,7 +95,7 @@ Friend Module ArgumentsExtension
             args.Help = True
         End If
         ' Everything sits in one Try, so a switch that fails to convert (for example a
-        ' non-numeric -buyr) logs the error and skips all switches after it.
+        ' non-numeric -buyr) skips all switches after it; the error is shown and ends the run.
         Try
 
             'hier müssen alle wichtigen argumente stehen, die sofort übernommen werden sollen
@@ -202,6 +202,7 @@ Friend Module ArgumentsExtension
 
         Catch ex As Exception
             Log.Error(ex)
+            ShowError(String.Format("{1}{0}{2}", vbCrLf, GlobalStrings.IncorrectArgument, ex.Message), args.Silent)
         End Try
 
     End Sub

@@ -353,9 +353,9 @@ Public Class NewExportProgressViewModel
                 End If
 
                 For cell As Integer = 0 To listColumnWithFiles.Count - 1
-                    ' Any failure in a cell, such as a DBNull that cannot be cast to Byte(), is
-                    ' swallowed. No file is written for that cell and the remaining cells still
-                    ' run.
+                    ' A DBNull that cannot be cast to Byte() is swallowed. No file is written for
+                    ' that cell and the remaining cells still run; a file that cannot be written
+                    ' fails the export.
                     Try
                         ' Both readers must return one leading column. File columns start at index
                         ' 1, in the order of listColumnWithFiles.
@@ -369,7 +369,7 @@ Public Class NewExportProgressViewModel
                         ' key column names the file.
                         Dim fileNameWithExtension As String = $"{newHash}.{listColumnWithFiles(cell)}"
                         UtilsFile.CreateFile($"{pathExport}\BinaryData\{table.TableName}\{fileNameWithExtension}", bytes)
-                    Catch ex As Exception
+                    Catch ex As InvalidCastException
 
                     End Try
                 Next
@@ -650,7 +650,7 @@ Public Class NewExportProgressViewModel
         Catch ex As Exception
             Utils.Log.[Error](ex)
             IsSuccessfully = False
-            Utils.MessageError(Utils.LogCatchToString(ex), Arguments.Silent)
+            If Utils.HasWpf Then Utils.MessageError(Utils.LogCatchToString(ex), Arguments.Silent)
             Utils.ShowError($"[{GlobalStrings.Export}]{vbCrLf}{ex.Message}", Arguments.Silent)
         Finally
             ' This also runs after the early return above and after the empty-list exception.

@@ -21,6 +21,8 @@ Friend Module Program
             args = New Export()
         End If
         ArgumentsExtension.Instantiate(args, clArgs)
+        ' A switch that failed to parse has shown its error.
+        If ArgumentsExtension.CloseLibrary Then Return 1
 
         If Utils.ExistArgsDupplicates(clArgs) Then
             Utils.ShowError(String.Format("{1}{0}{2}", vbCrLf, GlobalStrings.IncorrectArgument, Utils.ConvertListToString(Utils.GetArgsDuplicates(clArgs), ", ")), args.Silent)

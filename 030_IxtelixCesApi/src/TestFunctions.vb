@@ -105,8 +105,8 @@ Public NotInheritable Class TestFunctions
     End Sub
 
     ''' <summary>
-    ''' Opens and immediately closes the connection. A failure only writes its message to the
-    ''' console; nothing is returned or rethrown.
+    ''' Opens and immediately closes the connection. A failure writes its message to the
+    ''' console and is rethrown to the caller.
     ''' </summary>
     Public Sub ConnectionTest(ByVal connectionString As String)
         ' This local conn hides the field. Using disposes it even when Open throws.
@@ -116,6 +116,7 @@ Public NotInheritable Class TestFunctions
                 conn.Close()
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
+                Throw
             End Try
         End Using
     End Sub

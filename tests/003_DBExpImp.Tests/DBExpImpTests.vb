@@ -103,6 +103,10 @@ Public Class DBExpImpTests
         Assert.Contains(GlobalStrings.TheFollowingParametersAreMissing & vbCrLf & "-pw", out)
         Assert.Equal(1, RunTool(out, "-i", "-i", "-silent:yes"))
         Assert.Contains(GlobalStrings.IncorrectArgument & vbCrLf & "-i", out)
+        ' A value that does not convert ends the run with its error, before any validation.
+        Assert.Equal(1, RunTool(out, "-silent:yes", "-e", "-buyr:x", "-flavour:1"))
+        Assert.Contains(GlobalStrings.IncorrectArgument & vbCrLf, out)
+        Assert.DoesNotContain(GlobalStrings.TheFollowingParametersAreMissing, out)
         ' A connection that fails shows the settings to check, the password masked.
         Dim zip As String = Path.Combine(NewDir(), "db1.zip")
         File.WriteAllText(zip, "")
@@ -291,6 +295,15 @@ Public Class DBExpImpTests
         Assert.True(RunEngine(New Import With {.Odbc = "ixtest_imp", .ImpexName = zip, .Crypted = crypted, .LoadType = LoadType.Overwrite}))
         Assert.Equal(SqlIn("ixtest", rows), SqlIn("ixtest_imp", rows))
         Assert.Equal(2L, Convert.ToInt64(SqlIn("ixtest_imp", "SELECT COUNT(*) FROM tblDbx")))
+    End Sub
+
+    <Fact>
+    Public Sub Export_FailsWhenABinaryFileCannotBeWritten()
+        ' The key names the file, and a key holding a slash names a folder that does not exist.
+        SqlIn("ixtest", "DROP FUNCTION IF EXISTS SERVERPROPERTY", "CREATE FUNCTION SERVERPROPERTY(name VARCHAR(128)) RETURNS VARCHAR(128) RETURN VERSION()",
+              "DROP TABLE IF EXISTS tblDbx", "CREATE TABLE tblDbx (TheKey VARCHAR(10) PRIMARY KEY, companynr INT NOT NULL, Photo VARBINARY(10) NULL)",
+              "INSERT INTO tblDbx VALUES ('a/b', 3, 0x01)")
+        Assert.False(RunEngine(New Export With {.Odbc = "ixtest", .ImpexName = Path.Combine(NewDir(), "db1.zip")}))
     End Sub
 
     <Fact>
