@@ -260,6 +260,8 @@ Public Class DBExpImpTests
         args.Conn = ConnType.ODBC : args.DbType = DataBaseType.MSSqlServer : args.Login = CStr(cs("UID")) : args.Pw = CStr(cs("PWD"))
         args.Flavour = FlavourType.Vastum : args.MndNbr = 3 : args.Silent = True
         args.TblNamesList.Add(New TableInfo("tblDbx"))
+        ' SERVERPROPERTY stands in for SQL Server's built-in, which the dump header asks for the server version.
+        SqlIn(args.Odbc, "DROP FUNCTION IF EXISTS SERVERPROPERTY", "CREATE FUNCTION SERVERPROPERTY(name VARCHAR(128)) RETURNS VARCHAR(128) RETURN VERSION()")
         Assert.True(GlobalValidations.Validate(args, False, False))
         ArgumentsExtension.SkipDialaog = True
         Dim closed As New Threading.ManualResetEventSlim()
@@ -285,9 +287,7 @@ Public Class DBExpImpTests
                                "Changed DATETIME NULL, Amount DECIMAL(10,2) NULL, Active BIT NOT NULL, Photo VARBINARY(100) NULL)"
         Dim rows As String = "SELECT GROUP_CONCAT(CONCAT_WS('/', TheKey, companynr, IFNULL(Name, '-'), IFNULL(Born, '-'), IFNULL(Changed, '-'), " &
                              "IFNULL(Amount, '-'), Active, IFNULL(HEX(Photo), '-')) ORDER BY TheKey SEPARATOR ';') FROM tblDbx WHERE companynr = 3"
-        ' SERVERPROPERTY stands in for SQL Server's built-in, which the dump header asks for the server version.
-        SqlIn("ixtest", "DROP FUNCTION IF EXISTS SERVERPROPERTY", "CREATE FUNCTION SERVERPROPERTY(name VARCHAR(128)) RETURNS VARCHAR(128) RETURN VERSION()",
-              "DROP TABLE IF EXISTS tblDbx", create, "INSERT INTO tblDbx VALUES (1, 3, CONCAT('a|b ""q""', CHAR(10), 'c'), '2024-02-29', " &
+        SqlIn("ixtest", "DROP TABLE IF EXISTS tblDbx", create, "INSERT INTO tblDbx VALUES (1, 3, CONCAT('a|b ""q""', CHAR(10), 'c'), '2024-02-29', " &
               "'2024-02-29 13:45:10', 1234.5, 1, 0x00FF7C0A), (2, 3, NULL, NULL, NULL, NULL, 0, NULL), (3, 4, 'other', NULL, NULL, 1, 1, NULL)")
         SqlIn("ixtest_imp", "DROP TABLE IF EXISTS tblDbx", create)
         Dim zip As String = Path.Combine(NewDir(), "db1.zip")
@@ -300,8 +300,7 @@ Public Class DBExpImpTests
     <Fact>
     Public Sub Export_FailsWhenABinaryFileCannotBeWritten()
         ' The key names the file, and a key holding a slash names a folder that does not exist.
-        SqlIn("ixtest", "DROP FUNCTION IF EXISTS SERVERPROPERTY", "CREATE FUNCTION SERVERPROPERTY(name VARCHAR(128)) RETURNS VARCHAR(128) RETURN VERSION()",
-              "DROP TABLE IF EXISTS tblDbx", "CREATE TABLE tblDbx (TheKey VARCHAR(10) PRIMARY KEY, companynr INT NOT NULL, Photo VARBINARY(10) NULL)",
+        SqlIn("ixtest", "DROP TABLE IF EXISTS tblDbx", "CREATE TABLE tblDbx (TheKey VARCHAR(10) PRIMARY KEY, companynr INT NOT NULL, Photo VARBINARY(10) NULL)",
               "INSERT INTO tblDbx VALUES ('a/b', 3, 0x01)")
         Assert.False(RunEngine(New Export With {.Odbc = "ixtest", .ImpexName = Path.Combine(NewDir(), "db1.zip")}))
     End Sub
