@@ -76,9 +76,12 @@ Public Class DBExpImpTests
 
     Private Shared Function SqlIn(database As String, ParamArray statements As String()) As Object
         Dim result As Object = Nothing
-        Using cn As New OdbcConnection(OdbcConnectionString)
+        ' Each database has a data source of its name (.ci/db). Mono's ChangeDatabase fails now and
+        ' then with the MariaDB driver (HY001), so the connection opens on that database instead.
+        Dim cs As New DbConnectionStringBuilder With {.ConnectionString = OdbcConnectionString}
+        cs("DSN") = database
+        Using cn As New OdbcConnection(cs.ConnectionString)
             cn.Open()
-            cn.ChangeDatabase(database)
             For Each stmt As String In statements
                 Using cmd As New OdbcCommand(stmt, cn)
                     result = cmd.ExecuteScalar()
